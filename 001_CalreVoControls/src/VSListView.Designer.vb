@@ -1,0 +1,10 @@
+Partial Class VSListView
+
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        MyBase.Dispose(disposing)
+    End Sub
+
+    Private Sub InitializeComponent()
+    End Sub
+
+End Class

@@ -1,0 +1,19 @@
+Imports System.Windows.Forms
+Imports system.Drawing
+
+Public Class VsDataGridViewComboBoxColumn
+    Inherits VsDataGridViewColumn
+    Public Overrides Property CellTemplate() As DataGridViewCell
+        Get
+            Return MyBase.CellTemplate
+        End Get
+        Set(ByVal value As DataGridViewCell)
+            ' Nothing is accepted. Otherwise the template's type must be the combo box cell type
+            ' or one of its base types.
+            If value IsNot Nothing AndAlso Not value.[GetType]().IsAssignableFrom(GetType(VsDataGridViewComboBoxCell)) Then
+                Throw New InvalidCastException("VsDataGridViewComboBoxCell")
+            End If
+            MyBase.CellTemplate = value
+        End Set
+    End Property
+End Class

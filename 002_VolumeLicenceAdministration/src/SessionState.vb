@@ -1,0 +1,4 @@
+
+Public Class SessionState
+    Public Shared Property IdRes As Integer = 0
+End Class

@@ -1,0 +1,4 @@
+Partial Class frmCleActivationLN
+    Inherits System.Windows.Forms.Form
+
+End Class
