@@ -464,19 +464,19 @@ Partial Public Class VSDataGridView
 
       ' These type tests match the exact type or a direct subclass only.
       If _oCurrentDatasource.GetType Is GetType(DataView) OrElse _oCurrentDatasource.GetType.BaseType Is GetType(DataView) Then
-        Me.DataSource = _oCurrentDatasource
-        DirectCast(Me.DataSource, DataView).RowFilter = _strFiltreCourant
+        MyBase.DataSource = _oCurrentDatasource
+        DirectCast(MyBase.DataSource, DataView).RowFilter = _strFiltreCourant
       ElseIf _oCurrentDatasource.GetType Is GetType(DataTable) OrElse _oCurrentDatasource.GetType.BaseType Is GetType(DataTable) Then
         ' A DataTable is bound through its DefaultView, so the filter also applies to every other
         ' user of that view.
-        Me.DataSource = DirectCast(_oCurrentDatasource, DataTable).DefaultView
-        DirectCast(Me.DataSource, DataView).RowFilter = _strFiltreCourant
+        MyBase.DataSource = DirectCast(_oCurrentDatasource, DataTable).DefaultView
+        DirectCast(MyBase.DataSource, DataView).RowFilter = _strFiltreCourant
       ElseIf _oCurrentDatasource.GetType Is GetType(DataSet) OrElse _oCurrentDatasource.GetType.BaseType Is GetType(DataSet) Then
         ' A DataSet with an empty data member is neither rebound nor filtered, yet Calculate is
         ' still raised. _strCurrentDataMember must not be Nothing.
         If _strCurrentDataMember.Trim.Length > 0 Then
-          Me.DataSource = DirectCast(_oCurrentDatasource, DataSet).Tables(_strCurrentDataMember).DefaultView
-          DirectCast(Me.DataSource, DataView).RowFilter = _strFiltreCourant
+          MyBase.DataSource = DirectCast(_oCurrentDatasource, DataSet).Tables(_strCurrentDataMember).DefaultView
+          DirectCast(MyBase.DataSource, DataView).RowFilter = _strFiltreCourant
         End If
       End If
 
@@ -484,7 +484,7 @@ Partial Public Class VSDataGridView
 
     Else
       ' With no stored source, the grid ends up unbound.
-      Me.DataSource = _oCurrentDatasource
+      MyBase.DataSource = _oCurrentDatasource
     End If
   End Sub
 

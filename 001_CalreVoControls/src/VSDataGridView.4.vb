@@ -143,7 +143,7 @@ Partial Public Class VSDataGridView
 
 
         For m_j = 0 To Columns.Count - 1
-            m_CurrentColumn = Columns(_DisplayIndexTable.Item(m_j))
+            m_CurrentColumn = Columns(_DisplayIndexTable(m_j))
 
             If m_CurrentColumn.ExportVisible() Then
                 If Not (RowTemplate.HeaderCell.Columns.ContainsValue(m_CurrentColumn)) Then

@@ -58,6 +58,12 @@ Public Class VSDataGridViewRow
         End Get
     End Property
 
+    Public ReadOnly Property Item(ByVal p_intColumn As Integer) As VsDataGridViewCell
+        Get
+            Return Cells(p_intColumn)
+        End Get
+    End Property
+
     Public ReadOnly Property VsDataGridView() As VSDataGridView
         Get
             Return CType(Me.DataGridView, VSDataGridView)

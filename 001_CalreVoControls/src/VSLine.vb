@@ -10,6 +10,8 @@ Public Class VSLine
         ColorFlat = 0
         Color3D = 1
         Gray3D = 2
+        ' Name used by the program: a line drawn in its ForeColor with the 3D highlight.
+        VSLine_BOLD = Color3D
     End Enum
 
 #End Region

@@ -27,22 +27,31 @@ Public Class VSPickerCalendar
 
 #Region " Propriétés "
 
-    Public ReadOnly Property CurrentDate() As Date
+    Public Property CurrentDate() As Date
         Get
             Return _CurrentDate
         End Get
+        Set(ByVal Value As Date)
+            _CurrentDate = Value
+        End Set
     End Property
 
-    Public ReadOnly Property MinDate() As Date
+    Public Property MinDate() As Date
         Get
             Return _MinDate
         End Get
+        Set(ByVal Value As Date)
+            _MinDate = Value
+        End Set
     End Property
 
-    Public ReadOnly Property MaxDate() As Date
+    Public Property MaxDate() As Date
         Get
             Return _MaxDate
         End Get
+        Set(ByVal Value As Date)
+            _MaxDate = Value
+        End Set
     End Property
 
     Public Property BackColor() As Color

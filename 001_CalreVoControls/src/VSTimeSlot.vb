@@ -25,6 +25,14 @@ Public Class VSTimeSlot
         End Set
     End Property
 
+    ''' <summary>
+    ''' The default slot: the whole day, from 00:00 to the 23:59 cap.
+    ''' </summary>
+    Public Sub New()
+        _FromTime = TimeSpan.Zero
+        _ToTime = f_GetMaxTime()
+    End Sub
+
     Public Sub New(ByVal p_FromTime As TimeSpan,
                    ByVal p_ToTime As TimeSpan)
 

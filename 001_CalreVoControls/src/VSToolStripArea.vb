@@ -13,6 +13,21 @@ Public Class VSToolStripArea
     Private _Font As Font
     Private _Format As StringFormat
 
+    ''' <summary>
+    ''' Area p_Index of the menu item p_Parent. It takes the item's font, and its text is drawn
+    ''' on one line, left aligned and vertically centred.
+    ''' </summary>
+    Public Sub New(ByVal p_Parent As VSToolStripAreaMenuItem, ByVal p_Index As Integer)
+        _Parent = p_Parent
+        _Index = p_Index
+        _Text = ""
+        _Font = p_Parent.Font
+        _Format = New StringFormat()
+        _Format.Alignment = StringAlignment.Near
+        _Format.LineAlignment = StringAlignment.Center
+        _Format.FormatFlags = StringFormatFlags.NoWrap
+    End Sub
+
     Public Property Image() As Image
         Get
             Return _Image

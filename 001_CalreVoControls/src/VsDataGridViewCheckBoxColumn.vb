@@ -4,6 +4,10 @@ Option Strict On
 ''' </summary>
 Public Class VsDataGridViewCheckBoxColumn
     Inherits VSDataGridViewColumn
+    ' The main constructor gives the column its cell template, header cell and defaults.
+    Public Sub New()
+        MyBase.New(New VsDataGridViewCheckBoxCell())
+    End Sub
     Public Overrides Property CellTemplate() As System.Windows.Forms.DataGridViewCell
         Get
             Return MyBase.CellTemplate

@@ -3,6 +3,10 @@ Imports system.Drawing
 
 Public Class VsDataGridViewComboBoxColumn
     Inherits VsDataGridViewColumn
+    ' The main constructor gives the column its cell template, header cell and defaults.
+    Public Sub New()
+        MyBase.New(New VsDataGridViewComboBoxCell())
+    End Sub
     Public Overrides Property CellTemplate() As DataGridViewCell
         Get
             Return MyBase.CellTemplate

@@ -3,6 +3,10 @@ Imports system.Drawing
 
 Public Class VsDataGridViewDateTimeColumn
     Inherits VsDataGridViewColumn
+    ' The main constructor gives the column its cell template, header cell and defaults.
+    Public Sub New()
+        MyBase.New(New VsDataGridViewDateTimeCell())
+    End Sub
     Public Overrides Property CellTemplate() As DataGridViewCell
         Get
             Return MyBase.CellTemplate

@@ -120,6 +120,10 @@ End Class
 Public Class VsDataGridViewTextBoxColumn
     Inherits VSDataGridViewColumn
 
+    ' The main constructor gives the column its cell template, header cell and defaults.
+    Public Sub New()
+        MyBase.New(New VsDataGridViewTextBoxCell())
+    End Sub
 
     Public Overrides Property CellTemplate() As DataGridViewCell
 

@@ -27,7 +27,7 @@ Public Class LicenceBag
 
         lAssemblies = System.AppDomain.CurrentDomain.GetAssemblies()
 
-        Local.AddRessource(SessionState.IdRes, "AppData.XML", "Volume_Licence_Administration.AppData_fr-FR.XML", lAssemblies)
+        Local.AddRessource(ResourceIds.IdRes, "AppData.XML", "Volume_Licence_Administration.AppData_fr-FR.XML", lAssemblies)
 
         'Initialises les objets globaux
         mGlobalInfo = New claGlobalInfo

@@ -27,4 +27,9 @@ Public Class claWinMain
 
         Return True
     End Function
+
+    ''' <summary>Erreur non traitée du thread de l'interface</summary>
+    Public Sub OnApplicationError(ByVal sender As Object, ByVal e As System.Threading.ThreadExceptionEventArgs)
+        MsgBox(e.Exception.Message, MsgBoxStyle.Critical, Volume_Licence_Administration.claGlobalInfo.NOM_PRODUIT)
+    End Sub
 End Class

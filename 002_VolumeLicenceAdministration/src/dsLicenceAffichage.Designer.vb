@@ -190,6 +190,15 @@ Partial Public Class dsLicenceAffichage
         Return false
     End Function
     
+    Private Sub InitClass()
+        Me.DataSetName = "dsLicenceAffichage"
+        Me.Prefix = ""
+        Me.EnforceConstraints = true
+        Me.SchemaSerializationMode = Global.System.Data.SchemaSerializationMode.IncludeSchema
+        Me.tableListe_Affichage = New Liste_AffichageDataTable()
+        MyBase.Tables.Add(Me.tableListe_Affichage)
+    End Sub
+    
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
      Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "17.0.0.0")>  _
     Private Sub SchemaChanged(ByVal sender As Object, ByVal e As Global.System.ComponentModel.CollectionChangeEventArgs)
@@ -485,6 +494,22 @@ Partial Public Class dsLicenceAffichage
         Protected Overrides Function CreateInstance() As Global.System.Data.DataTable
             Return New Liste_AffichageDataTable
         End Function
+        
+        Friend Sub InitVars()
+            Me.columnNum_Ordre = MyBase.Columns("Num_Ordre")
+            Me.columnDate_Derniere_Utilisation = MyBase.Columns("Date_Derniere_Utilisation")
+            Me.columnHors_Contingent = MyBase.Columns("Hors_Contingent")
+            Me.columnUser_Name = MyBase.Columns("User_Name")
+            Me.columnMachine_Name = MyBase.Columns("Machine_Name")
+            Me.columnWindows_Name = MyBase.Columns("Windows_Name")
+            Me.columnNouveau = MyBase.Columns("Nouveau")
+            Me.columnTemporaire = MyBase.Columns("Temporaire")
+            Me.columnSupprimer = MyBase.Columns("Supprimer")
+            Me.columnId_User = MyBase.Columns("Id_User")
+            Me.columnSite = MyBase.Columns("Site")
+            Me.columnType_Lic = MyBase.Columns("Type_Lic")
+            Me.columnCpt_Utilisation = MyBase.Columns("Cpt_Utilisation")
+        End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "17.0.0.0")>  _

@@ -94,7 +94,7 @@ Partial Public Class frmLicenceNommee
             ElseIf ResultsGrid.EditingControl IsNot Nothing Then
 
                 '--- Gestion autorisé ou non à modifier les informations
-                If CType(CType(ResultsGrid.EditingControl, VsDataGridViewCheckBoxEditingControl).Checked, Boolean) = True AndAlso Not _licenceController.EstJetonDisponible(IsEditableColumn(ResultsGrid.Columns(ColumnIndex).Index), ParseLeadingInt(ResultsGrid.Columns(ColumnIndex).DataPropertyName)) Then
+                If CType(CType(ResultsGrid.EditingControl, VsDataGridViewCheckBoxEditingControl).Checked, Boolean) = True AndAlso Not _licenceController.EstJetonDisponible(Not IsEditableColumn(ResultsGrid.Columns(ColumnIndex).Index), ParseLeadingInt(ResultsGrid.Columns(ColumnIndex).DataPropertyName)) Then
 
                     Return False
                 End If
@@ -152,7 +152,7 @@ Partial Public Class frmLicenceNommee
 
         index = DPN.IndexOf("_")
 
-        DPNToFind = CStr(Integer.Parse(DPN.Substring(0, index)) & "_" & IIf(IsColumnPermanent, CL_ITEM_JET, CL_ITEM_TEMP))
+        DPNToFind = CStr(Integer.Parse(DPN.Substring(0, index)) & "_" & IIf(IsColumnPermanent, CL_ITEM_TEMP, CL_ITEM_JET))
 
         For Each currColumn In ResultsGrid.Columns
 

@@ -477,23 +477,23 @@ Partial Public Class frmCleActivationLN
         End If
     End Sub
 
-    Private Sub PasteKey1Clicked(ByVal expediteur As Object, ByVal e As EventArgs) Handles mnuColler1.Click
+    Private Sub PasteKey1Clicked(ByVal expediteur As Object, ByVal e As EventArgs) Handles SecondaryButton.Click
         PasteKeyFromClipboard(1)
     End Sub
 
-    Private Sub PasteKey2Clicked(ByVal expediteur As Object, ByVal e As EventArgs) Handles mnuColler2.Click
+    Private Sub PasteKey2Clicked(ByVal expediteur As Object, ByVal e As EventArgs) Handles ActivateButton.Click
         PasteKeyFromClipboard(2)
     End Sub
 
-    Private Sub OnCancelClicked(ByVal expediteur As System.Object, ByVal e As System.EventArgs) Handles btnAnnuler.Click
+    Private Sub OnCancelClicked(ByVal expediteur As System.Object, ByVal e As System.EventArgs) Handles OkButton.Click
         Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
     End Sub
 
-    Private Sub OnCopyPosteClicked(ByVal expediteur As System.Object, ByVal e As System.EventArgs) Handles btnCopier.Click
+    Private Sub OnCopyPosteClicked(ByVal expediteur As System.Object, ByVal e As System.EventArgs) Handles PrimaryButton.Click
         Clipboard.SetDataObject(_licenceManager.ClePoste.CP)
     End Sub
 
-    Private Sub OnValidateAndCloseClicked(ByVal expediteur As System.Object, ByVal e As System.EventArgs) Handles btnValider.Click
+    Private Sub OnValidateAndCloseClicked(ByVal expediteur As System.Object, ByVal e As System.EventArgs) Handles NextButton.Click
         If ConfirmDelete() Then
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
         End If

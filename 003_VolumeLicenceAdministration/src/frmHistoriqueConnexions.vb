@@ -80,7 +80,7 @@ Public Class frmHistoriqueConnexions
             Me.CaptionLabel.Text += " - " + mzbag.Local.GetText(ResourceIds.IdRes, "frmHistoriqueConnexionsLicenceNommee", "lblDescriptif_Machine_Login", p_Machine, p_Login)
 
             'Sélection de lignes
-            mview.RowFilter = String.Format("MachineUtilisateur LIKE {0} OR Utilisateur_Reseau LIKE {1}", SqlTools.PrepareString(p_Machine, True), SqlTools.PrepareString(p_Login, True))
+            mview.RowFilter = String.Format("Machine_Utilisateur LIKE {0} OR Utilisateur_Reseau LIKE {1}", SqlTools.PrepareString(p_Machine, True), SqlTools.PrepareString(p_Login, True))
 
             Afficher_Compteur_Lignes(False)
         End If

@@ -42,6 +42,7 @@ Partial Class frmLicenceNommee
         Me.LicenceNameTextBox = New CalreVo.Controls.VSTextBox()
         Me.CustomerTextBox = New CalreVo.Controls.VSTextBox()
         Me.PrintButton = New System.Windows.Forms.Button()
+        Me.OptionsButton = New System.Windows.Forms.Button()
         Me.ResultsGrid = New CalreVo.Controls.VSDataGridView()
         Me.SumBar = New CalreVo.Controls.VSDataGridViewSumBar()
         Me.ts_bar_Liste.SuspendLayout()
@@ -211,6 +212,7 @@ Partial Class frmLicenceNommee
         Me.SummaryPanel.Controls.Add(Me.LicenceNameTextBox)
         Me.SummaryPanel.Controls.Add(Me.CustomerTextBox)
         Me.SummaryPanel.Controls.Add(Me.PrintButton)
+        Me.SummaryPanel.Controls.Add(Me.OptionsButton)
         Me.SummaryPanel.Dock = System.Windows.Forms.DockStyle.Top
         Me.SummaryPanel.Location = New System.Drawing.Point(0, 0)
         Me.SummaryPanel.Name = "pan_Haut"
@@ -445,6 +447,15 @@ Partial Class frmLicenceNommee
         Me.PrintButton.Size = New System.Drawing.Size(124, 24)
         Me.PrintButton.TabIndex = 5
         Me.PrintButton.Text = "Nouvelle licence"
+        '
+        'OptionsButton
+        '
+        Me.OptionsButton.Location = New System.Drawing.Point(706, 9)
+        Me.OptionsButton.Name = "btn_Options"
+        Me.OptionsButton.Size = New System.Drawing.Size(124, 23)
+        Me.OptionsButton.TabIndex = 25
+        Me.OptionsButton.Text = "Options"
+        Me.OptionsButton.UseVisualStyleBackColor = True
         '
         'ResultsGrid
         '

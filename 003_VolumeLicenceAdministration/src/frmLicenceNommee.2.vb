@@ -15,7 +15,7 @@ Partial Public Class frmLicenceNommee
 
 	End Sub
 
-    Private Sub RefreshGridLayout(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RefreshGridLayout(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         Me.ResultsGrid.SuspendLayout()
 
@@ -27,13 +27,13 @@ Partial Public Class frmLicenceNommee
 
     End Sub
 
-	Private Sub HandleListRefresh(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub HandleListRefresh(ByVal sender As Object, ByVal e As System.EventArgs) Handles ResultsGrid.Sorted
 
 		Call Me.ProcessRows()
 
 	End Sub
 
-	Private Sub HandleFormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+	Private Sub HandleFormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         _namedLicence.Fermer_Fichier_Licence()
 

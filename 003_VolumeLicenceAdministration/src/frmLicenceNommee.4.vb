@@ -93,7 +93,7 @@ Partial Public Class frmLicenceNommee
 
         If intRowIndex > -1 Then
 
-            objId = Me.ResultsGrid.Rows(intRowIndex).Cells(_idColumn).Value
+            objId = Me.ResultsGrid.Rows(intRowIndex).Cells(_identifierColumn).Value
             clsUser = Me._licenceController.Licence(CInt(objId))
 
         End If

@@ -135,7 +135,7 @@ Partial Public Class frmLicenceNommee
         Dim ThisRow As Integer
         ThisRow = _firstEditableColumn
         For Each item As claOptionLN In _licenceController.getOptionsPermanente
-            vc = ResultsGrid.AddColumnBascule(item.Libelle & IIf(item.Valide = False, Environment.NewLine & sOption, ""), item.NumOption & "·Count", eTextBoxColumnType.VSTypeBoolean, 60, False, Nothing, 2)
+            vc = ResultsGrid.AddColumnBascule(item.Libelle & IIf(item.Valide = False, Environment.NewLine & sOption, ""), _licenceController.GetColumnNameJeton(item.NumOption, False), eTextBoxColumnType.VSTypeBoolean, 60, False, Nothing, 2)
             vc.SumVisible = True
             vc.Bascule = True
             vc.MaxValue = _licenceController.getNBJetonsOption(False, item.NumOption)
@@ -150,9 +150,9 @@ Partial Public Class frmLicenceNommee
         Next
         For Each item As claOptionLN In _licenceController.getOptionsTemporaire
             If _licenceController.DateExpirationLicenceTemporaire > Now() OrElse _licenceController.ExisteLicenceTemporaire() = False Then
-                vc = ResultsGrid.AddColumnBascule(item.Libelle & IIf(item.Valide = False, Environment.NewLine & sOption, ""), item.NumOption & "·CountTemp", eTextBoxColumnType.VSTypeBoolean, 60, False, Nothing, 3)
+                vc = ResultsGrid.AddColumnBascule(item.Libelle & IIf(item.Valide = False, Environment.NewLine & sOption, ""), _licenceController.GetColumnNameJeton(item.NumOption, True), eTextBoxColumnType.VSTypeBoolean, 60, False, Nothing, 3)
             Else
-                vc = ResultsGrid.AddColumnBascule(item.Libelle, item.NumOption & "·CountTemp", eTextBoxColumnType.VSTypeBoolean, 60, False, Nothing, 3)
+                vc = ResultsGrid.AddColumnBascule(item.Libelle, _licenceController.GetColumnNameJeton(item.NumOption, True), eTextBoxColumnType.VSTypeBoolean, 60, False, Nothing, 3)
             End If
             vc.SumVisible = True
             vc.Bascule = True

@@ -115,7 +115,7 @@ Partial Public Class frmLicenceNommee
             bPermanent = IsEditableColumn(s.ColumnIndex)
 
             If CBool(ResultsGrid.Rows(s.RowIndex).Cells(s.ColumnIndex).Value) Then
-                If Not _licenceController.PrendJeton(nIDServeur, nNumeroSerie, bPermanent) Then
+                If Not _licenceController.PrendJeton(nIDServeur, nNumeroSerie, Not bPermanent) Then
                     ResultsGrid.Rows(s.RowIndex).Cells(s.ColumnIndex).Value = False
                 End If
             Else
@@ -280,7 +280,7 @@ Partial Public Class frmLicenceNommee
     Private Sub ExportFileMenuClick(sender As Object, e As EventArgs)
 
         If sender Is Nothing Then Exit Sub
-        ExportFile(CType(sender.Name, eTypeExportFichier))
+        ExportFile(CType(sender.Tag, eTypeExportFichier))
     End Sub
 
     Private Sub ExportFile(ByVal e As eTypeExportFichier)

@@ -174,43 +174,43 @@ Partial Public Class frmLicenceNommee
 
     Private Sub OnViewLicenceClick(ByVal sender As Object _
                                    , ByVal e As EventArgs _
-                                   ) Handles ViewLicenceMenuItem.Click
+                                   ) Handles ImportButton.Click
         f_Action_Voir_Licence()
     End Sub
 
     Private Sub OnSecondActionClick(ByVal sender As Object _
                                     , ByVal e As EventArgs _
-                                    ) Handles NewLicenceMenuItem.Click
+                                    ) Handles PrintButton.Click
         ActionNewOrReplaceLicence()
     End Sub
 
     Private Sub OnThirdActionClick(ByVal sender As Object _
                                    , ByVal e As EventArgs _
-                                   ) Handles PasswordMenuItem.Click
+                                   ) Handles AddButton.Click
         ShowPasswordThenRefresh()
     End Sub
 
     Private Sub OnFourthActionClick(ByVal sender As Object _
                                     , ByVal e As EventArgs _
-                                    ) Handles ConfigurationNameMenuItem.Click
+                                    ) Handles CancelButton.Click
         EditConfigurationName()
     End Sub
 
     Private Sub OnFifthActionClick(ByVal sender As Object _
                                    , ByVal e As EventArgs _
-                                   ) Handles ServersMenuItem.Click
+                                   ) Handles ValidateButton.Click
         ShowServerDialog()
     End Sub
 
     Private Sub OnFirstRowActionClick(ByVal sender As Object _
                                       , ByVal e As EventArgs _
-                                      ) Handles ConnectionHistoryMenuItem.Click
+                                      ) Handles ReportButton.Click
         ShowConnectionHistory(-1)
     End Sub
 
     Private Sub OnConditionalActionClick(ByVal sender As Object _
                                          , ByVal e As EventArgs _
-                                         ) Handles SaveAndCloseMenuItem.Click
+                                         ) Handles EditButton.Click
         If SaveLicenceFile() Then
             ConfirmAndClose()
         End If
@@ -224,19 +224,19 @@ Partial Public Class frmLicenceNommee
 
     Private Sub OnSeventhActionClick(ByVal sender As Object _
                                      , ByVal e As EventArgs _
-                                     ) Handles VswPasswordMenuItem.Click
+                                     ) Handles RemoveButton.Click
         CheckVswPassword()
     End Sub
 
     Private Sub OnEighthActionClick(ByVal sender As Object _
                                     , ByVal e As EventArgs _
-                                    ) Handles OptionsMenuItem.Click
+                                    ) Handles OptionsButton.Click
         ShowOptions()
     End Sub
 
     Private Sub OnGridRowChanged(ByVal sender As Object _
                                  , ByVal e As EventArgs _
-                                 ) Handles RowConnectionHistoryMenuItem.Click
+                                 ) Handles RefreshToolButton.Click
         If ResultsGrid.CurrentRow IsNot Nothing Then
             ShowConnectionHistory(ResultsGrid.CurrentRow.Index)
         End If
@@ -257,7 +257,7 @@ Partial Public Class frmLicenceNommee
 
     Private Sub OnGridRowUpdate(ByVal sender As Object _
                                 , ByVal e As EventArgs _
-                                ) Handles EditLicenceMenuItem.Click
+                                ) Handles ListToolButton.Click
         If ResultsGrid.CurrentRow IsNot Nothing Then
             EditSelectedLicence(ResultsGrid.CurrentRow.Index)
             UpdateToolbar()
@@ -266,7 +266,7 @@ Partial Public Class frmLicenceNommee
 
     Private Sub OnGridRowValidate(ByVal sender As Object _
                                   , ByVal e As EventArgs _
-                                  ) Handles DeleteLicenceMenuItem.Click
+                                  ) Handles SaveToolButton.Click
         If ResultsGrid.CurrentRow IsNot Nothing Then
             DeleteSelectedLicences(ResultsGrid.CurrentRow.Index)
             UpdateToolbar()
@@ -275,7 +275,7 @@ Partial Public Class frmLicenceNommee
 
     Private Sub OnSelectAllRowsClick(ByVal sender As Object _
                                      , ByVal e As EventArgs _
-                                     ) Handles SelectAllMenuItem.Click
+                                     ) Handles ExportMenuItem.Click
         If ResultsGrid.SelectedRows.Count <> 0 Then
             ToggleSelectedLicences(True)
             UpdateToolbar()
@@ -285,7 +285,7 @@ Partial Public Class frmLicenceNommee
 
     Private Sub OnDeselectAllRowsClick(ByVal sender As Object _
                                        , ByVal e As EventArgs _
-                                       ) Handles DeselectAllMenuItem.Click
+                                       ) Handles HelpMenuItem.Click
         If ResultsGrid.SelectedRows.Count <> 0 Then
             ToggleSelectedLicences(False)
             UpdateToolbar()
@@ -305,11 +305,11 @@ Partial Public Class frmLicenceNommee
         End If
     End Sub
 
-    Private Sub OnSearchTextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles SearchButton.Click
+    Private Sub OnSearchTextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ArchiveButton.Click
         ApplyRowFilter()
     End Sub
 
-    Private Sub OnSearchClearClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ClearSearchButton.Click
+    Private Sub OnSearchClearClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ResetButton.Click
         SearchTextBox.BoxText = ""
         ApplyRowFilter()
     End Sub

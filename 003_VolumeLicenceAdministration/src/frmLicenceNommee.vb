@@ -40,6 +40,7 @@ Partial Public Class frmLicenceNommee
     Friend WithEvents ArchiveButton As System.Windows.Forms.Button
     Friend WithEvents ResetButton As System.Windows.Forms.Button
     Friend WithEvents SearchTextBox As CalreVo.Controls.VSTextBox
+    Friend WithEvents OptionsButton As System.Windows.Forms.Button
 
 #Region "Variables de classe"
 

@@ -63,5 +63,11 @@ Namespace My.Resources
                 Return ResourceManager.GetString("vb", resourceCulture)
             End Get
         End Property
+        
+        Friend ReadOnly Property Text() As String
+            Get
+                Return ResourceManager.GetString("Nom", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace

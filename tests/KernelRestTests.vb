@@ -1,0 +1,102 @@
+Imports System.IO
+Imports System.Xml.Linq
+Imports CalreVo.Kernel
+Imports Volume_Licence_Administration
+Imports Xunit
+
+' Kernel texts, user settings, network names, mail and progress window, as the program uses them.
+' The user's settings folder (XDG_CONFIG_HOME on Mono) and the mail folder point to a temporary folder.
+Public Class KernelRestTests
+    Implements IDisposable
+
+    Private ReadOnly m_Repertoire As String = Path.Combine(Path.GetTempPath(), "kernel_rest_" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly m_Xdg As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+    Private ReadOnly m_Mail As String = Environment.GetEnvironmentVariable(Stubs.MapiMailClient.MAIL_FOLDER_VARIABLE)
+
+    Public Sub New()
+        Directory.CreateDirectory(m_Repertoire)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(m_Repertoire, "config"))
+        Environment.SetEnvironmentVariable(Stubs.MapiMailClient.MAIL_FOLDER_VARIABLE, Path.Combine(m_Repertoire, "mail"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", m_Xdg)
+        Environment.SetEnvironmentVariable(Stubs.MapiMailClient.MAIL_FOLDER_VARIABLE, m_Mail)
+        Directory.Delete(m_Repertoire, True)
+    End Sub
+
+    <Fact>
+    Public Sub GetText_texte_de_la_table_du_programme_sinon_defaut_avec_arguments()
+        Dim l_Bag As New LicenceBag
+        Dim l_Table As XElement
+        Using l_Flux As Stream = GetType(LicenceBag).Assembly.GetManifestResourceStream("Volume_Licence_Administration.AppData_fr-FR.XML")
+            l_Table = XDocument.Load(l_Flux).Root
+        End Using
+        Dim l_Texte As XElement = l_Table.Elements("Text").First()
+
+        Assert.Equal(l_Texte.Value, l_Bag.Local.GetText(0, CStr(l_Texte.Attribute("Key")), "¤"))
+        Assert.Equal(" 1.2 va mettre à jour ver. .", l_Bag.Local.GetText(0, "¤absente", "{0} {1} va mettre à jour ver. {2}.", "", "1.2"))
+        Assert.Equal("", l_Bag.Local.GetText(0, 12038, 5507))
+    End Sub
+
+    <Fact>
+    Public Sub Parametres_utilisateur_survivent_a_l_enregistrement_et_au_rechargement()
+        Dim l_Settings As New claUserGlobalSettings
+        l_Settings.Load("fr-FR")
+        l_Settings.Tableur.Logiciel = eVSLogicielTableur.OpenOffice_Calc
+        l_Settings.Set_Language("en-US")
+        l_Settings.Save_Preferences()
+        l_Settings.Save_Repertoire(m_Repertoire)
+
+        Dim l_Relu As New claUserGlobalSettings
+        l_Relu.Load("en-US")
+        Dim l_Local As New ClaLocalisation
+        l_Local.ReadLanguage()
+
+        Assert.Equal(m_Repertoire, l_Relu.Repertoire_Licence)
+        Assert.Equal(eVSLogicielTableur.xlsOpenOffice, l_Relu.Tableur.Logiciel)
+        Assert.Equal("en-US", l_Local.Language)
+    End Sub
+
+    <Fact>
+    Public Sub TryConvertToUNC_refuse_un_repertoire_absent()
+        Dim l_UNC As String = "x"
+        Assert.False(New ClaFileSystemManager().TryConvertToUNC(Path.Combine(m_Repertoire, "absent"), l_UNC))
+        Assert.Equal("", l_UNC)
+    End Sub
+
+    <Fact>
+    Public Sub Mail_depose_en_eml_avec_piece_jointe_et_piece_absente_en_erreur()
+        Dim l_Fichier As String = Path.Combine(m_Repertoire, "licence.sln")
+        File.WriteAllText(l_Fichier, "<LicenceNommee />")
+        Dim l_Mail As New claMailMAPI
+        l_Mail.AddRecipientTo("Adressé à une personne physique")
+        l_Mail.AddAttachment(l_Fichier)
+
+        Assert.Equal(0, l_Mail.SendMailPopup("Sujet", "Vos licences", False))
+        Dim l_Eml As String = File.ReadAllText(Directory.GetFiles(Path.Combine(m_Repertoire, "mail"), "*.eml").Single())
+        Assert.Contains("filename=""licence.sln""", l_Eml)
+
+        l_Mail.AddAttachment(Path.Combine(m_Repertoire, "absent.sln"))
+        Assert.True(l_Mail.SendMailPopup("Sujet", "Vos licences", True) > 1)
+        Assert.Contains("absent.sln", l_Mail.GetLastError())
+    End Sub
+
+    <Fact>
+    Public Sub Progression_Start_rend_la_main_une_fois_la_fenetre_affichee_et_Stop_la_ferme()
+        Using l_Progression As New claProgression
+            l_Progression.Titre = "Export"
+            Assert.True(Task.Run(Sub() l_Progression.Start()).Wait(15000))
+            Assert.True(l_Progression.Visible)
+            Assert.False(l_Progression.ArretDemande)
+
+            l_Progression.Stop()
+            Dim l_Fin As Date = Now.AddSeconds(10)
+            While l_Progression.FormProgression IsNot Nothing AndAlso Now < l_Fin
+                Threading.Thread.Sleep(50)
+            End While
+            Assert.Null(l_Progression.FormProgression)
+        End Using
+    End Sub
+
+End Class
