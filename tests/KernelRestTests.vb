@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Xml.Linq
 Imports CalreVo.Kernel
 Imports Volume_Licence_Administration
 Imports Xunit
@@ -26,15 +25,12 @@ Public Class KernelRestTests
     End Sub
 
     <Fact>
-    Public Sub GetText_texte_de_la_table_du_programme_sinon_defaut_avec_arguments()
+    Public Sub GetText_texte_d_une_table_enregistree_sinon_defaut_avec_arguments()
         Dim l_Bag As New LicenceBag
-        Dim l_Table As XElement
-        Using l_Flux As Stream = GetType(LicenceBag).Assembly.GetManifestResourceStream("Volume_Licence_Administration.AppData_fr-FR.XML")
-            l_Table = XDocument.Load(l_Flux).Root
-        End Using
-        Dim l_Texte As XElement = l_Table.Elements("Text").First()
+        l_Bag.Local.AddRessource(0, "KernelRestTexts.XML", "Tests.KernelRestTexts.XML", AppDomain.CurrentDomain.GetAssemblies())
 
-        Assert.Equal(l_Texte.Value, l_Bag.Local.GetText(0, CStr(l_Texte.Attribute("Key")), "¤"))
+        Assert.Equal("Texte de la table : b, a", l_Bag.Local.GetText(0, "Test_Cle", "défaut", "a", "b"))
+        Assert.Equal("Titre de l'écran", l_Bag.Local.GetText(0, "Test_Ecran", "Titre"))
         Assert.Equal(" 1.2 va mettre à jour ver. .", l_Bag.Local.GetText(0, "¤absente", "{0} {1} va mettre à jour ver. {2}.", "", "1.2"))
         Assert.Equal("", l_Bag.Local.GetText(0, 12038, 5507))
     End Sub

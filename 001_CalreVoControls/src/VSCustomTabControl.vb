@@ -398,11 +398,12 @@ Public Class VSCustomTabControl
         ' -- Image --
         Dim objImg As System.Drawing.Image = Nothing
 
-        ' ImageIndex is used before ImageKey; nothing is drawn without an ImageList.
+        ' ImageIndex is used before ImageKey; nothing is drawn without an ImageList. Trim() also
+        ' takes the Nothing that Mono returns for a key never set.
         If Me.TabPages.Item(index).ImageIndex > -1 AndAlso _
             Me.ImageList IsNot Nothing Then
             objImg = Me.ImageList.Images(Me.TabPages.Item(index).ImageIndex)
-        ElseIf Me.TabPages.Item(index).ImageKey.Trim().Length > 0 AndAlso _
+        ElseIf Trim(Me.TabPages.Item(index).ImageKey).Length > 0 AndAlso _
             Me.ImageList IsNot Nothing Then
             objImg = Me.ImageList.Images(Me.TabPages.Item(index).ImageKey)
         End If

@@ -113,6 +113,9 @@ Public Class VSDurationBox
         txt_Unit2.ForeColor = _BoxRoForeColor
         txt_Unit1.Visible = False
         txt_Unit2.Visible = False
+        ' Mono draws no text at all in a right-aligned NumericUpDown, so the values are left-aligned.
+        upd_Unit1.TextAlign = HorizontalAlignment.Left
+        upd_Unit2.TextAlign = HorizontalAlignment.Left
 
         _BoxUnit = eDurationBoxUnit.HourMinute
 

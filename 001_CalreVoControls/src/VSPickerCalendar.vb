@@ -9,7 +9,7 @@ Public Class VSPickerCalendar
 
     Private _frmCalendar As Form
     Private _oCalendar As MonthCalendar
-    Private _BtnDate() As Date
+    Private _BtnDate(7) As Date
     Private _CurrentDate As Date
     Private _MinDate As Date
     Private _MaxDate As Date

@@ -63,7 +63,7 @@ Partial Public Class frmCleActivationLN
 
         strCaption = _localisation.GetText(0, "NoText", "_1510_Capt_Suppression_CA")
 
-        Select Case MsgBox(_localisation.GetText(0, "NoText", "_1511_Text_Suppression_CA_confirm", _activationKey.Texte_Statut), MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel, strCaption)
+        Select Case MsgBox(_localisation.GetText(0, "NoText", "_1511_Text_Suppression_CA_confirm", _activationKey.Texte_Statut), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkCancel, strCaption)
             Case MsgBoxResult.Ok : ConfirmDelete = True
             Case MsgBoxResult.Cancel : ConfirmDelete = False
             Case Else
@@ -105,7 +105,7 @@ Partial Public Class frmCleActivationLN
                 Exit Function
         End Select
 
-        GetOptionsText = Options.Get_Text_Options(CInt(Me._licence.LIC_VL), CInt(Me._activationKey.OPT))
+        GetOptionsText = Options.Get_Text_Options(CInt(Me._licence.LIC_VL), Me._activationKey.OPT)
 
     End Function
 

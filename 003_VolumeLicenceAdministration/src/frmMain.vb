@@ -54,7 +54,7 @@ Public Class frmMain
         Me.Formulaire_Initialiser()
     End Sub
 
-    Private Sub frmMain_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub frmMain_Activated(sender As Object, e As EventArgs) Handles Me.Activated, Me.Shown
         If Not _formulaireConfigure Then
             Me.Formulaire_Configurer()
             _formulaireConfigure = True
@@ -626,6 +626,8 @@ Public Class frmMain
 
     Private Sub Grille_Initialiser_Vide_Sans_Licence()
         'pas de source pour la grille on positionne les deux au nothing pour la suprression
+        'Mono garde sinon l'ancien style de même MappingName à la liaison suivante : on le retire tant que la grille est liée
+        If LicenceGrid.TableStyles.Count > 0 Then LicenceGrid.TableStyles.RemoveAt(0)
         LicenceGrid.DataSource = Nothing
         _dv_Liste = New DataView
     End Sub
@@ -639,6 +641,9 @@ Public Class frmMain
         _dv_Liste.Table = _bag.LicenceManager.dsLicences.lic_licence
 
         _dv_Liste.RowFilter = ""
+
+        'liste en lecture seule (sinon Mono ouvre l'édition d'une ligne à ajouter quand la grille vide reçoit le focus)
+        _dv_Liste.AllowNew = False
 
         _dv_Liste.Sort = _bag.LicenceManager.dsLicences.lic_licence.ILColumn.ColumnName & ", " & _bag.LicenceManager.dsLicences.lic_licence.VLColumn.ColumnName & ", " & _bag.LicenceManager.dsLicences.lic_licence.CRCEColumn.ColumnName & ", " & _bag.LicenceManager.dsLicences.lic_licence.NCColumn.ColumnName
 

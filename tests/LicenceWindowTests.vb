@@ -1,0 +1,357 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports CalreVo.Kernel
+Imports Volume_Licence_Administration
+Imports Xunit
+
+' La fenêtre d'une licence nommée (frmLicenceNommee) et ses dialogues, ouverts comme le programme les ouvre,
+' sur des fichiers de licence écrits par le Kernel dans un répertoire temporaire.
+Public Class LicenceWindowTests
+    Implements IDisposable
+
+    Private ReadOnly m_Repertoire As String = Path.Combine(Path.GetTempPath(), "licence_window_" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly m_Bag As LicenceBag
+    Private m_Form As frmLicenceNommee
+
+    Public Sub New()
+        Directory.CreateDirectory(m_Repertoire)
+        m_Bag = New LicenceBag
+        m_Bag.LicenceManager.Charger_Licences_Serveur(m_Repertoire)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If m_Form IsNot Nothing Then m_Form.Dispose()
+        Directory.Delete(m_Repertoire, True)
+    End Sub
+
+#Region " Outils "
+
+    ' Licence écrite par le Kernel, puis ses utilisateurs (qu'aucune clé valide ne permet d'ajouter ici) posés dans le fichier
+    Private Function Ecrire_Licence(Optional ByVal p_Password As String = "", Optional ByVal p_Cnx As Integer = 0) As String
+        Dim l_Licence As ClaLicenceNommee = m_Bag.LicenceManager.Initialiser_Nouvelle_Licence()
+        l_Licence.Nom_Produit = "Produit" : l_Licence.LIC_IL = 3 : l_Licence.LIC_VL = 1 : l_Licence.LIC_NC = 7
+        l_Licence.Description = "Atelier"
+        l_Licence.Version_Application = claGlobalInfo.Version_Produit
+        If p_Password <> "" Then l_Licence.Modifier_Password(p_Password)
+        Assert.True(m_Bag.LicenceManager.Ecrire_Fichier_Licence(l_Licence, False), l_Licence.Message_Erreur)
+        Dim l_Path As String = l_Licence.Path_SLN
+
+        Dim l_Doc As XDocument = XDocument.Load(l_Path)
+        l_Doc.Root.Element("Users").Add(
+            <User Id="3" Nom="Martin" Prenom="Luc" WindowsName="lmartin" MachineName="PC1" Site="Lyon" Hors_Contingent="false" Temporaire="false"/>,
+            <User Id="5" Nom="Durand" Prenom="Eve" WindowsName="edurand" MachineName="PC2" Site="" Hors_Contingent="false" Temporaire="false"/>)
+        l_Doc.Save(l_Path)
+        If p_Cnx > 0 Then
+            File.WriteAllLines(Path.ChangeExtension(l_Path, ".cnx"), Enumerable.Range(1, p_Cnx).Select(
+                Function(i) String.Format("2024-01-01 08:00:00{0}u{1}{0}{2}{0}{3}{0}{4}{0}00-11{0}SRV", vbTab, i, If(i Mod 2 = 0, "PC1", "PC9"), l_Path, If(i Mod 3 = 0, "lmartin", "autre"))))
+        End If
+        Return l_Path
+    End Function
+
+    ' Ouvre la licence comme frmMain.Action_Modifier_Configuration
+    Private Function Ouvrir(ByVal p_Path As String) As Boolean
+        Dim l_Licence As ClaLicenceNommee = m_Bag.LicenceManager.Charger_Fichier_Licence(p_Path)
+        m_Form = New frmLicenceNommee(m_Bag, l_Licence, True)
+        If Not m_Form.Formulaire_Configurer() Then Return False
+        m_Form.WindowState = FormWindowState.Normal
+        m_Form.Show()
+        Application.DoEvents()
+        Return True
+    End Function
+
+    Private Shared Function Membre(ByVal p_Objet As Object, ByVal p_Nom As String) As Object
+        Dim l_Type As Type = p_Objet.GetType()
+        While l_Type IsNot Nothing
+            Dim l_Prop As PropertyInfo = l_Type.GetProperty(p_Nom, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If l_Prop IsNot Nothing Then Return l_Prop.GetValue(p_Objet)
+            Dim l_Champ As FieldInfo = l_Type.GetField(p_Nom, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If l_Champ IsNot Nothing Then Return l_Champ.GetValue(p_Objet)
+            l_Type = l_Type.BaseType
+        End While
+        Throw New MissingMemberException(p_Nom)
+    End Function
+
+    Private ReadOnly Property Grille As CalreVo.Controls.VSDataGridView
+        Get
+            Return CType(Membre(m_Form, "ResultsGrid"), CalreVo.Controls.VSDataGridView)
+        End Get
+    End Property
+
+    Private ReadOnly Property Controleur As claControleurLicenceNommee
+        Get
+            Return CType(Membre(m_Form, "_licenceController"), claControleurLicenceNommee)
+        End Get
+    End Property
+
+    Private Sub Cliquer(ByVal p_Form As Object, ByVal p_Nom As String)
+        Dim l_Controle As Object = Membre(p_Form, p_Nom)
+        If TypeOf l_Controle Is Button Then CType(l_Controle, Button).PerformClick() Else CType(l_Controle, ToolStripItem).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ' Réponses aux fenêtres modales qui s'ouvrent pendant p_Action, dans l'ordre : chaque réponse reçoit la fenêtre
+    ' active (dialogue du programme ou boîte de message) ; les textes des boîtes de message sont relevés dans p_Messages.
+    Private Shared Sub Avec_Reponses(ByVal p_Action As Action, ByVal p_Messages As List(Of String), ByVal ParamArray p_Reponses() As Action(Of Form))
+        Dim l_File As New Queue(Of Action(Of Form))(p_Reponses)
+        Dim l_EnCours As New List(Of Form)
+        Dim l_Timer As New Timer With {.Interval = 50}
+        AddHandler l_Timer.Tick,
+            Sub()
+                If l_File.Count = 0 Then Return
+                Dim l_Modale As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso f.Modal AndAlso f.DialogResult = DialogResult.None)
+                If l_Modale Is Nothing OrElse l_EnCours.Contains(l_Modale) Then Return
+                l_EnCours.Add(l_Modale)
+                Try
+                    If p_Messages IsNot Nothing AndAlso l_Modale.GetType().Name = "MessageBoxForm" Then p_Messages.Add(Texte_Message(l_Modale))
+                    l_File.Dequeue()(l_Modale)
+                Finally
+                    l_EnCours.Remove(l_Modale)
+                End Try
+            End Sub
+        l_Timer.Start()
+        Try
+            p_Action()
+        Finally
+            l_Timer.Stop()
+            l_Timer.Dispose()
+        End Try
+        Assert.Empty(l_File)
+    End Sub
+
+    Private Shared Function Texte_Message(ByVal p_Boite As Form) As String
+        Dim l_Champ As FieldInfo = p_Boite.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Return If(l_Champ Is Nothing, "", CStr(l_Champ.GetValue(p_Boite)))
+    End Function
+
+    Private Shared Function Repondre(ByVal p_Resultat As DialogResult) As Action(Of Form)
+        Return Sub(f) f.DialogResult = p_Resultat
+    End Function
+
+    Private Function Saisir(ByVal p_Nom As String, ByVal p_Texte As String) As Action(Of Form)
+        Return Sub(f) CType(Membre(f, p_Nom), CalreVo.Controls.VSTextBox).BoxText = p_Texte
+    End Function
+
+    Private Function Puis(ByVal ParamArray p_Actions() As Action(Of Form)) As Action(Of Form)
+        Return Sub(f)
+                   For Each l_Action As Action(Of Form) In p_Actions
+                       l_Action(f)
+                   Next
+               End Sub
+    End Function
+
+    Private Function Clic(ByVal p_Nom As String) As Action(Of Form)
+        Return Sub(f) CType(Membre(f, p_Nom), Button).PerformClick()
+    End Function
+
+    Private Function Utilisateurs_Du_Fichier(ByVal p_Path As String) As String()
+        Return XDocument.Load(p_Path).Root.Element("Users").Elements("User").Select(Function(u) u.@WindowsName & "/" & u.@Nom).ToArray
+    End Function
+
+    Private Sub Selectionner(ByVal p_Ligne As Integer)
+        Grille.ClearSelection()
+        Grille.CurrentCell = Grille.Rows(p_Ligne).Cells(Grille.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Visible).Index)
+        Grille.Rows(p_Ligne).Selected = True
+        Application.DoEvents()
+    End Sub
+
+    Private Function Ligne_De(ByVal p_Login As String) As Integer
+        Return Grille.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(Grille.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "Windows_Name").Index).Value) = p_Login).Index
+    End Function
+
+#End Region
+
+#Region " Les travaux de la fenêtre "
+
+    <Fact>
+    Public Sub Ouvrir_une_licence_protegee_demande_son_mot_de_passe_puis_montre_ses_utilisateurs()
+        Dim l_Path As String = Ecrire_Licence("secret")
+        Dim l_Messages As New List(Of String)
+
+        Dim l_Ouverte As Boolean = True
+        Avec_Reponses(Sub() l_Ouverte = Ouvrir(l_Path), l_Messages,
+                      Puis(Saisir("PasswordTextBox", "faux"), Clic("OkButton")), Repondre(DialogResult.OK), Clic("CancelButton"))
+        Assert.False(l_Ouverte)
+        Assert.Equal({"Mot de passe incorrect."}, l_Messages)
+        m_Form.Dispose()
+
+        Avec_Reponses(Sub() l_Ouverte = Ouvrir(l_Path), Nothing, Puis(Saisir("PasswordTextBox", "secret"), Clic("OkButton")))
+        Assert.True(l_Ouverte)
+        Assert.Equal("7", CStr(CType(Membre(m_Form, "CustomerTextBox"), CalreVo.Controls.VSTextBox).Value))
+        Assert.Equal("Atelier", CType(Membre(m_Form, "LicenceNameTextBox"), CalreVo.Controls.VSTextBox).BoxText)
+        Assert.Equal(2, Grille.Rows.Count)
+        ' aucune clé valide : aucune ligne ne peut être ajoutée
+        Assert.False(CType(Membre(m_Form, "ts_btn_Liste_Nouveau"), ToolStripButton).Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub Modifier_un_utilisateur_par_double_clic_puis_sauvegarder_et_fermer()
+        Dim l_Path As String = Ecrire_Licence()
+        Assert.True(Ouvrir(l_Path))
+        Dim l_Ligne As Integer = Ligne_De("edurand")
+        Selectionner(l_Ligne)
+
+        Dim l_DoubleClic As MethodInfo = GetType(DataGridView).GetMethod("OnCellMouseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Avec_Reponses(Sub() l_DoubleClic.Invoke(Grille, {New DataGridViewCellMouseEventArgs(3, l_Ligne, 1, 1, New MouseEventArgs(MouseButtons.Left, 2, 1, 1, 0))}),
+                      Nothing, Puis(Saisir("NomTextBox", "Dupont"), Saisir("MachineNameTextBox", "PC3"), Clic("OkButton")))
+        Assert.True(Controleur.EstModifie)
+
+        Cliquer(m_Form, "EditButton")
+        Assert.False(m_Form.Visible)
+        Assert.Equal({"lmartin/Martin", "edurand/Dupont"}, Utilisateurs_Du_Fichier(l_Path))
+        Assert.Equal("PC3", XDocument.Load(l_Path).Root.Element("Users").Elements("User").Last().@MachineName)
+    End Sub
+
+    <Fact>
+    Public Sub Supprimer_un_utilisateur_apres_confirmation_puis_fermer_en_enregistrant()
+        Dim l_Path As String = Ecrire_Licence()
+        Assert.True(Ouvrir(l_Path))
+        Selectionner(Ligne_De("lmartin"))
+
+        Avec_Reponses(Sub() Cliquer(m_Form, "SaveToolButton"), Nothing, Repondre(DialogResult.No))
+        Assert.Equal(2, Grille.Rows.Count)
+        Avec_Reponses(Sub() Cliquer(m_Form, "SaveToolButton"), Nothing, Repondre(DialogResult.Yes))
+        Assert.Equal(1, Grille.Rows.Count)
+
+        ' fermer : la fenêtre demande d'enregistrer
+        Avec_Reponses(Sub() Cliquer(m_Form, "btn_Fermer"), Nothing, Repondre(DialogResult.Yes))
+        Assert.Equal({"edurand/Durand"}, Utilisateurs_Du_Fichier(l_Path))
+    End Sub
+
+    <Fact>
+    Public Sub Historique_des_connexions_d_une_ligne_filtre_sa_machine_et_son_login()
+        Dim l_Path As String = Ecrire_Licence(p_Cnx:=6)
+        Assert.True(Ouvrir(l_Path))
+        Selectionner(Ligne_De("lmartin"))
+
+        Dim l_Lignes As Integer = -1
+        Avec_Reponses(Sub() Cliquer(m_Form, "RefreshToolButton"), Nothing,
+                      Sub(f)
+                          l_Lignes = CType(Membre(f, "mview"), DataView).Count
+                          f.Close()
+                      End Sub)
+        Assert.Equal(4, l_Lignes)
+    End Sub
+
+    <Fact>
+    Public Sub Historique_des_connexions_purge_au_dela_de_1000_lignes()
+        Dim l_Path As String = Ecrire_Licence(p_Cnx:=1005)
+        Assert.True(Ouvrir(l_Path))
+
+        Avec_Reponses(Sub() Cliquer(m_Form, "ReportButton"), Nothing,
+                      Sub(f)
+                          Dim l_Purge As Button = CType(Membre(f, "PurgeButton"), Button)
+                          Assert.True(l_Purge.Enabled)
+                          l_Purge.PerformClick()
+                          f.Close()
+                      End Sub,
+                      Repondre(DialogResult.Yes), Repondre(DialogResult.OK))
+        Assert.Equal(1000, File.ReadAllLines(Path.ChangeExtension(l_Path, ".cnx")).Length)
+    End Sub
+
+    <Fact>
+    Public Sub Nom_de_configuration_obligatoire_puis_renomme()
+        Assert.True(Ouvrir(Ecrire_Licence()))
+        Avec_Reponses(Sub() Cliquer(m_Form, "CancelButton"), Nothing,
+                      Puis(Saisir("NameTextBox", " "), Clic("OkButton")), Repondre(DialogResult.OK),
+                      Puis(Saisir("NameTextBox", "Bureau"), Saisir("MemoTextBox", "note"), Clic("OkButton")))
+        Assert.Equal("Bureau", CType(Membre(m_Form, "LicenceNameTextBox"), CalreVo.Controls.VSTextBox).BoxText)
+        Assert.Equal("note", Controleur.Memo_Configuration)
+        Assert.True(Controleur.EstModifie)
+    End Sub
+
+    <Fact>
+    Public Sub Options_de_la_licence_rendues_au_controleur()
+        Assert.True(Ouvrir(Ecrire_Licence()))
+        Avec_Reponses(Sub() Cliquer(m_Form, "OptionsButton"), Nothing,
+                      Puis(Sub(f) CType(Membre(f, "SelectAllCheckBox"), Object).Checked = True, Saisir("SiteTextBox", "Lyon"), Clic("OkButton")))
+        Assert.True(Controleur.Selectionner_Toutes_Options)
+        Assert.Equal("Lyon", Controleur.Site_Par_Defaut)
+    End Sub
+
+    <Fact>
+    Public Sub Mot_de_passe_change_apres_confirmation_d_au_moins_3_caracteres()
+        Assert.True(Ouvrir(Ecrire_Licence()))
+        Dim l_Messages As New List(Of String)
+        Avec_Reponses(Sub() Cliquer(m_Form, "AddButton"), l_Messages,
+                      Puis(Saisir("PasswordTextBox", "abc"), Saisir("ConfirmTextBox", "abd"), Clic("OkButton")), Repondre(DialogResult.OK),
+                      Puis(Saisir("PasswordTextBox", "ab"), Saisir("ConfirmTextBox", "ab"), Clic("OkButton")), Repondre(DialogResult.OK),
+                      Puis(Saisir("PasswordTextBox", "abc"), Saisir("ConfirmTextBox", "abc"), Clic("OkButton")))
+        Assert.Equal(2, l_Messages.Count)
+        Assert.True(Controleur.EstProtege)
+        Assert.True(Controleur.Controle_Securite("abc"))
+    End Sub
+
+    <Fact>
+    Public Sub Mode_VSW_refuse_un_code_faux()
+        Assert.True(Ouvrir(Ecrire_Licence()))
+        Avec_Reponses(Sub() Cliquer(m_Form, "RemoveButton"), Nothing,
+                      Puis(Saisir("PasswordTextBox", "1234"), Clic("OkButton")), Repondre(DialogResult.OK))
+        Assert.False(Controleur.ModeVSW)
+        Assert.False(m_Bag.LicenceManager.Mode_VSW)
+        ' la liste des serveurs n'est offerte qu'en mode VSW
+        Assert.False(CType(Membre(m_Form, "ValidateButton"), Button).Visible)
+    End Sub
+
+    <Fact>
+    Public Sub Export_csv_de_la_grille()
+        Assert.True(Ouvrir(Ecrire_Licence()))
+        Dim l_Fichier As String = Path.Combine(m_Repertoire, "export.csv")
+        Assert.True(Grille.ExportCSV(l_Fichier, ";"))
+        Dim l_Texte As String = File.ReadAllText(l_Fichier)
+        Assert.Contains("lmartin", l_Texte)
+        Assert.Contains("edurand", l_Texte)
+    End Sub
+
+#End Region
+
+#Region " Les règles "
+
+    <Fact>
+    Public Sub Jetons_et_lignes_refuses_sans_quota_et_colonnes_de_jetons_nommees_une_seule_fois()
+        Dim l_Licence As ClaLicenceNommee = m_Bag.LicenceManager.Charger_Fichier_Licence(Ecrire_Licence())
+        Dim l_Controleur As New claControleurLicenceNommee(m_Bag, l_Licence)
+        l_Controleur.getDataSetLicence()
+
+        Assert.False(l_Controleur.PrendJeton(3, 1, False))
+        Assert.False(l_Controleur.PrendJeton(3, 1, True))
+        Assert.False(l_Controleur.PeutAjouterPermanent())
+        Assert.False(l_Controleur.PeutAjouterTemporaire())
+        Assert.False(l_Controleur.Ajoute_Licence(New claXMLServeurLNUser With {.WindowsName = "nouveau"}))
+        Assert.Equal("2_" & claTraduction.CL_ITEM_JET, l_Controleur.GetColumnNameJeton(2, False))
+        Assert.Equal("2_" & claTraduction.CL_ITEM_TEMP, l_Controleur.GetColumnNameJeton(2, True))
+    End Sub
+
+    <Fact>
+    Public Sub Doublon_et_login_vide_refuses_par_la_fiche_utilisateur()
+        Assert.True(Ouvrir(Ecrire_Licence()))
+        Dim l_Messages As New List(Of String)
+        Dim l_Fiche As New frmDetailLicenceNommee(m_Bag, Controleur)
+        l_Fiche.Configurer_Formulaire(VLA_AppData.eModeSaisie.EditionService, Nothing, CInt(Grille.Rows(Ligne_De("edurand")).Cells(Grille.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "Num_Ordre").Index).Value))
+        Avec_Reponses(Sub() l_Fiche.ShowDialog(), l_Messages,
+                      Puis(Saisir("WindowsNameTextBox", ""), Clic("OkButton")), Repondre(DialogResult.OK),
+                      Puis(Saisir("WindowsNameTextBox", "lmartin"), Saisir("MachineNameTextBox", "PC1"), Clic("OkButton")), Repondre(DialogResult.OK),
+                      Clic("CancelButton"))
+        Assert.Equal(2, l_Messages.Count)
+        Assert.Equal("edurand", Controleur.Licence(5).WindowsName)
+        Assert.False(Controleur.EstModifie)
+    End Sub
+
+    <Fact>
+    Public Sub Desactiver_puis_activer_des_lignes()
+        Dim l_Licence As ClaLicenceNommee = m_Bag.LicenceManager.Charger_Fichier_Licence(Ecrire_Licence())
+        Dim l_Controleur As New claControleurLicenceNommee(m_Bag, l_Licence)
+        Dim l_Table As DataTable = CType(l_Controleur.getDataSetLicence(), DataSet).Tables("Liste_Affichage")
+        Dim l_Ligne As DataRow = l_Table.Select("Id_User = 3")(0)
+
+        Assert.True(l_Controleur.Basculer_Licence(CInt(l_Ligne("Num_Ordre")), False))
+        Assert.True(CBool(l_Ligne("Supprimer")))
+        Assert.True(l_Licence.Dic_Users(3).Date_Suppression > Date.MinValue)
+        Assert.True(l_Controleur.Basculer_Licence(CInt(l_Ligne("Num_Ordre")), True))
+        Assert.False(CBool(l_Ligne("Supprimer")))
+        Assert.Equal(Date.MinValue, l_Licence.Dic_Users(3).Date_Suppression)
+    End Sub
+
+#End Region
+
+End Class
