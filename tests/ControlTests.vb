@@ -49,6 +49,7 @@ Public Class ControlTests
     End Sub
 
     Private Shared Sub Cliquer(ByVal p_Ctl As Control, ByVal p_X As Integer, ByVal p_Y As Integer)
+        Message(p_Ctl, &H200, 0, (p_Y << 16) Or p_X)
         Message(p_Ctl, &H201, 1, (p_Y << 16) Or p_X)
         Message(p_Ctl, &H202, 0, (p_Y << 16) Or p_X)
     End Sub
@@ -84,13 +85,43 @@ Public Class ControlTests
         Return l_Texte
     End Function
 
-
     Private Shared Function Champ(ByVal p_Objet As Object, ByVal p_Nom As String) As Object
         Return p_Objet.GetType().GetField(p_Nom, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(p_Objet)
     End Function
 
     Private Shared Function Boite(ByVal p_Ctl As Control, Optional ByVal p_Rang As Integer = 0) As TextBox
         Return p_Ctl.Controls.OfType(Of TextBox)().OrderBy(Function(t) t.Left).ElementAt(p_Rang)
+    End Function
+
+    ' Ctrl tenu : l'état du clavier que Mono lit pour Control.ModifierKeys
+    Private Shared Sub Ctrl(ByVal p_Tenu As Boolean)
+        Dim l_Driver As Object = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetField("driver", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
+        Dim l_Clavier As Object = l_Driver.GetType().GetField("Keyboard", BindingFlags.Static Or BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(l_Driver)
+        CType(Champ(l_Clavier, "key_state_table"), Byte())(Keys.ControlKey) = CByte(If(p_Tenu, &H80, 0))
+    End Sub
+
+    ' Ce que l'écran montre du contrôle
+    Private Shared Function Ecran(ByVal p_Ctl As Control) As Bitmap
+        For i As Integer = 1 To 5
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Next
+        Dim l_Zone As Rectangle = p_Ctl.RectangleToScreen(p_Ctl.ClientRectangle)
+        Dim l_Bmp As New Bitmap(l_Zone.Width, l_Zone.Height)
+        Using l_G As Graphics = Graphics.FromImage(l_Bmp)
+            l_G.CopyFromScreen(l_Zone.Location, Point.Empty, l_Zone.Size)
+        End Using
+        Return l_Bmp
+    End Function
+
+    Private Shared Function Encre(ByVal p_Image As Bitmap, ByVal p_Zone As Rectangle) As Integer
+        Return Enumerable.Range(p_Zone.Left, p_Zone.Width).Sum(Function(x) Enumerable.Range(p_Zone.Top, p_Zone.Height).Count(Function(y) p_Image.GetPixel(x, y).R < 100))
+    End Function
+
+    Private Shared Function Rendu(ByVal p_Ctl As Control) As Bitmap
+        Dim l_Bmp As New Bitmap(p_Ctl.Width, p_Ctl.Height)
+        p_Ctl.DrawToBitmap(l_Bmp, New Rectangle(Point.Empty, l_Bmp.Size))
+        Return l_Bmp
     End Function
 
 #End Region
@@ -182,6 +213,8 @@ Public Class ControlTests
         Dim l_Box As VSDurationBox = Heberger(New VSDurationBox With {.LabelText = "Délai", .BoxDuration = 135})
         Dim l_Heures As NumericUpDown = l_Box.Controls.OfType(Of NumericUpDown)().OrderBy(Function(n) n.Left).First()
         Assert.Equal(2D, l_Heures.Value)
+        Dim l_Vue As Bitmap = Ecran(l_Heures)
+        Assert.NotEqual(0, Encre(l_Vue, New Rectangle(2, 2, l_Vue.Width - 20, l_Vue.Height - 4)))
         l_Heures.Focus()
         l_Heures.Value = 3
         Quitter()
@@ -210,9 +243,9 @@ Public Class ControlTests
     <Fact>
     Public Sub VSEmailTextBox_refuse_une_adresse_mal_formee()
         Dim l_Box As VSEmailTextBox = Heberger(New VSEmailTextBox)
-        Taper(Boite(l_Box), "a@b.fr")
+        Taper(Boite(l_Box), "luc@cd.fr")
         Quitter()
-        Assert.Equal("a@b.fr", l_Box.BoxText)
+        Assert.Equal("luc@cd.fr", l_Box.BoxText)
         Assert.Equal("Adresse email incorrecte.", Modale(Sub()
                                                              Taper(Boite(l_Box), "@@")
                                                              Quitter()
@@ -236,6 +269,343 @@ Public Class ControlTests
         l_Box.BoxText = "abc"
         Assert.False(l_Box.BuildFilter())
         Assert.Equal("abc (?)", l_Box.BoxText)
+    End Sub
+
+    ' Le plus simple des sélecteurs qu'un appelant puisse passer : la liste des codes de la table
+    Private Class PickerListe
+        Inherits Form
+        Implements IfrmPickerCodeLib
+        Public ReadOnly Liste As New ListBox
+        Private m_Vue As DataView
+        Public Property FiltreGrille As String Implements IfrmPickerCodeLib.FiltreGrille
+        Public Property ds_ListeCodes As DataSet Implements IfrmPickerCodeLib.ds_ListeCodes
+        Public Property Nom_DataTable As String Implements IfrmPickerCodeLib.Nom_DataTable
+        Public Property Nom_Colonne_Code As String Implements IfrmPickerCodeLib.Nom_Colonne_Code
+        Public Property Nom_Colonne_Libelle As String Implements IfrmPickerCodeLib.Nom_Colonne_Libelle
+        Public Property Code_Initial As String Implements IfrmPickerCodeLib.Code_Initial
+        Public Property Options_Visible As Boolean Implements IfrmPickerCodeLib.Options_Visible
+        Public Property Titre As String Implements IfrmPickerCodeLib.Titre
+        Private Property Position As Point Implements IfrmPickerCodeLib.Location
+        Public ReadOnly Property Code_Choisi As String() Implements IfrmPickerCodeLib.Code_Choisi
+            Get
+                Return {CStr(m_Vue(Liste.SelectedIndex)(Nom_Colonne_Code))}
+            End Get
+        End Property
+        Public ReadOnly Property Libelle_Choisi As String() Implements IfrmPickerCodeLib.Libelle_Choisi
+            Get
+                Return {CStr(m_Vue(Liste.SelectedIndex)(Nom_Colonne_Libelle))}
+            End Get
+        End Property
+        Public Sub New()
+            Controls.Add(Liste)
+        End Sub
+        Public Sub Ajoute_Option(Code As Integer, Label As String, Etat As Boolean, Filtre As String, RelationFiltreLier As String, ColonneLier As String, FiltreLier As String) Implements IfrmPickerCodeLib.Ajoute_Option
+        End Sub
+        Public Sub Ajoute_Filtre_Code_Libelle(iCode As Integer, Libelle As String, NomChampCodeFiltrage As String, NomChampLibFiltrage As String, LibChampCodeFiltrage As String, LibChampLibelleFiltrage As String, ValeurCodeDefaut As String, ValeurLibelleDefaut As String, FiltreOptionnel As String) Implements IfrmPickerCodeLib.Ajoute_Filtre_Code_Libelle
+        End Sub
+        Public Sub Formulaire_Configurer() Implements IfrmPickerCodeLib.Formulaire_Configurer
+            m_Vue = New DataView(ds_ListeCodes.Tables(Nom_DataTable))
+        End Sub
+        Public Sub Codes_Filtrer_Liste() Implements IfrmPickerCodeLib.Codes_Filtrer_Liste
+            m_Vue.RowFilter = FiltreGrille
+            Liste.Items.AddRange(m_Vue.Cast(Of DataRowView).Select(Function(r) r(Nom_Colonne_Libelle)).ToArray())
+        End Sub
+        Public Function Afficher(owner As IWin32Window) As DialogResult Implements IfrmPickerCodeLib.ShowDialog
+            Return ShowDialog(owner)
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub VsCodeLibellePicker_code_saisi_ou_choisi_dans_le_selecteur()
+        Dim l_Source As New DataSet
+        With l_Source.Tables.Add("Pays")
+            .Columns.Add("Code") : .Columns.Add("Libelle") : .Columns.Add("Actif", GetType(Boolean))
+            .Rows.Add("FR", "France", True) : .Rows.Add("BE", "Belgique", True) : .Rows.Add("XX", "Ancien", False)
+        End With
+        Dim l_Box As VsCodeLibellePicker = Heberger(New VsCodeLibellePicker With {.Source = l_Source, .Table = "Pays", .Colonne_Code = "Code",
+                                                                                 .Colonne_Libelle = "Libelle", .Filtre_Permanent = "Actif = True",
+                                                                                 .Picker = New PickerListe, .RbtnVisible = True, .BoxLeft = 100})
+        Dim l_Changements As Integer
+        AddHandler l_Box.Changement_Code, Sub(ByRef s As Object, ByRef e As EventArgs) l_Changements += 1
+
+        Taper(Boite(l_Box), "be")
+        Quitter()
+        Assert.Equal("Belgique", l_Box.GetLibelle())
+        Assert.Equal(1, l_Changements)
+
+        Boite(l_Box).Focus()
+        Dim l_Bouton As Rectangle = CType(Champ(l_Box, "_RbtnBounds"), Rectangle)
+        Dim l_Choix As String = Nothing
+        Modale(Sub() Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2),
+               Sub(f)
+                   Dim l_Liste As ListBox = CType(f, PickerListe).Liste
+                   l_Choix = String.Join(",", l_Liste.Items.Cast(Of String))
+                   l_Liste.SelectedIndex = 0
+               End Sub)
+        Assert.Equal("France,Belgique", l_Choix)
+        Assert.Equal("FR", l_Box.GetCode())
+        Assert.Equal("France", l_Box.GetLibelle())
+    End Sub
+
+    <Fact>
+    Public Sub VsCodeLibellePicker_refuse_un_code_absent_de_la_table()
+        Dim l_Source As New DataSet
+        l_Source.Tables.Add("Pays").Columns.Add("Code")
+        l_Source.Tables("Pays").Columns.Add("Libelle")
+        l_Source.Tables("Pays").Rows.Add("FR", "France")
+        Dim l_Box As VsCodeLibellePicker = Heberger(New VsCodeLibellePicker With {.Source = l_Source, .Table = "Pays", .Colonne_Code = "Code", .Colonne_Libelle = "Libelle"})
+        Taper(Boite(l_Box), "ZZ")
+        Quitter()
+        Assert.False(l_Box.DataEntryValidated)
+        Assert.Equal(Color.Salmon, l_Box.BoxBackColor)
+        Assert.Equal("", l_Box.GetLibelle())
+    End Sub
+
+    <Fact>
+    Public Sub VSComboBox_et_VSListBox_rendent_la_cle_de_l_element_choisi()
+        Dim l_Combo As VSComboBox = Heberger(New VSComboBox With {.LabelText = "Couleur", .BoxLeft = 100})
+        Dim l_Liste As VSListBox = Heberger(New VSListBox, 60)
+        For Each l_Ctl As Object In {l_Combo, l_Liste}
+            l_Ctl.AddKey("Rouge", "R") : l_Ctl.AddKey("Vert", "V") : l_Ctl.AddKey("Bleu", "B")
+        Next
+        Dim l_Choix As New List(Of String)
+        AddHandler l_Combo.SelectedIndexChanged, Sub(s, e) l_Choix.Add(l_Combo.SelectedKey)
+        l_Combo.SelectedKey = "V"
+        Dim l_Interne As ComboBox = l_Combo.Controls.OfType(Of ComboBox)().Single()
+        l_Interne.Focus()
+        Touche(l_Interne, Keys.Down)
+        Assert.Equal({"V", "B"}, l_Choix)
+
+        l_Liste.SelectedKey = "B"
+        Assert.Equal("Bleu", l_Liste.SelectedItem)
+        Cliquer(l_Liste, 5, 3)
+        Assert.Equal("R", l_Liste.SelectedKey)
+    End Sub
+
+    <Fact>
+    Public Sub VSImageComboBox_dessine_l_image_de_chaque_element()
+        Dim l_Images As New ImageList
+        For Each l_Couleur As Color In {Color.Red, Color.Blue}
+            Dim l_Bmp As New Bitmap(16, 16)
+            Graphics.FromImage(l_Bmp).Clear(l_Couleur)
+            l_Images.Images.Add(l_Bmp)
+        Next
+        Dim l_Combo As VSImageComboBox = Heberger(New VSImageComboBox With {.ImageList = l_Images, .ImageItemVisible = True})
+        l_Combo.Items.AddRange({"Rouge", "Bleu"})
+        l_Combo.SelectedIndex = 1
+        Application.DoEvents()
+        Assert.Equal(Color.Blue.ToArgb(), Rendu(l_Combo).GetPixel(8, l_Combo.Height \ 2).ToArgb())
+    End Sub
+
+    <Fact>
+    Public Sub VSCheckBox_coche_au_clic()
+        Dim l_Case As VSCheckBox = Heberger(New VSCheckBox With {.LabelText = "Actif"})
+        Dim l_Changements As Integer
+        AddHandler l_Case.CheckedChanged, Sub(s, e) l_Changements += 1
+        Dim l_Interne As CheckBox = l_Case.Controls.OfType(Of CheckBox)().Single()
+        Cliquer(l_Interne, 5, 5)
+        Assert.True(l_Case.Checked)
+        Assert.Equal(1, l_Changements)
+    End Sub
+
+#End Region
+
+#Region " Listes et arbres "
+
+    <Fact>
+    Public Sub VSListView_clic_sur_un_element_choisi_le_garde_seul()
+        Dim l_Liste As VSListView = Heberger(New VSListView With {.View = View.Details, .FullRowSelect = True}, 100)
+        l_Liste.Columns.Add("Fichier", 200)
+        l_Liste.Items.AddRange({New ListViewItem("a.lic"), New ListViewItem("b.lic"), New ListViewItem("c.lic")})
+        l_Liste.Items(0).Selected = True
+        l_Liste.Items(1).Selected = True
+        Dim l_Point As Rectangle = l_Liste.Items(1).Bounds
+        Cliquer(l_Liste, l_Point.X + 5, l_Point.Y + 3)
+        Assert.Equal({"b.lic"}, l_Liste.SelectedItems.Cast(Of ListViewItem).Select(Function(i) i.Text))
+    End Sub
+
+    <Fact>
+    Public Sub VSTreeView_multi_selection_au_ctrl_clic()
+        Dim l_Arbre As VSTreeView = Heberger(New VSTreeView With {.EnableMultiSelection = True}, 100)
+        Dim l_Racine As TreeNode = l_Arbre.Nodes.Add("Serveur")
+        Dim l_A As TreeNode = l_Racine.Nodes.Add("Licences"), l_B As TreeNode = l_Racine.Nodes.Add("Journaux")
+        l_Racine.Expand()
+        Application.DoEvents()
+        Cliquer(l_Arbre, l_A.Bounds.X + 2, l_A.Bounds.Y + 2)
+        Ctrl(True)
+        Try
+            Cliquer(l_Arbre, l_B.Bounds.X + 2, l_B.Bounds.Y + 2)
+        Finally
+            Ctrl(False)
+        End Try
+        Assert.Equal({l_A, l_B}, l_Arbre.SelectedNodesList)
+        Assert.Equal(SystemColors.Highlight, l_A.BackColor)
+        Cliquer(l_Arbre, l_A.Bounds.X + 2, l_A.Bounds.Y + 2)
+        Assert.Equal({l_A}, l_Arbre.SelectedNodesList)
+        Assert.NotEqual(SystemColors.Highlight, l_B.BackColor)
+    End Sub
+
+    <Fact>
+    Public Sub VSTriStateTreeview_case_a_trois_etats_au_clic_sur_l_icone()
+        Dim l_Arbre As VSTriStateTreeview = Heberger(New VSTriStateTreeview, 100)
+        Dim l_Droits As TreeNode = l_Arbre.Nodes.Add("Droits")
+        Dim l_Lire As TreeNode = l_Droits.Nodes.Add("Lire"), l_Ecrire As TreeNode = l_Droits.Nodes.Add("Écrire")
+        l_Droits.Expand()
+        Application.DoEvents()
+        Dim l_Icone As New Point(l_Lire.Bounds.X - 10, l_Lire.Bounds.Y + 5)
+        Cursor.Position = l_Arbre.PointToScreen(l_Icone)
+        Cliquer(l_Arbre, l_Icone.X, l_Icone.Y)
+        Assert.True(l_Arbre.IsNodeChecked(l_Lire))
+        Assert.Equal(VSTriStateTreeview.eCheckState.GreyChecked, l_Arbre.GetNodeCheckState(l_Droits))
+
+        l_Arbre.CheckNode(l_Droits)
+        Assert.Equal(2, l_Arbre.GetNodeCheckedCount())
+        l_Arbre.UncheckNode(l_Ecrire)
+        Assert.Equal(VSTriStateTreeview.eCheckState.GreyChecked, l_Arbre.GetNodeCheckState(l_Droits))
+        l_Arbre.UncheckNode(l_Lire)
+        Assert.Equal(VSTriStateTreeview.eCheckState.Unchecked, l_Arbre.GetNodeCheckState(l_Droits))
+    End Sub
+
+#End Region
+
+#Region " Texte et mise en page "
+
+    <Fact>
+    Public Sub VSRichTextBox_imprime_sur_plusieurs_pages_et_insere_au_curseur()
+        Dim l_Texte As VSRichTextBox = Heberger(New VSRichTextBox, 100)
+        l_Texte.Text = String.Join(vbLf, Enumerable.Range(1, 120).Select(Function(i) "Ligne " & i))
+        Dim l_Pages As New List(Of Bitmap), l_Suite As Boolean
+        Do
+            Dim l_Page As New Bitmap(850, 1100)
+            Using l_G As Graphics = Graphics.FromImage(l_Page)
+                l_G.Clear(Color.White)
+                Dim l_Args As New Printing.PrintPageEventArgs(l_G, New Rectangle(100, 100, 650, 900), New Rectangle(0, 0, 850, 1100), Nothing)
+                l_Texte.Print(l_Args)
+                l_Suite = l_Args.HasMorePages
+            End Using
+            l_Pages.Add(l_Page)
+        Loop While l_Suite AndAlso l_Pages.Count < 10
+        Assert.Equal(2, l_Pages.Count)
+        Assert.All(l_Pages, Sub(p) Assert.NotEqual(0, Encre(p, New Rectangle(100, 100, 60, 20))))
+
+        l_Texte.Text = "ab"
+        l_Texte.SelectionStart = 1
+        l_Texte.Inserer_Texte("X")
+        Assert.Equal("aX b", l_Texte.Text)
+    End Sub
+
+    <Fact>
+    Public Sub VSNotePad_gras_et_couleur_sur_la_selection()
+        Dim l_Note As VSNotePad = Heberger(New VSNotePad With {.LabelText = "Mémo", .BoxLeft = 60, .BoxWidth = 300}, 100)
+        l_Note.BoxText = "un mot"
+        Dim l_Texte As VSRichTextBox = l_Note.Controls.Find("VsRichTextBox1", True).OfType(Of VSRichTextBox).Single()
+        Dim l_Barre As ToolStrip = l_Note.Controls.Find("ts_NotePad", True).OfType(Of ToolStrip).Single()
+        l_Texte.Focus()
+        Application.DoEvents()
+        Assert.True(l_Barre.Visible)
+        l_Texte.Select(3, 3)
+        l_Barre.Items("btn_Bold").PerformClick()
+        Dim l_Couleurs As VSToolStripColorPickerButton = CType(l_Barre.Items("btn_ForeColor"), VSToolStripColorPickerButton)
+        l_Couleurs.DropDownItems.OfType(Of VSToolStripColorPickerItem).First(Function(i) i.ItemColor = Color.Red).PerformClick()
+        l_Texte.Select(4, 1)
+        Assert.True(l_Texte.SelectionFont.Bold)
+        Assert.Equal(Color.Red.ToArgb(), l_Texte.SelectionColor.ToArgb())
+        l_Texte.Select(0, 1)
+        Assert.False(l_Texte.SelectionFont.Bold)
+    End Sub
+
+    <Fact>
+    Public Sub VSCustomTabControl_onglets_masques_puis_remis_a_leur_place()
+        Dim l_Onglets As VSCustomTabControl = Heberger(New VSCustomTabControl With {.ColorTabManager = VSCustomTabControl.eTabColorManager.Gradient}, 150)
+        Dim l_Pages() As VSCustomTabPage = {New VSCustomTabPage With {.Text = "Un"}, New VSCustomTabPage With {.Text = "Deux"}, New VSCustomTabPage With {.Text = "Trois"}}
+        l_Onglets.TabPages.AddRange(l_Pages)
+        l_Pages(1).TabState = VSCustomTabPage.eTabState.Alert
+        Application.DoEvents()
+        Dim l_Onglet As Rectangle = l_Onglets.GetTabRect(1)
+        Assert.True(Rendu(l_Onglets).GetPixel(l_Onglet.X + l_Onglet.Width \ 2, l_Onglet.Bottom - 2).R > 200)
+
+        l_Pages(1).Visible = False
+        Assert.Equal({"Un", "Trois"}, l_Onglets.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
+        Assert.Same(l_Pages(1), l_Onglets.Find_Tab_By_Text("Deux"))
+        l_Pages(1).Visible = True
+        Assert.Equal({"Un", "Deux", "Trois"}, l_Onglets.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
+        l_Onglets.Font = New Font(l_Onglets.Font.FontFamily, 16)
+        Application.DoEvents()
+        Assert.True(l_Onglets.GetTabRect(1).Height > l_Onglet.Height)
+    End Sub
+
+    <Fact>
+    Public Sub VSLine_trace_la_ligne_apres_son_titre()
+        Dim l_Ligne As VSLine = Heberger(New VSLine With {.Text = "Listes"}, 20)
+        Dim l_Image As Bitmap = Rendu(l_Ligne)
+        Assert.Equal(Color.DarkGray.ToArgb(), l_Image.GetPixel(l_Ligne.Width - 10, l_Ligne.Height \ 2).ToArgb())
+    End Sub
+
+    <Fact>
+    Public Sub VSToolStripAreaMenuItem_retient_la_zone_cliquee()
+        Dim l_Menu As New MenuStrip
+        Dim l_Vue As New ToolStripMenuItem("Vue")
+        Dim l_Item As New VSToolStripAreaMenuItem With {.Text = "Affichage", .AutoSize = False, .Size = New Size(260, 24), .CheckOnClick = True}
+        l_Item.Area(0).Text = "Liste"
+        l_Item.Area(1).Text = "Détail"
+        l_Vue.DropDownItems.Add(l_Item)
+        l_Menu.Items.Add(l_Vue)
+        m_Form.Controls.Add(l_Menu)
+        m_Form.Show()
+        l_Vue.ShowDropDown()
+        Application.DoEvents()
+        Dim l_Zone As Rectangle = l_Item.Area(0).Bounds
+        Cliquer(l_Vue.DropDown, l_Item.Bounds.X + l_Zone.X + 3, l_Item.Bounds.Y + l_Zone.Y + 3)
+        Assert.Equal(0, l_Item.AreaIndex)
+        Assert.True(l_Item.Checked)
+        l_Vue.ShowDropDown()
+        Application.DoEvents()
+        l_Zone = l_Item.Area(1).Bounds
+        Cliquer(l_Vue.DropDown, l_Item.Bounds.X + l_Zone.X + 3, l_Item.Bounds.Y + l_Zone.Y + 3)
+        Assert.Equal(1, l_Item.AreaIndex)
+    End Sub
+
+    <Fact>
+    Public Sub VSDiagram1_clic_sur_une_boite_et_sur_un_lien()
+        Dim l_Diagramme As VSDiagram1 = Heberger(New VSDiagram1 With {.BoxLines = 2, .CentralBoxLines = 2}, 330)
+        l_Diagramme.AddCentralBox(1)(0) = "Licence"
+        l_Diagramme.AddTopBox(2)(0) = "Serveur"
+        l_Diagramme.AddBottomBox(3)(0) = "Poste"
+        l_Diagramme.AddTopLink(10, 2, 0).LabelText = "héberge"
+        Dim l_Lien As VSDiagramLink = l_Diagramme.AddBottomLink(11, 3, 0)
+        l_Diagramme.Refresh()
+        Application.DoEvents()
+        Dim l_Boites As New List(Of String), l_Liens As New List(Of Integer)
+        AddHandler l_Diagramme.BoxClick, Sub(s, e) l_Boites.Add(e.Box(0))
+        AddHandler l_Diagramme.LinkClick, Sub(s, e) l_Liens.Add(e.Link.Id_Link)
+
+        Dim l_Poste As Rectangle = l_Diagramme.GetBox(l_Lien.Key_Box2).Rect
+        Cliquer(l_Diagramme, l_Poste.X + 5, l_Poste.Y + 5)
+        Cliquer(l_Diagramme, l_Lien.Anchor1.X, (l_Lien.Anchor1.Y + l_Lien.Break1.Y) \ 2)
+        Assert.Equal({"Poste"}, l_Boites)
+        Assert.Equal({11}, l_Liens)
+        Assert.True(l_Diagramme.GetLinkSelected() Is l_Lien)
+    End Sub
+
+    <Fact>
+    Public Sub VSCtlManager_valide_et_imprime_les_boites_du_formulaire()
+        Dim l_Nom As VSTextBox = Heberger(New VSTextBox With {.LabelText = "Nom", .BoxWidth = 200, .BoxText = "Durand"})
+        Dim l_Age As VSTextBox = Heberger(New VSTextBox With {.LabelText = "Âge", .BoxWidth = 200, .BoxDataType = eTextBoxDataType.Integer, .MinValue = 1, .MaxValue = 120, .BoxText = "40"})
+        Dim l_Manager As New VSCtlManager
+        Assert.True(l_Manager.Valider_Saisie_VSTextBox(m_Form.Controls))
+        Modale(Sub()
+                   Taper(l_Age.Controls(0), "999")
+                   Quitter()
+               End Sub)
+        Assert.False(l_Manager.Valider_Saisie_VSTextBox(m_Form.Controls))
+
+        Dim l_Page As New Bitmap(600, 200)
+        Using l_G As Graphics = Graphics.FromImage(l_Page)
+            l_G.Clear(Color.White)
+            l_Manager.Imprimer_Controles_DataBox(New Printing.PrintPageEventArgs(l_G, New Rectangle(0, 0, 600, 200), New Rectangle(0, 0, 600, 200), Nothing), m_Form.Controls, Point.Empty)
+        End Using
+        Assert.NotEqual(0, Encre(l_Page, New Rectangle(l_Nom.Left, l_Nom.Top, 200, l_Nom.Height)))
+        Assert.NotEqual(0, Encre(l_Page, New Rectangle(l_Nom.Left + 220, l_Nom.Top, 200, l_Nom.Height)))
     End Sub
 
 #End Region

@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
@@ -17,6 +18,7 @@ Public Class LicenceWindowTests
     Public Sub New()
         Directory.CreateDirectory(m_Repertoire)
         m_Bag = New LicenceBag
+        m_Bag.UserGlobalSettings.Load(m_Bag.Local.Language)
         m_Bag.LicenceManager.Charger_Licences_Serveur(m_Repertoire)
     End Sub
 
@@ -28,7 +30,7 @@ Public Class LicenceWindowTests
 #Region " Outils "
 
     ' Licence écrite par le Kernel, puis ses utilisateurs (qu'aucune clé valide ne permet d'ajouter ici) posés dans le fichier
-    Private Function Ecrire_Licence(Optional ByVal p_Password As String = "", Optional ByVal p_Cnx As Integer = 0) As String
+    Private Function Ecrire_Licence(Optional ByVal p_Password As String = "", Optional ByVal p_Cnx As Integer = 0, Optional ByVal p_Cle As XElement = Nothing) As String
         Dim l_Licence As ClaLicenceNommee = m_Bag.LicenceManager.Initialiser_Nouvelle_Licence()
         l_Licence.Nom_Produit = "Produit" : l_Licence.LIC_IL = 3 : l_Licence.LIC_VL = 1 : l_Licence.LIC_NC = 7
         l_Licence.Description = "Atelier"
@@ -38,6 +40,7 @@ Public Class LicenceWindowTests
         Dim l_Path As String = l_Licence.Path_SLN
 
         Dim l_Doc As XDocument = XDocument.Load(l_Path)
+        If p_Cle IsNot Nothing Then l_Doc.Root.Element("Cles").Add(p_Cle)
         l_Doc.Root.Element("Users").Add(
             <User Id="3" Nom="Martin" Prenom="Luc" WindowsName="lmartin" MachineName="PC1" Site="Lyon" Hors_Contingent="false" Temporaire="false"/>,
             <User Id="5" Nom="Durand" Prenom="Eve" WindowsName="edurand" MachineName="PC2" Site="" Hors_Contingent="false" Temporaire="false"/>)
@@ -102,12 +105,16 @@ Public Class LicenceWindowTests
                 Dim l_Modale As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso f.Modal AndAlso f.DialogResult = DialogResult.None)
                 If l_Modale Is Nothing OrElse l_EnCours.Contains(l_Modale) Then Return
                 l_EnCours.Add(l_Modale)
-                Try
-                    If p_Messages IsNot Nothing AndAlso l_Modale.GetType().Name = "MessageBoxForm" Then p_Messages.Add(Texte_Message(l_Modale))
-                    l_File.Dequeue()(l_Modale)
-                Finally
-                    l_EnCours.Remove(l_Modale)
-                End Try
+                If p_Messages IsNot Nothing AndAlso l_Modale.GetType().Name = "MessageBoxForm" Then p_Messages.Add(Texte_Message(l_Modale))
+                Dim l_Reponse As Action(Of Form) = l_File.Dequeue()
+                ' hors du Tick : une réponse qui ouvre une autre fenêtre modale laisse le Timer continuer
+                l_Modale.BeginInvoke(Sub()
+                                         Try
+                                             l_Reponse(l_Modale)
+                                         Finally
+                                             l_EnCours.Remove(l_Modale)
+                                         End Try
+                                     End Sub)
             End Sub
         l_Timer.Start()
         Try
@@ -196,8 +203,10 @@ Public Class LicenceWindowTests
                       Nothing, Puis(Saisir("NomTextBox", "Dupont"), Saisir("MachineNameTextBox", "PC3"), Clic("OkButton")))
         Assert.True(Controleur.EstModifie)
 
+        Dim l_Licence As ClaLicenceNommee = CType(Membre(m_Form, "_namedLicence"), ClaLicenceNommee)
         Cliquer(m_Form, "EditButton")
         Assert.False(m_Form.Visible)
+        Assert.False(l_Licence.Fichier_charge)
         Assert.Equal({"lmartin/Martin", "edurand/Dupont"}, Utilisateurs_Du_Fichier(l_Path))
         Assert.Equal("PC3", XDocument.Load(l_Path).Root.Element("Users").Elements("User").Last().@MachineName)
     End Sub
@@ -294,14 +303,61 @@ Public Class LicenceWindowTests
     End Sub
 
     <Fact>
-    Public Sub Export_csv_de_la_grille()
+    Public Sub Sauvegarder_avec_une_cle_temporaire_perimee_propose_de_la_retirer()
+        Dim l_Path As String = Ecrire_Licence(p_Cle:=<Cle CA="A-BCDE" Partie="1" Temporaire="true" DL_Date="2001-01-01T00:00:00"/>)
+        Assert.True(Ouvrir(l_Path))
+        ' clé temporaire échue : date en rouge
+        Assert.Equal(Color.Red, CType(Membre(m_Form, "ProductTextBox"), CalreVo.Controls.VSTextBox).BoxRoBackColor)
+
+        Avec_Reponses(Sub() Cliquer(m_Form, "EditButton"), Nothing, Repondre(DialogResult.Cancel))
+        Assert.True(m_Form.Visible)
+        Avec_Reponses(Sub() Cliquer(m_Form, "EditButton"), Nothing, Repondre(DialogResult.Yes))
+        Assert.False(m_Form.Visible)
+        Assert.Empty(XDocument.Load(l_Path).Root.Element("Cles").Elements())
+    End Sub
+
+    <Fact>
+    Public Sub Cles_d_activation_affichees_et_saisie_d_une_cle_ouverte()
+        Assert.True(Ouvrir(Ecrire_Licence()))
+        Dim l_Ouvertes As New List(Of String)
+        Dim l_Fermer As Action(Of Form) = Sub(f)
+                                              l_Ouvertes.Add(f.GetType().Name)
+                                              f.Close()
+                                          End Sub
+        Avec_Reponses(Sub() Cliquer(m_Form, "ImportButton"), Nothing, l_Fermer)
+        Avec_Reponses(Sub() Cliquer(m_Form, "PrintButton"), Nothing, l_Fermer)
+        Assert.Equal({"frmClesLicenceNommee", "frmCleActivationLN"}, l_Ouvertes)
+    End Sub
+
+    <Fact>
+    Public Sub Export_csv_de_la_grille_par_le_menu_d_export()
         Assert.True(Ouvrir(Ecrire_Licence()))
         Dim l_Fichier As String = Path.Combine(m_Repertoire, "export.csv")
-        Assert.True(Grille.ExportCSV(l_Fichier, ";"))
-        Dim l_Texte As String = File.ReadAllText(l_Fichier)
-        Assert.Contains("lmartin", l_Texte)
-        Assert.Contains("edurand", l_Texte)
+        Dim l_Item As ToolStripItem = CType(Membre(m_Form, "PrintSplitButton"), ToolStripSplitButton).DropDownItems.Cast(Of ToolStripItem).
+            First(Function(i) i.Tag.Equals(VLA_AppData.eTypeExportFichier.CSV_pointvirgule))
+        Dim l_Messages As New List(Of String)
+        Avec_Reponses(Sub() l_Item.PerformClick(), l_Messages, Enregistrer_Sous(l_Fichier), Repondre(DialogResult.OK))
+        Assert.Equal({"L'exportation est terminée."}, l_Messages)
+        Dim l_Lignes() As String = File.ReadAllLines(l_Fichier)
+        Assert.Equal(4, l_Lignes.Length)
+        Assert.Contains(l_Lignes, Function(l) l.Contains("lmartin") AndAlso l.Contains("PC1"))
     End Sub
+
+    ' Répond à la boîte "Enregistrer sous" de Mono : nom du fichier puis bouton d'enregistrement
+    Private Shared Function Enregistrer_Sous(ByVal p_Fichier As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim l_Controles As New List(Of Control)
+                   Dim l_Pile As New Stack(Of Control)({f})
+                   While l_Pile.Count > 0
+                       For Each l_Enfant As Control In l_Pile.Pop().Controls
+                           l_Controles.Add(l_Enfant)
+                           l_Pile.Push(l_Enfant)
+                       Next
+                   End While
+                   l_Controles.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = p_Fichier
+                   l_Controles.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+               End Sub
+    End Function
 
 #End Region
 

@@ -143,7 +143,6 @@ Public Class frmExample
         txtFiltre.BoxText = "Par*"
         Place(txtFiltre, 10, y, 400, 22) : y += 28
 
-        cplPays.Label_Texte = "Pays"
         cplPays.LabelText = "Pays"
         cplPays.Source = PaysDataSet()
         cplPays.Table = "Pays"
@@ -308,10 +307,11 @@ Public Class frmExample
         ntpMemo.BoxLeft = 60
         ntpMemo.BoxWidth = 340
         ntpMemo.BoxText = "Texte du mémo"
+        ntpMemo.ShowAlwaysToolBar = True
         Place(ntpMemo, 820, 120, 410, 110)
 
-        linSeparation.Orientation = Orientation.Horizontal
-        Place(linSeparation, 420, 240, 810, 6)
+        linSeparation.Text = "Grilles et diagramme"
+        Place(linSeparation, 420, 236, 810, 16)
 
         pagGrilles.Text = "Grilles"
         pagDiagramme.Text = "Diagramme"
@@ -370,6 +370,7 @@ Public Class frmExample
         dgmLiens.BoxWidth = 140
         dgmLiens.CentralBoxLines = 2
         dgmLiens.BoxLines = 2
+        dgmLiens.LinkLabelWidth = 50
         With dgmLiens.AddCentralBox(1)
             .Item(0) = "Licence"
             .Item(1) = "Comptabilité"

@@ -75,9 +75,9 @@ Public Class VSCtlCSVStreamWriter
     End Sub
 
     Public Sub AddValue(ByVal Value As Object)
-        ' DBNull becomes an empty field. Boxed values go to the typed overloads, so decimals
+        ' Nothing and DBNull become an empty field. Boxed values go to the typed overloads, so decimals
         ' follow the chosen culture and dates the fixed format.
-        If IsDBNull(Value) Then
+        If Value Is Nothing OrElse IsDBNull(Value) Then
             _Row.Add("")
         ElseIf TypeOf (Value) Is Integer OrElse TypeOf (Value) Is Byte OrElse TypeOf (Value) Is Short Then
             AddValue(Convert.ToInt32(Value))

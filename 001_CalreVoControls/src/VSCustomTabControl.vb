@@ -24,9 +24,10 @@ Public Class VSCustomTabControl
     Private _TabStyle As eTabStyle
     Private _TabColorManager As eTabColorManager
     ''' <summary>
-    ''' Holds hidden pages so Find_Tab_By_* and VisibilityChange can still reach them.
+    ''' Holds hidden pages so Find_Tab_By_* and VisibilityChange can still reach them. It is a list
+    ''' of its own: a TabPageCollection of this control would add the page back to its tabs.
     ''' </summary>
-    Private _InvisibleTabPages As New TabControl.TabPageCollection(Me)
+    Private _InvisibleTabPages As New List(Of VSCustomTabPage)
 
 #Region "Fonts"
     Private Const WM_SETFONT As Integer = 48
@@ -598,6 +599,8 @@ Public Class VSCustomTabControl
                     If l_tabTMP.OriginalIndex = -1 Then l_tabTMP.OriginalIndex = l_i
                     TabPages.RemoveAt(l_i)
                     _InvisibleTabPages.Add(l_tabTMP)
+                    ' The removal detached the handler; the hidden page keeps it until shown again.
+                    AddHandler l_tabTMP.VisibilityChange, AddressOf VisibilityChange
                     Exit For
                 End If
                 l_i += 1
@@ -612,6 +615,7 @@ Public Class VSCustomTabControl
 
             If l_blnFound = True Then
                 Me._InvisibleTabPages.Remove(l_tabTMP)
+                RemoveHandler l_tabTMP.VisibilityChange, AddressOf VisibilityChange
                 Dim l_blnIncrementSelectedIndex As Boolean = False
                 ' This test is made before the insert, while Count still excludes the returning
                 ' page.

@@ -1122,13 +1122,14 @@ Partial Public Class VSDataGrid
             ''1 - Duplication du DataTable
             Dim DVSource As DataView = CType(Me.DataSource, DataView)
             ' ToTable copies only the rows the view shows, in view order, so row r of
-            ' _DataTable matches row r of the view and of f_Get_RowCount. The Select call
-            ' picks rows from the bound table itself, with the view's filter, sort and row
-            ' state filter. Those rows keep the table's relations, which GetParentRow needs
-            ' for join columns. The ToTable copy belongs to no DataSet.
+            ' _DataTable matches row r of the view and of f_Get_RowCount. The view's own
+            ' rows are taken from the bound table itself, in view order (Mono's Table.Select
+            ' with an empty sort follows an index, not the view). Those rows keep the table's
+            ' relations, which GetParentRow needs for join columns. The ToTable copy belongs
+            ' to no DataSet.
             _DataTable = DVSource.ToTable()
             ''2 - Selection des lignes du DataTable à imprimer
-            _DataRows = DirectCast(Me.DataSource, DataView).Table.Select(DVSource.RowFilter, DVSource.Sort, DVSource.RowStateFilter)
+            _DataRows = (From l_Vue As DataRowView In DVSource Select l_Vue.Row).ToArray()
             ' DataView and DataTable sources use the first table style; a DataSet uses the
             ' style mapped to its current table.
             _TableStyle = Me.TableStyles(0)
@@ -1644,16 +1645,16 @@ Partial Public Class VSDataGrid
 
             ' Objects are released in reverse order of acquisition: sheet, workbook,
             ' application.
-            If Not oSheet Is Nothing Then
+            If Not oSheet Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(oSheet) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(oSheet)
                 oSheet = Nothing
             End If
-            If Not oWb Is Nothing Then
+            If Not oWb Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(oWb) Then
 
                 Runtime.InteropServices.Marshal.ReleaseComObject(oWb)
                 oWb = Nothing
             End If
-            If Not oXls Is Nothing Then
+            If Not oXls Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(oXls) Then
 
                 Runtime.InteropServices.Marshal.ReleaseComObject(oXls)
                 oXls = Nothing
@@ -1963,7 +1964,7 @@ Partial Public Class VSDataGrid
                 m_column = f_Get_Export_Column(i)
                 If Not m_column Is Nothing Then
                     _Phase_Tableur = "f_Excel_SheetData/Row " & r & " Column " & i
-                    m_dt = f_Get_Valeur(_DataTable.Rows(r), i)
+                    m_dt = f_Get_Valeur(_DataRows(r), i)
 
                     If m_column.ColumnType = eTextBoxColumnType.Date Then
                         If IsDate(m_dt) Then
@@ -2150,19 +2151,19 @@ Partial Public Class VSDataGrid
 
             End Try
 
-            If Not _Sheet Is Nothing Then
+            If Not _Sheet Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(_Sheet) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(_Sheet)
                 _Sheet = Nothing
             End If
-            If Not _Book Is Nothing Then
+            If Not _Book Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(_Book) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(_Book)
                 _Book = Nothing
             End If
-            If Not _Books Is Nothing Then
+            If Not _Books Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(_Books) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(_Books)
                 _Books = Nothing
             End If
-            If Not oXls Is Nothing Then
+            If Not oXls Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(oXls) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(oXls)
                 oXls = Nothing
             End If
@@ -2387,7 +2388,7 @@ Partial Public Class VSDataGrid
                 If Not m_column Is Nothing Then
                     c += 1
                     _Phase_Tableur = "f_OpenOffice_Sheet/Row " & r & " Column " & i
-                    m_dt = f_Get_Valeur(_DataTable.Rows(r), i)
+                    m_dt = f_Get_Valeur(_DataRows(r), i)
 
                     c1 = p_ooSheet.GetCellByPosition(c, c_t2 + r)
                     ' DBNull becomes an empty string.
@@ -2831,7 +2832,7 @@ Partial Public Class VSDataGrid
             For i = 0 To _TableStyle.GridColumnStyles.Count - 1
                 m_column = f_Get_Export_Column(i)
                 If Not m_column Is Nothing Then
-                    m_dt = f_Get_Valeur(_DataTable.Rows(r), i)
+                    m_dt = f_Get_Valeur(_DataRows(r), i)
 
                     If IsDBNull(m_dt) = True Then
                         m_dt = ""
@@ -3041,6 +3042,60 @@ Partial Public Class VSDataGrid
     'Permet de supprimer la table qui enrichit la requête
     ' de l'ensemble des données pour permettre le tri exhaustif
     Dim _tabSupRelation As New List(Of String)
+
+    ''' <summary>
+    ''' Raises the click events and keeps the row selection: a click selects its row alone, Ctrl+click
+    ''' adds or removes the row and Shift+click adds the rows from the last one selected. A left press
+    ''' on a cell or a column header arms the drag that OnMouseMove starts.
+    ''' </summary>
+    Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+        Dim ht As DataGrid.HitTestInfo = MyBase.HitTest(e.X, e.Y)
+        Dim pos As New VSCellPositionEventArgs(ht.Row, ht.Column, e.X, e.Y)
+        Dim strText As String = ""
+
+        _CancelMouseUpEvent = False
+        If ht.Type = DataGrid.HitTestType.Cell OrElse ht.Type = DataGrid.HitTestType.RowHeader Then
+            If e.Button = MouseButtons.Left AndAlso _RowSelectionEnabled AndAlso Control.ModifierKeys = Keys.Control Then
+                ' The current row stays where it is, so the base press and release are skipped.
+                If Me(ht.Row) Then UnSelect(ht.Row) Else SelectRange(ht.Row, ht.Row)
+                _CancelMouseUpEvent = True
+            ElseIf e.Button = MouseButtons.Left AndAlso _RowSelectionEnabled AndAlso Control.ModifierKeys = Keys.Shift AndAlso _LastRowClicked > -1 Then
+                SelectRange(Math.Min(_LastRowClicked, ht.Row), Math.Max(_LastRowClicked, ht.Row))
+                _CancelMouseUpEvent = True
+            Else
+                MyBase.OnMouseDown(e)
+                If e.Button = MouseButtons.Left Then
+                    UnSelectAllRows()
+                    Me.Select(ht.Row)
+                End If
+            End If
+            If e.Clicks > 1 Then
+                RaiseEvent DoubleClick(Me, pos)
+            ElseIf e.Button = MouseButtons.Left Then
+                RaiseEvent LeftClick(Me, pos)
+            ElseIf e.Button = MouseButtons.Right Then
+                RaiseEvent RightClick(Me, pos)
+            End If
+        Else
+            MyBase.OnMouseDown(e)
+            If ht.Type = DataGrid.HitTestType.ColumnHeader Then
+                ' Type-ahead then searches the clicked column.
+                f_KeySearch_Init(ht.Column)
+                If e.Button = MouseButtons.Left Then RaiseEvent ColumnHeaderLeftClick(Me, pos)
+                If e.Button = MouseButtons.Right Then RaiseEvent ColumnHeaderRightClick(Me, pos)
+            ElseIf e.Clicks > 1 Then
+                RaiseEvent BackgroundDoubleClick()
+            ElseIf e.Button = MouseButtons.Right Then
+                RaiseEvent BackgroundRightClick(Me, pos)
+            End If
+        End If
+
+        If e.Button = MouseButtons.Left AndAlso (ht.Type = DataGrid.HitTestType.Cell OrElse ht.Type = DataGrid.HitTestType.ColumnHeader) Then
+            If ht.Type = DataGrid.HitTestType.Cell AndAlso Not IsDBNull(Me.Item(ht.Row, ht.Column)) Then strText = CStr(Me.Item(ht.Row, ht.Column))
+            _DragSource = New VSGridDragEventArgs(Me, ht.Row, ht.Column, ht.Type, strText)
+            _DragBox = New Rectangle(e.X - _DragSize.Width \ 2, e.Y - _DragSize.Height \ 2, _DragSize.Width, _DragSize.Height)
+        End If
+    End Sub
 
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
         If Not _CancelMouseUpEvent Then MyBase.OnMouseUp(e)

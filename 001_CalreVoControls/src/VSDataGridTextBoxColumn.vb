@@ -540,8 +540,8 @@ Public Class VSDataGridTextBoxColumn
         Dim headerTextValue As Object = HeaderText
 
         ' The bounds are passed ByRef so the caller gets the height used for the header and can
-        ' step down by it.
-        p_HeaderBounds.Height = FontHeight
+        ' step down by it. The grid's font height is read directly: on Mono the column's FontHeight is -1.
+        p_HeaderBounds.Height = DataGridTableStyle.DataGrid.Font.Height
         With headerFormat
             .Alignment = StringAlignment.Center
             .LineAlignment = StringAlignment.Center

@@ -293,6 +293,8 @@ Partial Public Class VSDataGridView
     Private Sub f_SelectionLigne(ByVal p_RowIndex As Integer, ByVal p_blnSelect As Boolean)
         If p_RowIndex >= 0 AndAlso p_RowIndex < Me.Rows.Count Then
             Me(p_RowIndex).Selected = p_blnSelect
+            ' .NET selects a full-row-select row with its cells; Mono does not, so the row is set too.
+            If MyBase.SelectionMode = DataGridViewSelectionMode.FullRowSelect Then MyBase.Rows(p_RowIndex).Selected = p_blnSelect
             Me.InvalidateRow(p_RowIndex)
             For intCol As Integer = 0 To Me.Columns.Count - 1
                 ' Columns that are not Selectable keep their cells unselected even when the

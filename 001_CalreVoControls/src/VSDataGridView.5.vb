@@ -443,22 +443,22 @@ Partial Public Class VSDataGridView
 
             ' COM references are released from the sheet up to the service manager, each only if
             ' it was obtained, so a failure at any phase leaves nothing held.
-            If (Not l_Oo_Sheet Is Nothing) Then
+            If (Not l_Oo_Sheet Is Nothing) AndAlso Marshal.IsComObject(l_Oo_Sheet) Then
                 Marshal.ReleaseComObject(l_Oo_Sheet)
                 l_Oo_Sheet = Nothing
             End If
 
-            If (Not l_Oo_Sheets Is Nothing) Then
+            If (Not l_Oo_Sheets Is Nothing) AndAlso Marshal.IsComObject(l_Oo_Sheets) Then
                 Marshal.ReleaseComObject(l_Oo_Sheets)
                 l_Oo_Sheets = Nothing
             End If
 
-            If (Not l_Oo_Desktop Is Nothing) Then
+            If (Not l_Oo_Desktop Is Nothing) AndAlso Marshal.IsComObject(l_Oo_Desktop) Then
                 Marshal.ReleaseComObject(l_Oo_Desktop)
                 l_Oo_Desktop = Nothing
             End If
 
-            If (Not l_Oo_ServiceManager Is Nothing) Then
+            If (Not l_Oo_ServiceManager Is Nothing) AndAlso Marshal.IsComObject(l_Oo_ServiceManager) Then
                 Marshal.ReleaseComObject(l_Oo_ServiceManager)
                 l_Oo_ServiceManager = Nothing
             End If

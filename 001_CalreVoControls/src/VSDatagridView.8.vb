@@ -299,7 +299,8 @@ Partial Public Class VSDataGridView
 
             NewColumn.ReadOnly = p_blnReadOnly
 
-            NewColumn.Width = p_intLargeur
+            ' A width below MinimumWidth is raised to it, as .NET does; Mono's setter would throw.
+            NewColumn.Width = Math.Max(p_intLargeur, NewColumn.MinimumWidth)
 
             NewColumn.ColumnType = p_eType
 

@@ -291,6 +291,8 @@ Public Class VSDatagridViewHeaderGroup
     ''' <summary>
     ''' Lowest DisplayIndex among members that are visible, displayed and attached to a grid.
     ''' Returns Nothing when there is none.
+    ''' On Mono a header cell has no OwningColumn until its column is in a grid, so such members
+    ''' are passed over, as .NET passes them over for not being displayed.
     ''' </summary>
     Public Function getFirstColumn() As VsDataGridViewColumnHeaderCell
         Dim header As VsDataGridViewColumnHeaderCell
@@ -298,7 +300,7 @@ Public Class VSDatagridViewHeaderGroup
         getFirstColumn = Nothing
 
         For Each header In Me._tabColonneHeader.Values
-            If header.OwningColumn.Visible AndAlso header.OwningColumn.Displayed Then
+            If header.OwningColumn IsNot Nothing AndAlso header.OwningColumn.Visible AndAlso header.OwningColumn.Displayed Then
                 If header.OwningColumn.DisplayIndex < intMini Then
                     If header.OwningColumn.DataGridView IsNot Nothing Then
                         intMini = header.OwningColumn.DisplayIndex
@@ -320,7 +322,7 @@ Public Class VSDatagridViewHeaderGroup
         getFirstColumnText = Nothing
 
         For Each header In Me._tabColonneHeader.Values
-            If header.OwningColumn.Visible AndAlso header.OwningColumn.Displayed Then
+            If header.OwningColumn IsNot Nothing AndAlso header.OwningColumn.Visible AndAlso header.OwningColumn.Displayed Then
                 If header.OwningColumn.DisplayIndex < intMini Then
                     If header.OwningColumn.DataGridView IsNot Nothing Then
                         If header.OwningColumn.DataGridView.FirstDisplayedScrollingColumnIndex <> header.ColumnIndex OrElse _
@@ -348,7 +350,7 @@ Public Class VSDatagridViewHeaderGroup
         getLastColumn = Nothing
 
         For Each header In Me._tabColonneHeader.Values
-            If header.OwningColumn.Visible AndAlso header.OwningColumn.Displayed Then
+            If header.OwningColumn IsNot Nothing AndAlso header.OwningColumn.Visible AndAlso header.OwningColumn.Displayed Then
                 If header.OwningColumn.DisplayIndex > intMaxi Then
                     intMaxi = header.OwningColumn.DisplayIndex
                     getLastColumn = header

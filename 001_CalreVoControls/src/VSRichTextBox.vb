@@ -280,8 +280,24 @@ Public Class VSRichTextBox
             ' it synchronously.
             e.Graphics.ReleaseHdc(hdc)
 
+            ' Without user32 (Mono), the message prints nothing and answers 0: GDI+ draws the page.
+            If HDCWP = IntPtr.Zero Then Return f_Print_Page_Texte(charFrom, charTo, e)
+
             Return HDCWP.ToInt32()
         End If
+    End Function
+
+    ''' <summary>
+    ''' Draws the plain text from charFrom in the margins, in the control's font, as much of it as
+    ''' fits on the page, and returns the index of the first character left for the next page.
+    ''' </summary>
+    Private Function f_Print_Page_Texte(ByVal charFrom As Integer, ByVal charTo As Integer, ByVal e As PrintPageEventArgs) As Integer
+        Dim texte As String = MyBase.Text.Substring(charFrom, If(charTo > -1, charTo, MyBase.TextLength) - charFrom)
+        Dim nbCar, nbLignes As Integer
+
+        e.Graphics.MeasureString(texte, MyBase.Font, e.MarginBounds.Size, StringFormat.GenericTypographic, nbCar, nbLignes)
+        e.Graphics.DrawString(texte.Substring(0, nbCar), MyBase.Font, Brushes.Black, e.MarginBounds, StringFormat.GenericTypographic)
+        Return charFrom + nbCar
     End Function
 #End Region
 

@@ -82,6 +82,8 @@ Partial Public Class VSTriStateTreeview
 
         ' Check for a hit test
         SendMessage(Me.Handle, eTreeViewMessages.TVM_HITTEST, 0, info)
+        ' Without user32 (Mono), the message leaves the flags empty: the managed hit test answers.
+        If info.flags = 0 AndAlso Me.HitTest(info.pt).Location = TreeViewHitTestLocations.Image Then info.flags = eTreeViewHit.OnItemIcon
         If (info.flags And eTreeViewHit.OnItemIcon) = eTreeViewHit.OnItemIcon Then
             ' Change the state of the node
             Dim tr As TreeNode = Me.GetNodeAt(info.pt)

@@ -333,6 +333,18 @@ Public Class VsDataGridViewCell
     End Sub
 
 
+    ''' <summary>
+    ''' Mono's text cell puts its own text box in the grid in place of the editor the cell asks for
+    ''' (EditType); .NET's only sets up an editor that is a TextBox. An editor of the EditType is then
+    ''' put back, through the grid's internal setter, before the cells below set it up.
+    ''' </summary>
+    Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As System.Windows.Forms.DataGridViewCellStyle)
+        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        If EditType IsNot Nothing AndAlso DataGridView.EditingControl.GetType() IsNot EditType Then
+            GetType(DataGridView).GetProperty("EditingControlInternal", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(DataGridView, Activator.CreateInstance(EditType), Nothing)
+        End If
+    End Sub
+
     Protected Overrides Function GetFormattedValue(ByVal value As Object, ByVal rowIndex As Integer, ByRef cellStyle As System.Windows.Forms.DataGridViewCellStyle, ByVal valueTypeConverter As System.ComponentModel.TypeConverter, ByVal formattedValueTypeConverter As System.ComponentModel.TypeConverter, ByVal context As System.Windows.Forms.DataGridViewDataErrorContexts) As Object
         If OwningColumn.RelationActive Then Return value
         Return value

@@ -106,8 +106,9 @@ Public Class VsDataGridViewCheckBoxCell
 
     Protected Overrides Sub Paint(ByVal graphics As System.Drawing.Graphics, ByVal clipBounds As System.Drawing.Rectangle, ByVal cellBounds As System.Drawing.Rectangle, ByVal rowIndex As Integer, ByVal cellState As System.Windows.Forms.DataGridViewElementStates, ByVal value As Object, ByVal formattedValue As Object, ByVal errorText As String, ByVal cellStyle As System.Windows.Forms.DataGridViewCellStyle, ByVal advancedBorderStyle As System.Windows.Forms.DataGridViewAdvancedBorderStyle, ByVal paintParts As System.Windows.Forms.DataGridViewPaintParts)
         ' The base paints the background and any copy marks first, so the box is drawn on top of
-        ' them.
-        MyBase.Paint(graphics, clipBounds, cellBounds, rowIndex, cellState, value, formattedValue, errorText, cellStyle, advancedBorderStyle, paintParts)
+        ' them. No formatted text is passed: .NET's text cell draws none for a Boolean, Mono's would
+        ' write True or False under the box.
+        MyBase.Paint(graphics, clipBounds, cellBounds, rowIndex, cellState, value, Nothing, errorText, cellStyle, advancedBorderStyle, paintParts)
         Dim state As System.Windows.Forms.VisualStyles.CheckBoxState
         ' DBNull is tested first because CBool cannot convert it. AndAlso skips the conversion for
         ' DBNull, which counts as unchecked.

@@ -43,7 +43,7 @@ Partial Public Class frmLicenceNommee
 
             Case Else
                 '--- on en deduit qu'il s'agit du jeton temporaire
-                If ResultsGrid.Columns(ColumnIndex).DataPropertyName.EndsWith("") Then
+                If ResultsGrid.Columns(ColumnIndex).DataPropertyName.EndsWith(CL_ITEM_TEMP) Then
 
                     ColumnIndex_JetonPermanent = FindColumnIndex(False, ResultsGrid.Columns(ColumnIndex).DataPropertyName)
 

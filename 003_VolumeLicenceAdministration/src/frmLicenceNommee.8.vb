@@ -286,7 +286,7 @@ Partial Public Class frmLicenceNommee
     Private Sub ExportFile(ByVal e As eTypeExportFichier)
 
         Select Case e
-            Case eTypeExportFichier.TEXTCONTROL
+            Case eTypeExportFichier.TEXTCONTROL, eTypeExportFichier.Tableur
                 ExportSpreadsheet()
 
             Case Else
