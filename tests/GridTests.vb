@@ -370,7 +370,7 @@ Public Class GridTests
         Assert.Equal("jean", l_Vue.Rows(2).Cells(3).FormattedValue)
     End Sub
 
-    ' Lignes ajoutées par programme, puis clic sur une ligne : la sélection de la grille suit
+    ' Lignes ajoutées par programme, clic sur une ligne, puis cellules : la sélection de la grille suit
     <Fact>
     Public Sub Vue_SelectionDeLignes()
         Dim l_Vue As VSDataGridView = Vue()
@@ -384,6 +384,11 @@ Public Class GridTests
         Cliquer(l_Vue, New Point(l_Cellule.X + 5, l_Cellule.Y + 5))
         Assert.Equal(1, l_Vue.SelectedRows.Count)
         Assert.Equal(1, l_Vue.SelectedRows(0).Index)
+
+        l_Vue.SelectionMode = DataGridViewSelectionMode.CellSelect
+        l_Vue.CellSelectionAdd(2, 3)
+        Assert.Equal(2, l_Vue.SelectedCells.Count)
+        Assert.Equal(2, l_Vue.CurrentSelectionCells.Count)
     End Sub
 
     ' Copier une ligne, la coller sur une autre, annuler, refaire, par le menu contextuel (clic droit)

@@ -209,10 +209,6 @@ Public Class MainWindowTests
 
         Assert.NotNull(l_Dialogue)
         Assert.Equal(4, Lignes(l_Main).Count)
-        Console.WriteLine("H9 cur=" & l_Main.LicenceGrid.CurrentRowIndex & " flags=" & String.Join(",", Enumerable.Range(0, 4).Select(Function(i) l_Main.LicenceGrid(i).ToString & "/" & l_Main.LicenceGrid.IsSelected(i).ToString)) & " id=" & GetType(frmMain).GetField("_idProduitCourant", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(l_Main).ToString & " num=" & GetType(frmMain).GetField("_numeroLicenceCourant", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(l_Main).ToString & " lignes=" & String.Join(";", Lignes(l_Main)))
-        l_Main.LicenceGrid.CurrentRowIndex = 2
-        GetType(frmMain).GetMethod("Grille_Charger_Licences", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(l_Main, Nothing)
-        Console.WriteLine("H9 after plain reload cur=" & l_Main.LicenceGrid.CurrentRowIndex)
         Assert.True(l_Main.LicenceGrid.IsSelected(1))
     End Sub
 
