@@ -239,6 +239,15 @@ Public Class GridTests
         End Using
     End Sub
 
+    ' Sans liste liée (premier démarrage du programme), quitter la grille ne lève pas d'erreur
+    <Fact>
+    Public Sub Grille_SansSource_QuitterLaGrille()
+        Dim l_Grille As New VSDataGrid With {.Dock = DockStyle.Fill}
+        m_Form.Controls.Add(l_Grille)
+        Montrer()
+        GetType(Control).GetMethod("OnLeave", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(l_Grille, New Object() {EventArgs.Empty})
+    End Sub
+
     <Fact>
     Public Sub Grille_ExportExcel_RempliLeClasseur()
         Dim l_Grille As VSDataGrid = Grille()

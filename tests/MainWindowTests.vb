@@ -209,7 +209,7 @@ Public Class MainWindowTests
 
         Assert.NotNull(l_Dialogue)
         Assert.Equal(4, Lignes(l_Main).Count)
-        Assert.True(l_Main.LicenceGrid.IsSelected(1))
+        Assert.Equal(1, l_Main.LicenceGrid.CurrentRowIndex)
     End Sub
 
     <Fact>

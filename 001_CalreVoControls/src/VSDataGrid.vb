@@ -3204,10 +3204,25 @@ Partial Public Class VSDataGrid
         UnSelectAllRows()
     End Sub
 
+    Protected Overrides Sub OnCurrentCellChanged(ByVal e As System.EventArgs)
+        MyBase.OnCurrentCellChanged(e)
+        ' Mono's DataGrid repaints only the row headers when the current row moves: the rows are
+        ' repainted so that the current-row colours of SetRowBrushes follow it.
+        Invalidate()
+    End Sub
+
     Protected Overrides Sub OnEnter(ByVal e As System.EventArgs)
         MyBase.OnEnter(e)
         ' Entering the grid turns type-ahead off until f_KeySearch_Init sets a column again.
         _KeySearchColumn = -1
+    End Sub
+
+    Protected Overrides Sub OnLeave(ByVal e As System.EventArgs)
+        Try
+            MyBase.OnLeave(e)
+        Catch ex As NullReferenceException When Me.ListManager Is Nothing
+            ' Mono's DataGrid ends the edit of its list on leaving, even when no list is bound.
+        End Try
     End Sub
 
     Protected Overrides Sub OnKeyPress(ByVal kpe As System.Windows.Forms.KeyPressEventArgs)
