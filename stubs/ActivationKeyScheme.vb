@@ -43,18 +43,18 @@ Namespace Stubs
             Return l_Resultat
         End Function
 
-        ''' <summary>Workstation code: six dash-separated groups of four base-32 characters computed from the machine name.</summary>
+        ''' <summary>Workstation code: six dash-separated groups of base-32 characters (2, then 4 each, as wide as the key dialog's boxes) computed from the machine name.</summary>
         Public Shared Function Code_Poste(ByVal machineName As String) As String
             Dim l_Hash As Byte()
             Using l_Sha As SHA1 = SHA1.Create()
                 l_Hash = l_Sha.ComputeHash(Encoding.UTF8.GetBytes(If(machineName, "").Trim.ToUpperInvariant))
             End Using
             Dim l_Texte As New StringBuilder
-            ' 5 bits per character, 24 characters
-            For i As Integer = 0 To 23
+            ' 5 bits per character, 22 characters
+            For i As Integer = 0 To 21
                 Dim l_Bit As Integer = i * 5
                 Dim l_Valeur As Integer = ((CInt(l_Hash(l_Bit \ 8)) << 8) Or l_Hash(l_Bit \ 8 + 1)) >> (11 - (l_Bit Mod 8)) And 31
-                If i > 0 AndAlso i Mod 4 = 0 Then l_Texte.Append("-"c)
+                If i >= 2 AndAlso (i - 2) Mod 4 = 0 Then l_Texte.Append("-"c)
                 l_Texte.Append(BASE32(l_Valeur))
             Next
             Return l_Texte.ToString
