@@ -26,9 +26,9 @@ Namespace Stubs
 
     Public NotInheritable Class ActivationKeyScheme
 
-        Public Const CODE_CLE_REFUSEE As String = "CA_REFUSEE"
+        Private Const CODE_CLE_REFUSEE As String = "CA_REFUSEE"
 
-        Private Const BASE32 As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ234567"
+        Private Const BASE32 As String = "0123456789ABCDEFGHJKMNPQRSTVWXYZ" ' the alphabet of the program's keys
 
         Private Sub New()
         End Sub

@@ -50,12 +50,6 @@ Namespace Stubs
             Return wb
         End Function
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Items.Count
-            End Get
-        End Property
-
         ''' <summary>One-based, as in Excel</summary>
         Default Public ReadOnly Property Item(ByVal index As Integer) As ExcelWorkbook
             Get
@@ -285,13 +279,7 @@ Namespace Stubs
         End Property
 
         ''' <summary>Names the range in the sheet</summary>
-        Public Property Name As String
-            Get
-                For Each kv As KeyValuePair(Of String, String) In _Sheet.Names
-                    If kv.Value = Address Then Return kv.Key
-                Next
-                Return Nothing
-            End Get
+        Public WriteOnly Property Name As String
             Set(ByVal v As String)
                 _Sheet.Names(v) = Address
             End Set

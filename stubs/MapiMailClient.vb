@@ -11,9 +11,9 @@ Namespace Stubs
 
     Public NotInheritable Class MapiMailClient
 
-        Public Const SUCCESS_SUCCESS As Integer = 0
-        Public Const MAPI_E_FAILURE As Integer = 2
-        Public Const MAPI_E_ATTACHMENT_NOT_FOUND As Integer = 11
+        Private Const SUCCESS_SUCCESS As Integer = 0
+        Private Const MAPI_E_FAILURE As Integer = 2
+        Private Const MAPI_E_ATTACHMENT_NOT_FOUND As Integer = 11
 
         Public Const MAIL_FOLDER_VARIABLE As String = "VLA_MAIL_FOLDER"
 
@@ -21,7 +21,7 @@ Namespace Stubs
         End Sub
 
         ''' <summary>Folder where the drafts are written</summary>
-        Public Shared Function MailFolder() As String
+        Private Shared Function MailFolder() As String
             Dim folder As String = Environment.GetEnvironmentVariable(MAIL_FOLDER_VARIABLE)
             If String.IsNullOrWhiteSpace(folder) Then
                 folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "vla-mail")

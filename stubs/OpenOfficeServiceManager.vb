@@ -183,9 +183,6 @@ Namespace Stubs
             _Codes.Add(formatCode)
             Return _Codes.Count - 1
         End Function
-        Public Function getFormatCode(ByVal key As Integer) As String
-            Return _Codes(key)
-        End Function
     End Class
 
     Public Class OpenOfficeSheets
@@ -196,9 +193,6 @@ Namespace Stubs
         End Sub
         Public Function getByIndex(ByVal index As Integer) As OpenOfficeSheet
             Return _Items(index)
-        End Function
-        Public Function getCount() As Integer
-            Return _Items.Count
         End Function
     End Class
 

@@ -29,65 +29,11 @@ Public Class ControlTests
         Return p_Ctl
     End Function
 
-    Private Shared Sub Message(ByVal p_Ctl As Control, ByVal p_Msg As Integer, ByVal p_WParam As Integer, ByVal p_LParam As Integer)
-        Dim l_WndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
-        l_WndProc.Invoke(p_Ctl, New Object() {System.Windows.Forms.Message.Create(p_Ctl.Handle, p_Msg, New IntPtr(p_WParam), New IntPtr(p_LParam))})
-        Application.DoEvents()
-    End Sub
-
-    ' Frappe au clavier dans le contrôle qui a le focus : touche puis caractère
-    Private Shared Sub Taper(ByVal p_Ctl As Control, ByVal p_Texte As String)
-        p_Ctl.Focus()
-        For Each l_Car As Char In p_Texte
-            Message(p_Ctl, &H100, AscW(Char.ToUpper(l_Car)), 0)
-            Message(p_Ctl, &H102, AscW(l_Car), 0)
-        Next
-    End Sub
-
-    Private Shared Sub Touche(ByVal p_Ctl As Control, ByVal p_Touche As Keys)
-        Message(p_Ctl, &H100, p_Touche, 0)
-    End Sub
-
-    Private Shared Sub Cliquer(ByVal p_Ctl As Control, ByVal p_X As Integer, ByVal p_Y As Integer)
-        Message(p_Ctl, &H200, 0, (p_Y << 16) Or p_X)
-        Message(p_Ctl, &H201, 1, (p_Y << 16) Or p_X)
-        Message(p_Ctl, &H202, 0, (p_Y << 16) Or p_X)
-    End Sub
-
     ' Le focus part vers un autre contrôle : la boîte valide sa saisie
     Private Sub Quitter()
         m_Autre.Focus()
         Application.DoEvents()
     End Sub
-
-    ' Lance p_Action ; la première fenêtre modale qui s'ouvre reçoit p_Pendant puis se ferme avec
-    ' p_Resultat. Rend son message (boîte de message de Mono) ou son titre.
-    Private Function Modale(ByVal p_Action As Action, Optional ByVal p_Pendant As Action(Of Form) = Nothing,
-                            Optional ByVal p_Resultat As DialogResult = DialogResult.OK) As String
-        Dim l_Texte As String = Nothing
-        Dim l_Timer As New Timer With {.Interval = 100}
-        AddHandler l_Timer.Tick,
-            Sub()
-                For Each l_Form As Form In Application.OpenForms
-                    If l_Form IsNot m_Form AndAlso l_Form.Modal Then
-                        l_Timer.Stop()
-                        Dim l_Msg As FieldInfo = l_Form.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                        l_Texte = If(l_Msg Is Nothing, l_Form.Text, CStr(l_Msg.GetValue(l_Form)))
-                        If p_Pendant IsNot Nothing Then p_Pendant(l_Form)
-                        l_Form.DialogResult = p_Resultat
-                        Exit For
-                    End If
-                Next
-            End Sub
-        l_Timer.Start()
-        p_Action()
-        l_Timer.Dispose()
-        Return l_Texte
-    End Function
-
-    Private Shared Function Champ(ByVal p_Objet As Object, ByVal p_Nom As String) As Object
-        Return p_Objet.GetType().GetField(p_Nom, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(p_Objet)
-    End Function
 
     Private Shared Function Boite(ByVal p_Ctl As Control, Optional ByVal p_Rang As Integer = 0) As TextBox
         Return p_Ctl.Controls.OfType(Of TextBox)().OrderBy(Function(t) t.Left).ElementAt(p_Rang)
@@ -97,7 +43,7 @@ Public Class ControlTests
     Private Shared Sub Ctrl(ByVal p_Tenu As Boolean)
         Dim l_Driver As Object = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetField("driver", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
         Dim l_Clavier As Object = l_Driver.GetType().GetField("Keyboard", BindingFlags.Static Or BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(l_Driver)
-        CType(Champ(l_Clavier, "key_state_table"), Byte())(Keys.ControlKey) = CByte(If(p_Tenu, &H80, 0))
+        CType(Membre(l_Clavier, "key_state_table"), Byte())(Keys.ControlKey) = CByte(If(p_Tenu, &H80, 0))
     End Sub
 
     ' Ce que l'écran montre du contrôle
@@ -153,10 +99,10 @@ Public Class ControlTests
         Dim l_Box As VSTextBox = Heberger(New VSTextBox With {.BoxDataType = eTextBoxDataType.Integer, .MinValue = 1, .MaxValue = 200})
         l_Box.BoxText = "50"
 
-        Dim l_Message As String = Modale(Sub()
-                                             Taper(l_Box.Controls(0), "999")
-                                             Quitter()
-                                         End Sub)
+        Dim l_Message As String = Avec_Reponses(Sub()
+                                                    Taper(l_Box.Controls(0), "999")
+                                                    Quitter()
+                                                End Sub, Repondre(DialogResult.OK)).Single()
         Assert.Contains("entre 1", l_Message)
         Assert.False(l_Box.DataEntryValidated)
         Assert.Equal("50", l_Box.BoxText)
@@ -185,10 +131,10 @@ Public Class ControlTests
         Quitter()
         Assert.Equal(New Date(2024, 3, 15, 9, 30, 0), l_Box.BoxDate)
 
-        Dim l_Bouton As Rectangle = CType(Champ(l_Box, "_DateBtnBounds"), Rectangle)
+        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(l_Box, "_DateBtnBounds")
         Boite(l_Box).Focus()
-        Modale(Sub() Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2),
-               Sub(f) f.Controls.OfType(Of MonthCalendar)().First().SelectionStart = New Date(2024, 4, 2))
+        Avec_Reponses(Sub() Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2),
+                      Puis(Sub(f) f.Controls.OfType(Of MonthCalendar)().First().SelectionStart = New Date(2024, 4, 2), Repondre(DialogResult.OK)))
         Assert.Equal(New Date(2024, 4, 2, 9, 30, 0), l_Box.BoxDate)
     End Sub
 
@@ -198,10 +144,10 @@ Public Class ControlTests
         l_Box.AddPlage(New VSTimeSlot(New TimeSpan(8, 0, 0), New TimeSpan(10, 0, 0)))
         l_Box.AddPlage(New VSTimeSlot(New TimeSpan(14, 0, 0), New TimeSpan(15, 0, 0)))
         l_Box.BoxDate = New Date(2024, 3, 15, 9, 0, 0)
-        Dim l_Bouton As Rectangle = CType(Champ(l_Box, "_TimeBtnBounds"), Rectangle)
+        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(l_Box, "_TimeBtnBounds")
         Boite(l_Box, 1).Focus()
         Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2)
-        Dim l_Menu As ContextMenuStrip = CType(Champ(l_Box, "_cms_Heure"), ContextMenuStrip)
+        Dim l_Menu As ContextMenuStrip = Membre(Of ContextMenuStrip)(l_Box, "_cms_Heure")
         Assert.Equal("08:00 09:00 10:00 - 14:00 15:00", String.Join(" ", l_Menu.Items.Cast(Of ToolStripItem).Select(Function(i) If(TypeOf i Is ToolStripSeparator, "-", i.Text))))
         l_Menu.Items(4).PerformClick()
         Application.DoEvents()
@@ -246,10 +192,10 @@ Public Class ControlTests
         Taper(Boite(l_Box), "luc@cd.fr")
         Quitter()
         Assert.Equal("luc@cd.fr", l_Box.BoxText)
-        Assert.Equal("Adresse email incorrecte.", Modale(Sub()
-                                                             Taper(Boite(l_Box), "@@")
-                                                             Quitter()
-                                                         End Sub))
+        Assert.Equal("Adresse email incorrecte.", Avec_Reponses(Sub()
+                                                                    Taper(Boite(l_Box), "@@")
+                                                                    Quitter()
+                                                                End Sub, Repondre(DialogResult.OK)).Single())
         Assert.False(l_Box.DataEntryValidated)
     End Sub
 
@@ -316,7 +262,7 @@ Public Class ControlTests
     End Class
 
     <Fact>
-    Public Sub VsCodeLibellePicker_code_saisi_ou_choisi_dans_le_selecteur()
+    Public Sub VsCodeLibellePicker_code_saisi_ou_choisi_dans_le_selecteur_et_code_absent_refuse()
         Dim l_Source As New DataSet
         With l_Source.Tables.Add("Pays")
             .Columns.Add("Code") : .Columns.Add("Libelle") : .Columns.Add("Actif", GetType(Boolean))
@@ -334,26 +280,20 @@ Public Class ControlTests
         Assert.Equal(1, l_Changements)
 
         Boite(l_Box).Focus()
-        Dim l_Bouton As Rectangle = CType(Champ(l_Box, "_RbtnBounds"), Rectangle)
+        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(l_Box, "_RbtnBounds")
         Dim l_Choix As String = Nothing
-        Modale(Sub() Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2),
-               Sub(f)
-                   Dim l_Liste As ListBox = CType(f, PickerListe).Liste
-                   l_Choix = String.Join(",", l_Liste.Items.Cast(Of String))
-                   l_Liste.SelectedIndex = 0
-               End Sub)
+        Avec_Reponses(Sub() Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2),
+                      Sub(f)
+                          Dim l_Liste As ListBox = CType(f, PickerListe).Liste
+                          l_Choix = String.Join(",", l_Liste.Items.Cast(Of String))
+                          l_Liste.SelectedIndex = 0
+                          f.DialogResult = DialogResult.OK
+                      End Sub)
         Assert.Equal("France,Belgique", l_Choix)
         Assert.Equal("FR", l_Box.GetCode())
         Assert.Equal("France", l_Box.GetLibelle())
-    End Sub
 
-    <Fact>
-    Public Sub VsCodeLibellePicker_refuse_un_code_absent_de_la_table()
-        Dim l_Source As New DataSet
-        l_Source.Tables.Add("Pays").Columns.Add("Code")
-        l_Source.Tables("Pays").Columns.Add("Libelle")
-        l_Source.Tables("Pays").Rows.Add("FR", "France")
-        Dim l_Box As VsCodeLibellePicker = Heberger(New VsCodeLibellePicker With {.Source = l_Source, .Table = "Pays", .Colonne_Code = "Code", .Colonne_Libelle = "Libelle"})
+        Boite(l_Box).Text = ""
         Taper(Boite(l_Box), "ZZ")
         Quitter()
         Assert.False(l_Box.DataEntryValidated)
@@ -373,7 +313,7 @@ Public Class ControlTests
         l_Combo.SelectedKey = "V"
         Dim l_Interne As ComboBox = l_Combo.Controls.OfType(Of ComboBox)().Single()
         l_Interne.Focus()
-        Touche(l_Interne, Keys.Down)
+        Envoyer(l_Interne, &H100, Keys.Down, 0)
         Assert.Equal({"V", "B"}, l_Choix)
 
         l_Liste.SelectedKey = "B"
@@ -593,10 +533,10 @@ Public Class ControlTests
         Dim l_Age As VSTextBox = Heberger(New VSTextBox With {.LabelText = "Âge", .BoxWidth = 200, .BoxDataType = eTextBoxDataType.Integer, .MinValue = 1, .MaxValue = 120, .BoxText = "40"})
         Dim l_Manager As New VSCtlManager
         Assert.True(l_Manager.Valider_Saisie_VSTextBox(m_Form.Controls))
-        Modale(Sub()
-                   Taper(l_Age.Controls(0), "999")
-                   Quitter()
-               End Sub)
+        Avec_Reponses(Sub()
+                          Taper(l_Age.Controls(0), "999")
+                          Quitter()
+                      End Sub, Repondre(DialogResult.OK))
         Assert.False(l_Manager.Valider_Saisie_VSTextBox(m_Form.Controls))
 
         Dim l_Page As New Bitmap(600, 200)

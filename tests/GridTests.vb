@@ -26,33 +26,12 @@ Public Class GridTests
 
 #Region " Outils "
 
-    Private Shared Sub Message(ByVal p_Ctl As Control, ByVal p_Msg As Integer, ByVal p_WParam As Integer, ByVal p_LParam As Integer)
-        Dim l_WndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
-        l_WndProc.Invoke(p_Ctl, New Object() {System.Windows.Forms.Message.Create(p_Ctl.Handle, p_Msg, New IntPtr(p_WParam), New IntPtr(p_LParam))})
-        Application.DoEvents()
-    End Sub
-
-    ' Bouton gauche (ou droit) pressé puis relâché au point donné
-    Private Shared Sub Cliquer(ByVal p_Ctl As Control, ByVal p_Point As Point, Optional ByVal p_Droit As Boolean = False)
-        Dim l_Pos As Integer = (p_Point.Y << 16) Or p_Point.X
-        Message(p_Ctl, If(p_Droit, &H204, &H201), If(p_Droit, 2, 1), l_Pos)
-        Message(p_Ctl, If(p_Droit, &H205, &H202), 0, l_Pos)
-    End Sub
-
     ' Dépose des données glissées au point donné du contrôle
     Private Shared Sub Deposer(ByVal p_Ctl As Control, ByVal p_Donnees As Object, ByVal p_Point As Point)
         Dim l_Ecran As Point = p_Ctl.PointToScreen(p_Point)
         Dim l_Args As New DragEventArgs(New DataObject(p_Donnees), 0, l_Ecran.X, l_Ecran.Y, DragDropEffects.All, DragDropEffects.Move)
         GetType(Control).GetMethod("OnDragDrop", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(p_Ctl, New Object() {l_Args})
     End Sub
-
-    Private Shared Function Champ(ByVal p_Objet As Object, ByVal p_Nom As String) As Object
-        Return p_Objet.GetType().GetField(p_Nom, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(p_Objet)
-    End Function
-
-    Private Shared Function Page(ByVal p_Graphics As Graphics) As PrintPageEventArgs
-        Return New PrintPageEventArgs(p_Graphics, New Rectangle(50, 50, 750, 1000), New Rectangle(0, 0, 850, 1100), Nothing)
-    End Function
 
     Private Sub Montrer()
         If Not m_Form.Visible Then m_Form.Show()
@@ -110,12 +89,15 @@ Public Class GridTests
         Return l_Grille
     End Function
 
+    ' La barre de filtre filtre la liste, la barre de sommes somme les lignes filtrées
     <Fact>
-    Public Sub Grille_BarreDeFiltre_FiltreLaListe()
+    Public Sub Grille_BarresDeFiltreEtDeSommes()
         Dim l_Grille As VSDataGrid = Grille()
         Dim l_Barre As New VSDataGridFilterBar()
-        m_Form.Controls.Add(l_Barre)
+        Dim l_Sommes As New VSDataGridSumBar()
+        m_Form.Controls.AddRange({l_Barre, l_Sommes})
         l_Barre.DataGrid = l_Grille
+        l_Sommes.DataGrid = l_Grille
         AddHandler l_Barre.FilterChanged, Sub() m_Vue.RowFilter = l_Barre.Filter
 
         l_Barre.SetFilterText(1, "pa")
@@ -123,20 +105,12 @@ Public Class GridTests
 
         Assert.Equal("Nom LIKE 'pa*'", l_Barre.Filter)
         Assert.Equal(1, m_Vue.Count)
-    End Sub
 
-    <Fact>
-    Public Sub Grille_BarreDeSommes_SommeLesLignesFiltrees()
-        Dim l_Grille As VSDataGrid = Grille()
-        Dim l_Barre As New VSDataGridSumBar()
-        m_Form.Controls.Add(l_Barre)
-        l_Barre.DataGrid = l_Grille
         m_Vue.RowFilter = "Nom LIKE '*martin'"
+        l_Sommes.Calculate()
 
-        l_Barre.Calculate()
-
-        Assert.Equal(8D, CDec(l_Barre(2)))
-        Assert.Equal(12.75D, CDec(l_Barre(3)))
+        Assert.Equal(8D, CDec(l_Sommes(2)))
+        Assert.Equal(12.75D, CDec(l_Sommes(3)))
     End Sub
 
     ' Un clic sur l'en-tête trie, un clic sur une ligne la sélectionne seule et signale le clic
@@ -147,13 +121,13 @@ Public Class GridTests
         AddHandler l_Grille.LeftClick, Sub(s, e) l_Clic = e
         Dim l_Entete As Rectangle = l_Grille.GetCellBounds(0, 2)
 
-        Cliquer(l_Grille, New Point(l_Entete.X + 20, l_Entete.Y - 5))
+        Cliquer(l_Grille, l_Entete.X + 20, l_Entete.Y - 5)
         Assert.Equal("pierre martin", m_Vue(0)("Nom"))
         Assert.Contains("Postes", m_Vue.Sort)
 
         Dim l_Cellule As Rectangle = l_Grille.GetCellBounds(2, 1)
         l_Grille.Select(0)
-        Cliquer(l_Grille, New Point(l_Cellule.X + 5, l_Cellule.Y + 3))
+        Cliquer(l_Grille, l_Cellule.X + 5, l_Cellule.Y + 3)
         Assert.Equal(1, l_Grille.GetSelection_Count())
         Assert.Equal(2, l_Grille.GetSelection_FirstRowIndex())
         Assert.Equal(2, l_Grille.CurrentRowIndex)
@@ -171,8 +145,8 @@ Public Class GridTests
         Dim l_Source As Rectangle = l_Grille.GetCellBounds(0, 0)
         Dim l_Cible As Rectangle = l_Grille.GetCellBounds(0, 3)
 
-        Message(l_Grille, &H201, 1, ((l_Source.Y - 5) << 16) Or (l_Source.X + 20))
-        Dim l_Glisse As Object = Champ(l_Grille, "_DragSource")
+        Envoyer(l_Grille, &H201, 1, ((l_Source.Y - 5) << 16) Or (l_Source.X + 20))
+        Dim l_Glisse As Object = Membre(l_Grille, "_DragSource")
         Deposer(l_Grille, l_Glisse, New Point(l_Cible.X + 20, l_Cible.Y - 5))
 
         Dim l_Ordre As New List(Of String)
@@ -232,7 +206,7 @@ Public Class GridTests
         m_Vue.RowFilter = "Postes > 100"
         Using l_Image As New Bitmap(850, 1100), l_G As Graphics = Graphics.FromImage(l_Image)
             l_Grille.InitPrint()
-            l_Grille.PrintPage(Page(l_G))
+            l_Grille.PrintPage(New PrintPageEventArgs(l_G, New Rectangle(50, 50, 750, 1000), New Rectangle(0, 0, 850, 1100), Nothing))
 
             Dim l_Titre As Integer = CInt(l_Grille.CaptionFont.GetHeight(l_G))
             Assert.Equal(50 + 3 * l_Titre + l_Grille.Font.Height + 3, l_Grille.CurrentYPrint)
@@ -248,11 +222,13 @@ Public Class GridTests
         GetType(Control).GetMethod("OnLeave", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(l_Grille, New Object() {EventArgs.Empty})
     End Sub
 
+    ' Export vers le tableur : Excel, puis OpenOffice Calc
     <Fact>
-    Public Sub Grille_ExportExcel_RempliLeClasseur()
+    Public Sub Grille_ExportTableur_ExcelEtOpenOffice()
         Dim l_Grille As VSDataGrid = Grille()
 
         l_Grille.ExportExcel()
+        l_Grille.ExportOpenOffice()
 
         Dim l_Excel As Stubs.ExcelApplication = Stubs.ExcelApplication.Instances.Last()
         Dim l_Feuille As Stubs.ExcelWorksheet = l_Excel.Workbooks(1).Worksheets(1)
@@ -262,21 +238,13 @@ Public Class GridTests
         Assert.Equal("Alpha", l_Feuille.Cells(4, 1).Value)
         Assert.Equal(7, l_Feuille.Cells(6, 3).Value)
         Assert.Equal(2.25D, l_Feuille.Cells(5, 4).Value)
-    End Sub
-
-    <Fact>
-    Public Sub Grille_ExportOpenOffice_RempliLeDocument()
-        Dim l_Grille As VSDataGrid = Grille()
-
-        l_Grille.ExportOpenOffice()
-
         Dim l_Document As Stubs.OpenOfficeSpreadsheetDocument = Stubs.OpenOfficeServiceManager.Documents.Last()
-        Dim l_Feuille As Stubs.OpenOfficeSheet = l_Document.getSheets().getByIndex(0)
+        Dim l_Calc As Stubs.OpenOfficeSheet = l_Document.getSheets().getByIndex(0)
         Assert.True(l_Document.IsVisible)
-        Assert.Equal("Export", l_Feuille.Name)
-        Assert.Equal("TNom", l_Feuille.getCellByPosition(1, 2).String)
-        Assert.Equal("Beta", l_Feuille.getCellByPosition(0, 4).String)
-        Assert.Equal(7.0, l_Feuille.getCellByPosition(2, 5).Value)
+        Assert.Equal("Export", l_Calc.Name)
+        Assert.Equal("TNom", l_Calc.getCellByPosition(1, 2).String)
+        Assert.Equal("Beta", l_Calc.getCellByPosition(0, 4).String)
+        Assert.Equal(7.0, l_Calc.getCellByPosition(2, 5).Value)
     End Sub
 
     ' Le CSV et l'OpenXML relus : la colonne jointe donne le nom du produit
@@ -390,7 +358,7 @@ Public Class GridTests
         Assert.Equal({0, 2}, l_Vue.CurrentSelectionRows.Values.ToArray())
 
         Dim l_Cellule As Rectangle = l_Vue.GetCellDisplayRectangle(3, 1, False)
-        Cliquer(l_Vue, New Point(l_Cellule.X + 5, l_Cellule.Y + 5))
+        Cliquer(l_Vue, l_Cellule.X + 5, l_Cellule.Y + 5)
         Assert.Equal(1, l_Vue.SelectedRows.Count)
         Assert.Equal(1, l_Vue.SelectedRows(0).Index)
 
@@ -409,7 +377,7 @@ Public Class GridTests
         AddHandler l_Vue.ContextMenuShow, Sub(s, e) l_Menu = e.ContextMenu
         Dim l_Choisir = Sub(p_Ligne As Integer, p_Texte As String)
                             Dim l_Cellule As Rectangle = l_Vue.GetCellDisplayRectangle(2, p_Ligne, False)
-                            Cliquer(l_Vue, New Point(l_Cellule.X + 5, l_Cellule.Y + 5), True)
+                            Cliquer(l_Vue, l_Cellule.X + 5, l_Cellule.Y + 5, True)
                             l_Menu.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = p_Texte).PerformClick()
                             l_Menu.Hide()
                         End Sub
@@ -436,15 +404,11 @@ Public Class GridTests
         l_Vue.BeginEdit(True)
         Dim l_Boite As Control = l_Vue.EditingControl.Controls(0)
         CType(l_Vue.EditingControl, VSTextBox).BoxText = ""
-        l_Boite.Focus()
-        For Each l_Car As Char In "4x2"
-            Message(l_Boite, &H100, AscW(Char.ToUpper(l_Car)), 0)
-            Message(l_Boite, &H102, AscW(l_Car), 0)
-        Next
+        Taper(l_Boite, "4x2")
         Assert.Equal("42", l_Boite.Text)
 
         ' Entrée valide la saisie de la boîte, puis la grille termine l'édition
-        Message(l_Boite, &H100, Keys.Return, 0)
+        Envoyer(l_Boite, &H100, Keys.Return, 0)
         l_Vue.EndEdit()
 
         Assert.Equal(42, m_Postes(0)("Compteur"))

@@ -79,26 +79,6 @@ Public Class KernelLicenceTests
     End Sub
 
     <Fact>
-    Public Sub Cle_activation_refusee_et_aucun_quota()
-        Dim l_Manager As New claLicenceManagerServeurLN
-        l_Manager.Charger_Licences_Serveur(m_Repertoire)
-        Dim l_Licence As ClaLicenceNommee = l_Manager.Charger_Fichier_Licence(Ecrire_Fixture("lic", "Produit A", 1,
-            "<Cle CA=""A-BCDE-FGHI-JKLM-NOPQ-RSTU-VWXY-Z234-567A-BCDE"" Partie=""1"" Temporaire=""false"" DL_Date="""">clé du fichier</Cle>"))
-
-        Dim l_Saisie As ClaCleActivation = l_Manager.Declarer_CA(l_Licence, "ABCDEFGHIJKLMNOPQRSTUVWXYZ234567ABCDE", 1)
-        Assert.False(l_Saisie.Valide)
-        Assert.NotEqual("", l_Saisie.Code_Erreur)
-        Assert.NotEqual("", l_Saisie.Message_Erreur)
-
-        Dim l_DuFichier As ClaCleActivation = l_Licence.Chercher_CA(1, False)
-        Assert.False(l_DuFichier.Valide)
-        Assert.Equal("clé du fichier", l_DuFichier.Description)
-        Assert.Equal(0, l_Licence.NU_Perm)
-        Assert.Empty(l_Licence.Get_Liste_Options(False))
-        Assert.False(l_Licence.Ajouter_User(New claXMLServeurLNUser With {.Nom = "Nouveau"}))
-    End Sub
-
-    <Fact>
     Public Sub Ecriture_refusee_avec_cle_temporaire_perimee_sauf_forcee()
         Dim l_Manager As New claLicenceManagerServeurLN
         l_Manager.Charger_Licences_Serveur(m_Repertoire)

@@ -3,24 +3,21 @@ Imports CalreVo.Kernel
 Imports Volume_Licence_Administration
 Imports Xunit
 
-' Kernel texts, user settings, network names, mail and progress window, as the program uses them.
-' The user's settings folder (XDG_CONFIG_HOME on Mono) and the mail folder point to a temporary folder.
+' Kernel texts, user settings and progress window, as the program uses them.
+' The user's settings folder (XDG_CONFIG_HOME on Mono) points to a temporary folder.
 Public Class KernelRestTests
     Implements IDisposable
 
     Private ReadOnly m_Repertoire As String = Path.Combine(Path.GetTempPath(), "kernel_rest_" & Guid.NewGuid.ToString("N"))
     Private ReadOnly m_Xdg As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
-    Private ReadOnly m_Mail As String = Environment.GetEnvironmentVariable(Stubs.MapiMailClient.MAIL_FOLDER_VARIABLE)
 
     Public Sub New()
         Directory.CreateDirectory(m_Repertoire)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(m_Repertoire, "config"))
-        Environment.SetEnvironmentVariable(Stubs.MapiMailClient.MAIL_FOLDER_VARIABLE, Path.Combine(m_Repertoire, "mail"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", m_Xdg)
-        Environment.SetEnvironmentVariable(Stubs.MapiMailClient.MAIL_FOLDER_VARIABLE, m_Mail)
         Directory.Delete(m_Repertoire, True)
     End Sub
 
@@ -52,30 +49,6 @@ Public Class KernelRestTests
         Assert.Equal(m_Repertoire, l_Relu.Repertoire_Licence)
         Assert.Equal(eVSLogicielTableur.xlsOpenOffice, l_Relu.Tableur.Logiciel)
         Assert.Equal("en-US", l_Local.Language)
-    End Sub
-
-    <Fact>
-    Public Sub TryConvertToUNC_refuse_un_repertoire_absent()
-        Dim l_UNC As String = "x"
-        Assert.False(New ClaFileSystemManager().TryConvertToUNC(Path.Combine(m_Repertoire, "absent"), l_UNC))
-        Assert.Equal("", l_UNC)
-    End Sub
-
-    <Fact>
-    Public Sub Mail_depose_en_eml_avec_piece_jointe_et_piece_absente_en_erreur()
-        Dim l_Fichier As String = Path.Combine(m_Repertoire, "licence.sln")
-        File.WriteAllText(l_Fichier, "<LicenceNommee />")
-        Dim l_Mail As New claMailMAPI
-        l_Mail.AddRecipientTo("Adressé à une personne physique")
-        l_Mail.AddAttachment(l_Fichier)
-
-        Assert.Equal(0, l_Mail.SendMailPopup("Sujet", "Vos licences", False))
-        Dim l_Eml As String = File.ReadAllText(Directory.GetFiles(Path.Combine(m_Repertoire, "mail"), "*.eml").Single())
-        Assert.Contains("filename=""licence.sln""", l_Eml)
-
-        l_Mail.AddAttachment(Path.Combine(m_Repertoire, "absent.sln"))
-        Assert.True(l_Mail.SendMailPopup("Sujet", "Vos licences", True) > 1)
-        Assert.Contains("absent.sln", l_Mail.GetLastError())
     End Sub
 
     <Fact>

@@ -15,7 +15,6 @@ Public Class KeyDialogTests
 
     Private ReadOnly m_Repertoire As String = Path.Combine(Path.GetTempPath(), "key_dialogs_" & Guid.NewGuid.ToString("N"))
     Private ReadOnly m_Bag As LicenceBag
-    Private m_Erreur As Exception
 
     Public Sub New()
         Directory.CreateDirectory(m_Repertoire)
@@ -29,54 +28,16 @@ Public Class KeyDialogTests
 
 #Region " Outils "
 
-    ' Contrôle du concepteur (Friend WithEvents)
-    Private Shared Function Ctl(Of T)(ByVal p_Form As Form, ByVal p_Nom As String) As T
-        Return CType(p_Form.GetType.GetProperty(p_Nom, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(p_Form), T)
-    End Function
-
-    ' Dès qu'une fenêtre du type p_Type est ouverte, p_Reaction s'y joue (une fois, avec son propre minuteur)
-    Private Function Quand(ByVal p_Type As String, ByVal p_Reaction As Action(Of Form)) As Timer
-        Dim l_Timer As New Timer With {.Interval = 100}
-        AddHandler l_Timer.Tick,
-            Sub()
-                Dim l_Form As Form = New ArrayList(Application.OpenForms).Cast(Of Form).FirstOrDefault(Function(f) f.GetType.Name = p_Type AndAlso f.Visible)
-                If l_Form Is Nothing Then Exit Sub
-                l_Timer.Dispose()
-                Try
-                    p_Reaction(l_Form)
-                Catch ex As Exception
-                    If m_Erreur Is Nothing Then m_Erreur = ex
-                    l_Form.Close()
-                End Try
-            End Sub
-        l_Timer.Start()
-        Return l_Timer
-    End Function
-
-    ' Boîte de message : rend son texte puis la ferme par p_Reponse
-    Private Function Message(ByVal p_Action As Action, Optional ByVal p_Reponse As DialogResult = DialogResult.OK) As String
-        Dim l_Texte As String = Nothing
-        Dim l_Timer As Timer = Quand("MessageBoxForm", Sub(f)
-                                    l_Texte = CStr(f.GetType.GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f))
-                                    f.DialogResult = p_Reponse
-                                End Sub)
-        p_Action()
-        l_Timer.Dispose()
-        Return l_Texte
-    End Function
-
     ' Ouvre le dialogue de saisie comme la fenêtre principale (Nouveau) ; p_Pendant s'y joue puis il se ferme
     Private Sub Saisir_Nouvelle_Licence(ByVal p_Pendant As Action(Of frmCleActivationLN))
         Dim l_Licence As ClaLicenceNommee = m_Bag.LicenceManager.Initialiser_Nouvelle_Licence()
-        Dim l_Form As New frmCleActivationLN(m_Bag, l_Licence, Nothing, "Création d'une nouvelle licence", True)
-        l_Form.Formulaire_Configurer()
-        Quand("frmCleActivationLN", Sub(f)
-                                        p_Pendant(l_Form)
-                                        If l_Form.Visible Then l_Form.Close()
-                                    End Sub)
-        l_Form.ShowDialog()
-        l_Form.Dispose()
-        If m_Erreur IsNot Nothing Then Throw New Exception(m_Erreur.Message, m_Erreur)
+        Using l_Form As New frmCleActivationLN(m_Bag, l_Licence, Nothing, "Création d'une nouvelle licence", True)
+            l_Form.Formulaire_Configurer()
+            Avec_Reponses(Sub() l_Form.ShowDialog(), Sub(f)
+                                                         p_Pendant(l_Form)
+                                                         If l_Form.Visible Then l_Form.Close()
+                                                     End Sub)
+        End Using
     End Sub
 
     ' Les dix groupes d'une partie de clé, dans l'ordre de saisie
@@ -84,16 +45,13 @@ Public Class KeyDialogTests
         Dim l_Noms As String() = If(p_Partie = 1,
             {"KeyPart5TextBox", "KeyTextBox", "KeyPart10TextBox", "KeyPart9TextBox", "KeyPart8TextBox", "KeyPart7TextBox", "KeyPart1TextBox", "KeyPart6TextBox", "KeyPart4TextBox", "KeyPart3TextBox"},
             {"KeyPart4Box", "KeyPart10Box", "KeyPart9Box", "KeyPart8Box", "KeyPart7Box", "KeyPart6Box", "KeyPart1Box", "KeyPart5Box", "KeyPart3Box", "KeyPart2Box"})
-        Return String.Join("-", l_Noms.Select(Function(n) Ctl(Of TextBox)(p_Form, n).Text))
+        Return String.Join("-", l_Noms.Select(Function(n) Membre(Of TextBox)(p_Form, n).Text))
     End Function
 
     ' Frappe dans le contrôle qui a le focus, là où le curseur se trouve
     Private Shared Sub Taper(ByVal p_Form As Form, ByVal p_Texte As String)
-        Dim l_WndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
         For Each l_Car As Char In p_Texte
-            Dim l_Ctl As Control = p_Form.ActiveControl
-            l_WndProc.Invoke(l_Ctl, {System.Windows.Forms.Message.Create(l_Ctl.Handle, &H102, New IntPtr(AscW(l_Car)), IntPtr.Zero)})
-            Application.DoEvents()
+            Envoyer(p_Form.ActiveControl, &H102, AscW(l_Car), 0)
         Next
     End Sub
 
@@ -120,13 +78,13 @@ Public Class KeyDialogTests
         Dim l_Refus As String = m_Bag.LicenceManager.Declarer_CA(m_Bag.LicenceManager.Initialiser_Nouvelle_Licence(), CLE_1, 1).Message_Erreur
 
         Saisir_Nouvelle_Licence(Sub(f)
-                                    Ctl(Of Button)(f, "SecondaryButton").PerformClick()
+                                    Membre(Of Button)(f, "SecondaryButton").PerformClick()
                                     ' La première partie reçoit les 37 premiers caractères en dix groupes (1 + 9 x 4)
                                     Assert.Equal(Grouper(CLE_1), Partie(f, 1))
-                                    Assert.Equal(l_Refus, Ctl(Of Label)(f, "KeyPart3Label").Text)
+                                    Assert.Equal(l_Refus, Membre(Of Label)(f, "KeyPart3Label").Text)
                                     ' Partie 1 refusée : la seconde reste vide et la validation fermée
                                     Assert.Equal("---------", Partie(f, 2))
-                                    Assert.False(Ctl(Of Button)(f, "CancelButton").Enabled)
+                                    Assert.False(Membre(Of Button)(f, "CancelButton").Enabled)
                                 End Sub)
         Assert.Empty(Directory.GetFiles(m_Repertoire))
     End Sub
@@ -138,9 +96,9 @@ Public Class KeyDialogTests
 
         Saisir_Nouvelle_Licence(Sub(f)
                                     Clipboard.SetDataObject("Bonjour, voici la clé : 12-34")
-                                    l_Textes.Add(Message(Sub() Ctl(Of Button)(f, "SecondaryButton").PerformClick()))
+                                    l_Textes.AddRange(Avec_Reponses(Sub() Membre(Of Button)(f, "SecondaryButton").PerformClick(), Repondre(DialogResult.OK)))
                                     Clipboard.Clear()
-                                    l_Textes.Add(Message(Sub() Ctl(Of Button)(f, "SecondaryButton").PerformClick()))
+                                    l_Textes.AddRange(Avec_Reponses(Sub() Membre(Of Button)(f, "SecondaryButton").PerformClick(), Repondre(DialogResult.OK)))
                                     Assert.Equal("---------", Partie(f, 1))
                                 End Sub)
         Assert.Equal({l_Attendu, l_Attendu}, l_Textes)
@@ -152,14 +110,14 @@ Public Class KeyDialogTests
 
         Saisir_Nouvelle_Licence(
             Sub(f)
-                Ctl(Of TextBox)(f, "KeyPart5TextBox").Focus()
+                Membre(Of TextBox)(f, "KeyPart5TextBox").Focus()
                 Application.DoEvents()
                 ' Caractères hors base 32 ignorés, 'o' lu comme '0' ; le curseur passe seul au groupe suivant
                 Taper(f, "-a2I3b4c-5d6eL7f8g9h" & "o" & "j1k2m3n4p5q6r7s8t9v0")
                 Assert.Equal(Grouper(CLE_1), Partie(f, 1))
-                Assert.Equal(l_Refus, Ctl(Of Label)(f, "KeyPart3Label").Text)
-                Assert.False(Ctl(Of Button)(f, "CancelButton").Enabled)
-                Assert.Same(Ctl(Of TextBox)(f, "KeyPart5TextBox"), f.ActiveControl)   ' refusée : retour au premier groupe
+                Assert.Equal(l_Refus, Membre(Of Label)(f, "KeyPart3Label").Text)
+                Assert.False(Membre(Of Button)(f, "CancelButton").Enabled)
+                Assert.Same(Membre(Of TextBox)(f, "KeyPart5TextBox"), f.ActiveControl)   ' refusée : retour au premier groupe
                 GetType(Form).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {New KeyEventArgs(Keys.Escape)})
                 Assert.Equal(DialogResult.Cancel, f.DialogResult)
             End Sub)
@@ -170,7 +128,7 @@ Public Class KeyDialogTests
     <Fact>
     Public Sub Code_du_poste_copie_dans_le_presse_papier()
         Clipboard.Clear()
-        Saisir_Nouvelle_Licence(Sub(f) Ctl(Of Button)(f, "PrimaryButton").PerformClick())
+        Saisir_Nouvelle_Licence(Sub(f) Membre(Of Button)(f, "PrimaryButton").PerformClick())
         Assert.Equal(m_Bag.LicenceManager.ClePoste.CP, Clipboard.GetText())
     End Sub
 
@@ -182,32 +140,29 @@ Public Class KeyDialogTests
         Dim l_Vues As New List(Of String)
         Dim l_Confirmation As String = Nothing
 
-        Quand("frmClesLicenceNommee",
-              Sub(f)
-                  Assert.Equal(m_Bag.LicenceManager.ClePoste.CP.Split("-"c)(0), Ctl(Of Label)(f, "PosteKeyPart1").Text)
-                  Assert.Equal({"Produit", "V2", "Clé du siège", "Clé provisoire"},
-                               {"ProductNameLabel", "VersionLabel", "ActivationDescriptionLabel", "TemporaryDescriptionLabel"}.Select(Function(n) Ctl(Of Label)(f, n).Text))
-                  Assert.StartsWith("Refusée", Ctl(Of Label)(f, "ActivationStatusLabel").Text)
-                  Assert.EndsWith(New Date(2040, 5, 31).ToShortDateString(), Ctl(Of Label)(f, "TemporaryStatusLabel").Text)
-                  ' La clé temporaire s'ouvre puis se referme (Annuler) ; la permanente s'ouvre et se supprime
-                  Quand("frmCleActivationLN", Sub(c)
-                                                  l_Vues.Add(Partie(c, 1))
-                                                  Ctl(Of Button)(c, "OkButton").PerformClick()
-                                              End Sub)
-                  Ctl(Of Button)(f, "TemporaryActivationButton").PerformClick()
-                  Quand("frmCleActivationLN",
-                        Sub(c)
-                            l_Vues.Add(Partie(c, 1))
-                            l_Confirmation = Message(Sub() Ctl(Of Button)(c, "NextButton").PerformClick())
-                            If c.Visible Then c.Close()
-                        End Sub)
-                  Ctl(Of Button)(f, "ActivationButton").PerformClick()
-                  Assert.False(Ctl(Of Button)(f, "ActivationButton").Visible)
-                  f.Close()
-              End Sub)
-        l_Cles.ShowDialog()
+        Avec_Reponses(Sub() l_Cles.ShowDialog(),
+                      Sub(f)
+                          Assert.Equal(m_Bag.LicenceManager.ClePoste.CP.Split("-"c)(0), Membre(Of Label)(f, "PosteKeyPart1").Text)
+                          Assert.Equal({"Produit", "V2", "Clé du siège", "Clé provisoire"},
+                                       {"ProductNameLabel", "VersionLabel", "ActivationDescriptionLabel", "TemporaryDescriptionLabel"}.Select(Function(n) Membre(Of Label)(f, n).Text))
+                          Assert.StartsWith("Refusée", Membre(Of Label)(f, "ActivationStatusLabel").Text)
+                          Assert.EndsWith(New Date(2040, 5, 31).ToShortDateString(), Membre(Of Label)(f, "TemporaryStatusLabel").Text)
+                          ' La clé temporaire s'ouvre puis se referme (Annuler) ; la permanente s'ouvre et se supprime
+                          Avec_Reponses(Sub() Membre(Of Button)(f, "TemporaryActivationButton").PerformClick(),
+                                        Sub(c)
+                                            l_Vues.Add(Partie(c, 1))
+                                            Membre(Of Button)(c, "OkButton").PerformClick()
+                                        End Sub)
+                          Avec_Reponses(Sub() Membre(Of Button)(f, "ActivationButton").PerformClick(),
+                                        Sub(c)
+                                            l_Vues.Add(Partie(c, 1))
+                                            l_Confirmation = Avec_Reponses(Sub() Membre(Of Button)(c, "NextButton").PerformClick(), Repondre(DialogResult.OK)).Single()
+                                            If c.Visible Then c.Close()
+                                        End Sub)
+                          Assert.False(Membre(Of Button)(f, "ActivationButton").Visible)
+                          f.Close()
+                      End Sub)
         l_Cles.Dispose()
-        If m_Erreur IsNot Nothing Then Throw New Exception(m_Erreur.Message, m_Erreur)
 
         Assert.Equal({Grouper(CLE_2), Grouper(CLE_1)}, l_Vues)
         Assert.NotNull(l_Confirmation)

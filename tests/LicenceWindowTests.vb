@@ -63,27 +63,15 @@ Public Class LicenceWindowTests
         Return True
     End Function
 
-    Private Shared Function Membre(ByVal p_Objet As Object, ByVal p_Nom As String) As Object
-        Dim l_Type As Type = p_Objet.GetType()
-        While l_Type IsNot Nothing
-            Dim l_Prop As PropertyInfo = l_Type.GetProperty(p_Nom, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
-            If l_Prop IsNot Nothing Then Return l_Prop.GetValue(p_Objet)
-            Dim l_Champ As FieldInfo = l_Type.GetField(p_Nom, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
-            If l_Champ IsNot Nothing Then Return l_Champ.GetValue(p_Objet)
-            l_Type = l_Type.BaseType
-        End While
-        Throw New MissingMemberException(p_Nom)
-    End Function
-
     Private ReadOnly Property Grille As CalreVo.Controls.VSDataGridView
         Get
-            Return CType(Membre(m_Form, "ResultsGrid"), CalreVo.Controls.VSDataGridView)
+            Return Membre(Of CalreVo.Controls.VSDataGridView)(m_Form, "ResultsGrid")
         End Get
     End Property
 
     Private ReadOnly Property Controleur As claControleurLicenceNommee
         Get
-            Return CType(Membre(m_Form, "_licenceController"), claControleurLicenceNommee)
+            Return Membre(Of claControleurLicenceNommee)(m_Form, "_licenceController")
         End Get
     End Property
 
@@ -93,62 +81,12 @@ Public Class LicenceWindowTests
         Application.DoEvents()
     End Sub
 
-    ' Réponses aux fenêtres modales qui s'ouvrent pendant p_Action, dans l'ordre : chaque réponse reçoit la fenêtre
-    ' active (dialogue du programme ou boîte de message) ; les textes des boîtes de message sont relevés dans p_Messages.
-    Private Shared Sub Avec_Reponses(ByVal p_Action As Action, ByVal p_Messages As List(Of String), ByVal ParamArray p_Reponses() As Action(Of Form))
-        Dim l_File As New Queue(Of Action(Of Form))(p_Reponses)
-        Dim l_EnCours As New List(Of Form)
-        Dim l_Timer As New Timer With {.Interval = 50}
-        AddHandler l_Timer.Tick,
-            Sub()
-                If l_File.Count = 0 Then Return
-                Dim l_Modale As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso f.Modal AndAlso f.DialogResult = DialogResult.None)
-                If l_Modale Is Nothing OrElse l_EnCours.Contains(l_Modale) Then Return
-                l_EnCours.Add(l_Modale)
-                If p_Messages IsNot Nothing AndAlso l_Modale.GetType().Name = "MessageBoxForm" Then p_Messages.Add(Texte_Message(l_Modale))
-                Dim l_Reponse As Action(Of Form) = l_File.Dequeue()
-                ' hors du Tick : une réponse qui ouvre une autre fenêtre modale laisse le Timer continuer
-                l_Modale.BeginInvoke(Sub()
-                                         Try
-                                             l_Reponse(l_Modale)
-                                         Finally
-                                             l_EnCours.Remove(l_Modale)
-                                         End Try
-                                     End Sub)
-            End Sub
-        l_Timer.Start()
-        Try
-            p_Action()
-        Finally
-            l_Timer.Stop()
-            l_Timer.Dispose()
-        End Try
-        Assert.Empty(l_File)
-    End Sub
-
-    Private Shared Function Texte_Message(ByVal p_Boite As Form) As String
-        Dim l_Champ As FieldInfo = p_Boite.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-        Return If(l_Champ Is Nothing, "", CStr(l_Champ.GetValue(p_Boite)))
-    End Function
-
-    Private Shared Function Repondre(ByVal p_Resultat As DialogResult) As Action(Of Form)
-        Return Sub(f) f.DialogResult = p_Resultat
-    End Function
-
     Private Function Saisir(ByVal p_Nom As String, ByVal p_Texte As String) As Action(Of Form)
-        Return Sub(f) CType(Membre(f, p_Nom), CalreVo.Controls.VSTextBox).BoxText = p_Texte
-    End Function
-
-    Private Function Puis(ByVal ParamArray p_Actions() As Action(Of Form)) As Action(Of Form)
-        Return Sub(f)
-                   For Each l_Action As Action(Of Form) In p_Actions
-                       l_Action(f)
-                   Next
-               End Sub
+        Return Sub(f) Membre(Of CalreVo.Controls.VSTextBox)(f, p_Nom).BoxText = p_Texte
     End Function
 
     Private Function Clic(ByVal p_Nom As String) As Action(Of Form)
-        Return Sub(f) CType(Membre(f, p_Nom), Button).PerformClick()
+        Return Sub(f) Membre(Of Button)(f, p_Nom).PerformClick()
     End Function
 
     Private Function Utilisateurs_Du_Fichier(ByVal p_Path As String) As String()
@@ -173,22 +111,21 @@ Public Class LicenceWindowTests
     <Fact>
     Public Sub Ouvrir_une_licence_protegee_demande_son_mot_de_passe_puis_montre_ses_utilisateurs()
         Dim l_Path As String = Ecrire_Licence("secret")
-        Dim l_Messages As New List(Of String)
 
         Dim l_Ouverte As Boolean = True
-        Avec_Reponses(Sub() l_Ouverte = Ouvrir(l_Path), l_Messages,
+        Dim l_Messages As List(Of String) = Avec_Reponses(Sub() l_Ouverte = Ouvrir(l_Path),
                       Puis(Saisir("PasswordTextBox", "faux"), Clic("OkButton")), Repondre(DialogResult.OK), Clic("CancelButton"))
         Assert.False(l_Ouverte)
         Assert.Equal({"Mot de passe incorrect."}, l_Messages)
         m_Form.Dispose()
 
-        Avec_Reponses(Sub() l_Ouverte = Ouvrir(l_Path), Nothing, Puis(Saisir("PasswordTextBox", "secret"), Clic("OkButton")))
+        Avec_Reponses(Sub() l_Ouverte = Ouvrir(l_Path), Puis(Saisir("PasswordTextBox", "secret"), Clic("OkButton")))
         Assert.True(l_Ouverte)
-        Assert.Equal("7", CStr(CType(Membre(m_Form, "CustomerTextBox"), CalreVo.Controls.VSTextBox).Value))
-        Assert.Equal("Atelier", CType(Membre(m_Form, "LicenceNameTextBox"), CalreVo.Controls.VSTextBox).BoxText)
+        Assert.Equal("7", CStr(Membre(Of CalreVo.Controls.VSTextBox)(m_Form, "CustomerTextBox").Value))
+        Assert.Equal("Atelier", Membre(Of CalreVo.Controls.VSTextBox)(m_Form, "LicenceNameTextBox").BoxText)
         Assert.Equal(2, Grille.Rows.Count)
         ' aucune clé valide : aucune ligne ne peut être ajoutée
-        Assert.False(CType(Membre(m_Form, "ts_btn_Liste_Nouveau"), ToolStripButton).Enabled)
+        Assert.False(Membre(Of ToolStripButton)(m_Form, "ts_btn_Liste_Nouveau").Enabled)
     End Sub
 
     <Fact>
@@ -200,10 +137,10 @@ Public Class LicenceWindowTests
 
         Dim l_DoubleClic As MethodInfo = GetType(DataGridView).GetMethod("OnCellMouseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic)
         Avec_Reponses(Sub() l_DoubleClic.Invoke(Grille, {New DataGridViewCellMouseEventArgs(3, l_Ligne, 1, 1, New MouseEventArgs(MouseButtons.Left, 2, 1, 1, 0))}),
-                      Nothing, Puis(Saisir("NomTextBox", "Dupont"), Saisir("MachineNameTextBox", "PC3"), Clic("OkButton")))
+                      Puis(Saisir("NomTextBox", "Dupont"), Saisir("MachineNameTextBox", "PC3"), Clic("OkButton")))
         Assert.True(Controleur.EstModifie)
 
-        Dim l_Licence As ClaLicenceNommee = CType(Membre(m_Form, "_namedLicence"), ClaLicenceNommee)
+        Dim l_Licence As ClaLicenceNommee = Membre(Of ClaLicenceNommee)(m_Form, "_namedLicence")
         Cliquer(m_Form, "EditButton")
         Assert.False(m_Form.Visible)
         Assert.False(l_Licence.Fichier_charge)
@@ -217,13 +154,13 @@ Public Class LicenceWindowTests
         Assert.True(Ouvrir(l_Path))
         Selectionner(Ligne_De("lmartin"))
 
-        Avec_Reponses(Sub() Cliquer(m_Form, "SaveToolButton"), Nothing, Repondre(DialogResult.No))
+        Avec_Reponses(Sub() Cliquer(m_Form, "SaveToolButton"), Repondre(DialogResult.No))
         Assert.Equal(2, Grille.Rows.Count)
-        Avec_Reponses(Sub() Cliquer(m_Form, "SaveToolButton"), Nothing, Repondre(DialogResult.Yes))
+        Avec_Reponses(Sub() Cliquer(m_Form, "SaveToolButton"), Repondre(DialogResult.Yes))
         Assert.Equal(1, Grille.Rows.Count)
 
         ' fermer : la fenêtre demande d'enregistrer
-        Avec_Reponses(Sub() Cliquer(m_Form, "btn_Fermer"), Nothing, Repondre(DialogResult.Yes))
+        Avec_Reponses(Sub() Cliquer(m_Form, "btn_Fermer"), Repondre(DialogResult.Yes))
         Assert.Equal({"edurand/Durand"}, Utilisateurs_Du_Fichier(l_Path))
     End Sub
 
@@ -234,9 +171,9 @@ Public Class LicenceWindowTests
         Selectionner(Ligne_De("lmartin"))
 
         Dim l_Lignes As Integer = -1
-        Avec_Reponses(Sub() Cliquer(m_Form, "RefreshToolButton"), Nothing,
+        Avec_Reponses(Sub() Cliquer(m_Form, "RefreshToolButton"),
                       Sub(f)
-                          l_Lignes = CType(Membre(f, "mview"), DataView).Count
+                          l_Lignes = Membre(Of DataView)(f, "mview").Count
                           f.Close()
                       End Sub)
         Assert.Equal(4, l_Lignes)
@@ -247,9 +184,9 @@ Public Class LicenceWindowTests
         Dim l_Path As String = Ecrire_Licence(p_Cnx:=1005)
         Assert.True(Ouvrir(l_Path))
 
-        Avec_Reponses(Sub() Cliquer(m_Form, "ReportButton"), Nothing,
+        Avec_Reponses(Sub() Cliquer(m_Form, "ReportButton"),
                       Sub(f)
-                          Dim l_Purge As Button = CType(Membre(f, "PurgeButton"), Button)
+                          Dim l_Purge As Button = Membre(Of Button)(f, "PurgeButton")
                           Assert.True(l_Purge.Enabled)
                           l_Purge.PerformClick()
                           f.Close()
@@ -261,10 +198,10 @@ Public Class LicenceWindowTests
     <Fact>
     Public Sub Nom_de_configuration_obligatoire_puis_renomme()
         Assert.True(Ouvrir(Ecrire_Licence()))
-        Avec_Reponses(Sub() Cliquer(m_Form, "CancelButton"), Nothing,
+        Avec_Reponses(Sub() Cliquer(m_Form, "CancelButton"),
                       Puis(Saisir("NameTextBox", " "), Clic("OkButton")), Repondre(DialogResult.OK),
                       Puis(Saisir("NameTextBox", "Bureau"), Saisir("MemoTextBox", "note"), Clic("OkButton")))
-        Assert.Equal("Bureau", CType(Membre(m_Form, "LicenceNameTextBox"), CalreVo.Controls.VSTextBox).BoxText)
+        Assert.Equal("Bureau", Membre(Of CalreVo.Controls.VSTextBox)(m_Form, "LicenceNameTextBox").BoxText)
         Assert.Equal("note", Controleur.Memo_Configuration)
         Assert.True(Controleur.EstModifie)
     End Sub
@@ -272,8 +209,8 @@ Public Class LicenceWindowTests
     <Fact>
     Public Sub Options_de_la_licence_rendues_au_controleur()
         Assert.True(Ouvrir(Ecrire_Licence()))
-        Avec_Reponses(Sub() Cliquer(m_Form, "OptionsButton"), Nothing,
-                      Puis(Sub(f) CType(Membre(f, "SelectAllCheckBox"), Object).Checked = True, Saisir("SiteTextBox", "Lyon"), Clic("OkButton")))
+        Avec_Reponses(Sub() Cliquer(m_Form, "OptionsButton"),
+                      Puis(Sub(f) Membre(f, "SelectAllCheckBox").Checked = True, Saisir("SiteTextBox", "Lyon"), Clic("OkButton")))
         Assert.True(Controleur.Selectionner_Toutes_Options)
         Assert.Equal("Lyon", Controleur.Site_Par_Defaut)
     End Sub
@@ -281,8 +218,7 @@ Public Class LicenceWindowTests
     <Fact>
     Public Sub Mot_de_passe_change_apres_confirmation_d_au_moins_3_caracteres()
         Assert.True(Ouvrir(Ecrire_Licence()))
-        Dim l_Messages As New List(Of String)
-        Avec_Reponses(Sub() Cliquer(m_Form, "AddButton"), l_Messages,
+        Dim l_Messages As List(Of String) = Avec_Reponses(Sub() Cliquer(m_Form, "AddButton"),
                       Puis(Saisir("PasswordTextBox", "abc"), Saisir("ConfirmTextBox", "abd"), Clic("OkButton")), Repondre(DialogResult.OK),
                       Puis(Saisir("PasswordTextBox", "ab"), Saisir("ConfirmTextBox", "ab"), Clic("OkButton")), Repondre(DialogResult.OK),
                       Puis(Saisir("PasswordTextBox", "abc"), Saisir("ConfirmTextBox", "abc"), Clic("OkButton")))
@@ -294,12 +230,12 @@ Public Class LicenceWindowTests
     <Fact>
     Public Sub Mode_VSW_refuse_un_code_faux()
         Assert.True(Ouvrir(Ecrire_Licence()))
-        Avec_Reponses(Sub() Cliquer(m_Form, "RemoveButton"), Nothing,
+        Avec_Reponses(Sub() Cliquer(m_Form, "RemoveButton"),
                       Puis(Saisir("PasswordTextBox", "1234"), Clic("OkButton")), Repondre(DialogResult.OK))
         Assert.False(Controleur.ModeVSW)
         Assert.False(m_Bag.LicenceManager.Mode_VSW)
         ' la liste des serveurs n'est offerte qu'en mode VSW
-        Assert.False(CType(Membre(m_Form, "ValidateButton"), Button).Visible)
+        Assert.False(Membre(Of Button)(m_Form, "ValidateButton").Visible)
     End Sub
 
     <Fact>
@@ -307,11 +243,11 @@ Public Class LicenceWindowTests
         Dim l_Path As String = Ecrire_Licence(p_Cle:=<Cle CA="A-BCDE" Partie="1" Temporaire="true" DL_Date="2001-01-01T00:00:00"/>)
         Assert.True(Ouvrir(l_Path))
         ' clé temporaire échue : date en rouge
-        Assert.Equal(Color.Red, CType(Membre(m_Form, "ProductTextBox"), CalreVo.Controls.VSTextBox).BoxRoBackColor)
+        Assert.Equal(Color.Red, Membre(Of CalreVo.Controls.VSTextBox)(m_Form, "ProductTextBox").BoxRoBackColor)
 
-        Avec_Reponses(Sub() Cliquer(m_Form, "EditButton"), Nothing, Repondre(DialogResult.Cancel))
+        Avec_Reponses(Sub() Cliquer(m_Form, "EditButton"), Repondre(DialogResult.Cancel))
         Assert.True(m_Form.Visible)
-        Avec_Reponses(Sub() Cliquer(m_Form, "EditButton"), Nothing, Repondre(DialogResult.Yes))
+        Avec_Reponses(Sub() Cliquer(m_Form, "EditButton"), Repondre(DialogResult.Yes))
         Assert.False(m_Form.Visible)
         Assert.Empty(XDocument.Load(l_Path).Root.Element("Cles").Elements())
     End Sub
@@ -324,8 +260,8 @@ Public Class LicenceWindowTests
                                               l_Ouvertes.Add(f.GetType().Name)
                                               f.Close()
                                           End Sub
-        Avec_Reponses(Sub() Cliquer(m_Form, "ImportButton"), Nothing, l_Fermer)
-        Avec_Reponses(Sub() Cliquer(m_Form, "PrintButton"), Nothing, l_Fermer)
+        Avec_Reponses(Sub() Cliquer(m_Form, "ImportButton"), l_Fermer)
+        Avec_Reponses(Sub() Cliquer(m_Form, "PrintButton"), l_Fermer)
         Assert.Equal({"frmClesLicenceNommee", "frmCleActivationLN"}, l_Ouvertes)
     End Sub
 
@@ -333,10 +269,9 @@ Public Class LicenceWindowTests
     Public Sub Export_csv_de_la_grille_par_le_menu_d_export()
         Assert.True(Ouvrir(Ecrire_Licence()))
         Dim l_Fichier As String = Path.Combine(m_Repertoire, "export.csv")
-        Dim l_Item As ToolStripItem = CType(Membre(m_Form, "PrintSplitButton"), ToolStripSplitButton).DropDownItems.Cast(Of ToolStripItem).
+        Dim l_Item As ToolStripItem = Membre(Of ToolStripSplitButton)(m_Form, "PrintSplitButton").DropDownItems.Cast(Of ToolStripItem).
             First(Function(i) i.Tag.Equals(VLA_AppData.eTypeExportFichier.CSV_pointvirgule))
-        Dim l_Messages As New List(Of String)
-        Avec_Reponses(Sub() l_Item.PerformClick(), l_Messages, Enregistrer_Sous(l_Fichier), Repondre(DialogResult.OK))
+        Dim l_Messages As List(Of String) = Avec_Reponses(Sub() l_Item.PerformClick(), Enregistrer_Sous(l_Fichier), Repondre(DialogResult.OK))
         Assert.Equal({"L'exportation est terminée."}, l_Messages)
         Dim l_Lignes() As String = File.ReadAllLines(l_Fichier)
         Assert.Equal(4, l_Lignes.Length)
@@ -381,10 +316,9 @@ Public Class LicenceWindowTests
     <Fact>
     Public Sub Doublon_et_login_vide_refuses_par_la_fiche_utilisateur()
         Assert.True(Ouvrir(Ecrire_Licence()))
-        Dim l_Messages As New List(Of String)
         Dim l_Fiche As New frmDetailLicenceNommee(m_Bag, Controleur)
         l_Fiche.Configurer_Formulaire(VLA_AppData.eModeSaisie.EditionService, Nothing, CInt(Grille.Rows(Ligne_De("edurand")).Cells(Grille.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "Num_Ordre").Index).Value))
-        Avec_Reponses(Sub() l_Fiche.ShowDialog(), l_Messages,
+        Dim l_Messages As List(Of String) = Avec_Reponses(Sub() l_Fiche.ShowDialog(),
                       Puis(Saisir("WindowsNameTextBox", ""), Clic("OkButton")), Repondre(DialogResult.OK),
                       Puis(Saisir("WindowsNameTextBox", "lmartin"), Saisir("MachineNameTextBox", "PC1"), Clic("OkButton")), Repondre(DialogResult.OK),
                       Clic("CancelButton"))

@@ -73,33 +73,13 @@ Public Class MainWindowTests
         Return m_Main
     End Function
 
-    ' Lance p_Action ; la première fenêtre modale de type p_Type qui s'ouvre est fermée (son titre, ou son message, est rendu)
-    Private Shared Function Fermer_Dialogue(ByVal p_Type As String, ByVal p_Action As Action, Optional ByVal p_Pendant As Action = Nothing) As String
-        Dim l_Titre As String = Nothing
-        Dim l_Timer As New Timer With {.Interval = 200}
-        AddHandler l_Timer.Tick, Sub()
-                                     For Each l_Form As Form In Application.OpenForms
-                                         If l_Form.GetType.Name = p_Type AndAlso l_Titre Is Nothing Then
-                                             Dim l_Message As Reflection.FieldInfo = l_Form.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance) ' MessageBox de Mono
-                                             l_Titre = l_Form.Text & " " & If(l_Message Is Nothing, "", CStr(l_Message.GetValue(l_Form)))
-                                             If p_Pendant IsNot Nothing Then p_Pendant()
-                                             l_Form.Close()
-                                             Exit For
-                                         End If
-                                     Next
-                                 End Sub
-        l_Timer.Start()
-        Try
-            p_Action()
-        Finally
-            l_Timer.Dispose()
-        End Try
-        Return l_Titre
-    End Function
-
-    ' Contrôle déclaré Protected dans le concepteur
-    Private Shared Function Controle(Of T)(ByVal p_Form As Form, ByVal p_Nom As String) As T
-        Return CType(p_Form.GetType.GetProperty(p_Nom, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p_Form), T)
+    ' Réponse à une fenêtre modale : elle est du type T ; p_Pendant s'y joue, puis elle se ferme
+    Private Shared Function Fermer(Of T As Form)(Optional ByVal p_Pendant As Action = Nothing) As Action(Of Form)
+        Return Sub(f)
+                   Assert.IsType(Of T)(f)
+                   If p_Pendant IsNot Nothing Then p_Pendant()
+                   f.Close()
+               End Sub
     End Function
 
     Private Shared Sub Saisir_Repertoire(ByVal p_Main As frmMain, ByVal p_Repertoire As String)
@@ -152,11 +132,11 @@ Public Class MainWindowTests
 
         Saisir_Repertoire(l_Main, l_Autre)
         Assert.Equal({"Produit A|1|Site 1|0/0|0/0", "Produit A|2|Site 2|0/0|0/0"}, Lignes(l_Main))
-        Assert.True(Controle(Of ToolStripButton)(l_Main, "ts_btn_Liste_Nouveau").Enabled)
+        Assert.True(Membre(Of ToolStripButton)(l_Main, "ts_btn_Liste_Nouveau").Enabled)
 
         Saisir_Repertoire(l_Main, Path.Combine(m_Racine, "absent"))
         Assert.Equal("Répertoire non trouvé", l_Main.ErrorLabel.Text)
-        Assert.False(Controle(Of ToolStripButton)(l_Main, "ts_btn_Liste_Nouveau").Enabled)
+        Assert.False(Membre(Of ToolStripButton)(l_Main, "ts_btn_Liste_Nouveau").Enabled)
         Assert.False(l_Main.ModifyButton.Enabled)
         Assert.Equal(Drawing.Color.LightSalmon, l_Main.PathTextBox.BoxBackColor)
     End Sub
@@ -181,7 +161,7 @@ Public Class MainWindowTests
 
         GetType(frmMain).GetMethod("LicenceGrid_LeftClick", BindingFlags.NonPublic Or BindingFlags.Instance) _
             .Invoke(l_Main, {l_Main.LicenceGrid, New CalreVo.Controls.VSCellPositionEventArgs(1, 2, 0, 0)})
-        Dim l_ToolTip As ToolTip = CType(GetType(frmMain).GetField("_toolTip", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(l_Main), ToolTip)
+        Dim l_ToolTip As ToolTip = Membre(Of ToolTip)(l_Main, "_toolTip")
         Assert.Equal("Site 9", l_ToolTip.GetToolTip(l_Main.LicenceGrid))
     End Sub
 
@@ -189,10 +169,9 @@ Public Class MainWindowTests
     Public Sub Nouvelle_licence_ouvre_la_saisie_de_cle_puis_recharge_la_liste()
         Dim l_Main As frmMain = Demarrer(m_Licences)
 
-        Dim l_Dialogue As String = Fermer_Dialogue("frmCleActivationLN", Sub() Controle(Of ToolStripButton)(l_Main, "ts_btn_Liste_Nouveau").PerformClick(),
-                                                   Sub() Ecrire_Licence(m_Licences, 3, 4, "Produit A"))
+        Avec_Reponses(Sub() Membre(Of ToolStripButton)(l_Main, "ts_btn_Liste_Nouveau").PerformClick(),
+                      Fermer(Of frmCleActivationLN)(Sub() Ecrire_Licence(m_Licences, 3, 4, "Produit A")))
 
-        Assert.NotNull(l_Dialogue)
         Assert.Single(Lignes(l_Main))
     End Sub
 
@@ -204,10 +183,8 @@ Public Class MainWindowTests
         Dim l_Main As frmMain = Demarrer(m_Licences)
         l_Main.LicenceGrid.CurrentRowIndex = 1
 
-        Dim l_Dialogue As String = Fermer_Dialogue("frmLicenceNommee", Sub() l_Main.ModifyButton.PerformClick(),
-                                                   Sub() Ecrire_Licence(m_Licences, 3, 7, "Produit A"))
+        Avec_Reponses(Sub() l_Main.ModifyButton.PerformClick(), Fermer(Of frmLicenceNommee)(Sub() Ecrire_Licence(m_Licences, 3, 7, "Produit A")))
 
-        Assert.NotNull(l_Dialogue)
         Assert.Equal(4, Lignes(l_Main).Count)
         Assert.Equal(1, l_Main.LicenceGrid.CurrentRowIndex)
     End Sub
@@ -218,7 +195,7 @@ Public Class MainWindowTests
         Dim l_Main As frmMain = Demarrer(m_Licences)
         l_Main.LicenceGrid.CurrentRowIndex = 0
 
-        Dim l_Message As String = Fermer_Dialogue("MessageBoxForm", Sub() l_Main.ModifyButton.PerformClick())
+        Dim l_Message As String = Avec_Reponses(Sub() l_Main.ModifyButton.PerformClick(), Repondre(DialogResult.OK)).Single()
 
         Assert.Contains("0.9.0 va mettre à jour ce fichier de licence", l_Message)
         Assert.DoesNotContain(Application.OpenForms.Cast(Of Form), Function(f) TypeOf f Is frmLicenceNommee)
@@ -254,7 +231,7 @@ Public Class MainWindowTests
     Public Sub A_propos_ouvre_la_boite_a_propos()
         Dim l_Main As frmMain = Demarrer(m_Licences)
 
-        Assert.NotNull(Fermer_Dialogue("frmAProposDe", Sub() l_Main.AboutMenuItem.PerformClick()))
+        Avec_Reponses(Sub() l_Main.AboutMenuItem.PerformClick(), Fermer(Of frmAProposDe)())
     End Sub
 
     <Fact>
@@ -296,7 +273,7 @@ Public Class MainWindowTests
         Assert.True(l_Main.IsDisposed)
 
         l_Main = Demarrer(m_Licences)
-        Controle(Of Button)(l_Main, "btn_Fermer").PerformClick()
+        Membre(Of Button)(l_Main, "btn_Fermer").PerformClick()
         Assert.True(l_Main.IsDisposed)
     End Sub
 

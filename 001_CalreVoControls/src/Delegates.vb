@@ -1,6 +1,4 @@
-''' <summary>
-''' Event handler types of the controls.
-''' </summary>
+' Event handler types of the controls.
 
 Public Delegate Sub VSCellPositionEventHandler(ByVal sender As Object, ByVal e As VSCellPositionEventArgs)
 ''' <summary>

@@ -1,6 +1,4 @@
-''' <summary>
-''' Enumerations shared by the controls of the library.
-''' </summary>
+' Enumerations shared by the controls of the library.
 
 ''' <summary>
 ''' How a numeric box treats the value zero. ZeroYesHide is the default of the boxes, so it is 0.

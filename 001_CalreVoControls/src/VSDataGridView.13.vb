@@ -30,7 +30,7 @@ Partial Public Class VSDataGridView
                             ByVal p_flag_Page As Boolean, ByVal p_Echelle As Single)
         Dim l_State As Drawing2D.GraphicsState
         Dim l_NbLines As Integer = 0
-        Dim l_BreakColumn As Integer = -1
+        Dim l_BreakColumn As VSDataGridViewColumn = Nothing
         Dim l_Value As Object
         Dim l_Row As DataGridViewRow
 
@@ -56,14 +56,7 @@ Partial Public Class VSDataGridView
                 _flag_Break_Detected = False
             End If
 
-            If _flag_Break_Activated OrElse _BreakMappingName.Length > 0 Then
-                For i As Integer = 0 To MyBase.Columns.Count - 1
-                    If MyBase.Columns(i).DataPropertyName = _BreakMappingName OrElse MyBase.Columns(i).Name = _BreakMappingName Then
-                        l_BreakColumn = i
-                        Exit For
-                    End If
-                Next
-            End If
+            If _BreakMappingName.Length > 0 Then l_BreakColumn = f_getColumnbyDatacolumnName(_BreakMappingName)
 
             f_PrintHeaders(p_flag_Page)
 
@@ -79,8 +72,8 @@ Partial Public Class VSDataGridView
                     Exit While
                 End If
 
-                If l_BreakColumn > -1 Then
-                    l_Value = l_Row.Cells(l_BreakColumn).Value
+                If l_BreakColumn IsNot Nothing Then
+                    l_Value = l_Row.Cells(l_BreakColumn.Index).Value
                     If _flag_Break_Detected AndAlso Not f_Tool_ColumnEqual(l_Value, _BreakValue) AndAlso _BreakSumPrinted Then
                         _BreakSumValue = _BreakValue
                         f_PrintBreakSum()

@@ -199,7 +199,7 @@ Partial Class frmCleActivationLN
         Me.NextButton.Name = "cmdOK2"
         Me.NextButton.Size = New System.Drawing.Size(112, 24)
         Me.NextButton.TabIndex = 41
-        Me.NextButton.Text = "Supprimer"
+        Me.NextButton.Text = "Paste"
         '
         'KeyPart1TextBox
         '
@@ -473,7 +473,7 @@ Partial Class frmCleActivationLN
         Me.OkButton.Name = "cmdOK"
         Me.OkButton.Size = New System.Drawing.Size(112, 24)
         Me.OkButton.TabIndex = 2
-        Me.OkButton.Text = "Annuler"
+        Me.OkButton.Text = "OK"
         '
         'CancelButton
         '
@@ -484,7 +484,7 @@ Partial Class frmCleActivationLN
         Me.CancelButton.Name = "lbl_debut_cle4"
         Me.CancelButton.Size = New System.Drawing.Size(112, 24)
         Me.CancelButton.TabIndex = 42
-        Me.CancelButton.Text = "OK"
+        Me.CancelButton.Text = "Annuler"
         '
         'PartSixLabel
         '

@@ -9,7 +9,7 @@ Imports System.Xml.Linq
 ''' </summary>
 Public Class ClaLocalisation
 
-    Public Const LANGUE_DEFAUT As String = "fr-FR"
+    Const LANGUE_DEFAUT As String = "fr-FR"
     Const SECTION_PREFERENCES As String = "preferences"
     Const CLE_LANGUE As String = "Language"
     Const SECTION_MESSAGES As String = "Messages"

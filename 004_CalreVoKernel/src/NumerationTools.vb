@@ -2,7 +2,7 @@
 Public NotInheritable Class NumerationTools
 
     ''' <summary>Alphabet base 32 : chiffres et lettres sans I, L, O, U ('O' saisi vaut '0')</summary>
-    Public Const BASE32_ALPHABET As String = "0123456789ABCDEFGHJKMNPQRSTVWXYZ"
+    Private Const BASE32_ALPHABET As String = "0123456789ABCDEFGHJKMNPQRSTVWXYZ"
 
     Private Sub New()
     End Sub

@@ -88,8 +88,8 @@ Public Class claLicenceManagerServeurLN
         Dim l_Row As dsLicencesNommees.lic_licenceRow = l_Table.Newlic_licenceRow()
         l_Row.Path = p_Licence.Path_SLN
         l_Row(l_Table.Cle_ProduitColumn) = l_Cle_Produit
-        l_Row(l_Table.Id_ProduitColumn) = l_Produit("Id_Produit")
-        l_Row(l_Table.lic_numeroColumn) = p_Licence.LIC_NC
+        l_Row("Id_Produit") = l_Produit("Id_Produit")
+        l_Row("lic_numero") = p_Licence.LIC_NC
         l_Row(l_Table.ILColumn) = p_Licence.LIC_IL
         l_Row(l_Table.VLColumn) = p_Licence.LIC_VL
         l_Row(l_Table.NCColumn) = p_Licence.LIC_NC

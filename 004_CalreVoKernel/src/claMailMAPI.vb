@@ -17,8 +17,7 @@ Public Class claMailMAPI
     ''' <summary>Remet le message au client de messagerie pour que l'utilisateur le complète et l'envoie</summary>
     ''' <returns>Code MAPI : 0 succès, 1 annulé par l'utilisateur, plus de 1 erreur (voir GetLastError)</returns>
     Public Function SendMailPopup(ByVal p_Sujet As String, ByVal p_Texte As String, ByVal p_Attendre As Boolean) As Integer
-        Dim l_code As Integer = Stubs.MapiMailClient.SendMail(p_Sujet, p_Texte, _destinataires, _piecesJointes, _derniereErreur)
-        Return l_code
+        Return Stubs.MapiMailClient.SendMail(p_Sujet, p_Texte, _destinataires, _piecesJointes, _derniereErreur)
     End Function
 
     ''' <summary>Texte de la dernière erreur ("" si aucune)</summary>

@@ -15,7 +15,7 @@ Public Class claXmlIniManager
     Private _chemin As String
 
     ''' <summary>Chemin du fichier de paramètres globaux de l'utilisateur</summary>
-    Friend Shared Function Path_UserFolderGlobal() As String
+    Private Shared Function Path_UserFolderGlobal() As String
         Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), DOSSIER_UTILISATEUR, FICHIER_GLOBAL)
     End Function
 

@@ -50,27 +50,9 @@ Public Class dsLicencesNommees
             Columns.Add("DL_Date", GetType(Date))
         End Sub
 
-        Public ReadOnly Property PathColumn() As DataColumn
-            Get
-                Return Columns("Path")
-            End Get
-        End Property
-
         Public ReadOnly Property Cle_ProduitColumn() As DataColumn
             Get
                 Return Columns("Cle_Produit")
-            End Get
-        End Property
-
-        Public ReadOnly Property Id_ProduitColumn() As DataColumn
-            Get
-                Return Columns("Id_Produit")
-            End Get
-        End Property
-
-        Public ReadOnly Property lic_numeroColumn() As DataColumn
-            Get
-                Return Columns("lic_numero")
             End Get
         End Property
 
@@ -134,10 +116,6 @@ Public Class dsLicencesNommees
             Return GetType(lic_licenceRow)
         End Function
 
-        Protected Overrides Function CreateInstance() As DataTable
-            Return New lic_licenceDataTable
-        End Function
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Rows.GetEnumerator()
         End Function
@@ -169,7 +147,6 @@ Public Class dsLicencesNommees
 
     Public Class Lic_ProduitDataTable
         Inherits DataTable
-        Implements IEnumerable
 
         Public Sub New()
             MyBase.New("Lic_Produit")
@@ -182,12 +159,6 @@ Public Class dsLicencesNommees
         Public ReadOnly Property Cle_ProduitColumn() As DataColumn
             Get
                 Return Columns("Cle_Produit")
-            End Get
-        End Property
-
-        Public ReadOnly Property Id_ProduitColumn() As DataColumn
-            Get
-                Return Columns("Id_Produit")
             End Get
         End Property
 
@@ -212,14 +183,6 @@ Public Class dsLicencesNommees
 
         Protected Overrides Function GetRowType() As Type
             Return GetType(Lic_ProduitRow)
-        End Function
-
-        Protected Overrides Function CreateInstance() As DataTable
-            Return New Lic_ProduitDataTable
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Rows.GetEnumerator()
         End Function
 
     End Class
