@@ -97,13 +97,22 @@ Public Class ControlTests
     <Fact>
     Public Sub VSTextBox_refuse_hors_bornes_et_cache_le_zero()
         Dim l_Box As VSTextBox = Heberger(New VSTextBox With {.BoxDataType = eTextBoxDataType.Integer, .MinValue = 1, .MaxValue = 200})
+        Heberger(New VSUniteTextBox)
         l_Box.BoxText = "50"
 
-        Dim l_Message As String = Avec_Reponses(Sub()
-                                                    Taper(l_Box.Controls(0), "999")
-                                                    Quitter()
-                                                End Sub, Repondre(DialogResult.OK)).Single()
-        Assert.Contains("entre 1", l_Message)
+        ' Tab vers une boîte composée : un seul message (Mono revalidait pour chaque conteneur traversé)
+        Dim l_Messages As New List(Of String)
+        Using l_Fermeur As New Timer With {.Interval = 50, .Enabled = True}
+            AddHandler l_Fermeur.Tick, Sub()
+                                           For Each l_Msg As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso f.DialogResult = DialogResult.None).ToList()
+                                               l_Messages.Add(CStr(Membre(l_Msg, "msgbox_text")))
+                                               l_Msg.DialogResult = DialogResult.OK
+                                           Next
+                                       End Sub
+            Taper(l_Box.Controls(0), "999")
+            m_Form.SelectNextControl(l_Box, True, True, True, True)
+        End Using
+        Assert.Contains("entre 1", l_Messages.Single())
         Assert.False(l_Box.DataEntryValidated)
         Assert.Equal("50", l_Box.BoxText)
 

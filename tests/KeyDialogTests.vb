@@ -147,10 +147,17 @@ Public Class KeyDialogTests
                                        {"ProductNameLabel", "VersionLabel", "ActivationDescriptionLabel", "TemporaryDescriptionLabel"}.Select(Function(n) Membre(Of Label)(f, n).Text))
                           Assert.StartsWith("Refusée", Membre(Of Label)(f, "ActivationStatusLabel").Text)
                           Assert.EndsWith(New Date(2040, 5, 31).ToShortDateString(), Membre(Of Label)(f, "TemporaryStatusLabel").Text)
+                          ' Le titre (produit, nombre de postes) s'écrit : Mono n'écrit rien dans une étiquette plus basse que sa ligne
+                          Dim l_Titre As Label = Membre(Of Label)(f, "TitleLabel")
+                          Using l_Image As New Drawing.Bitmap(l_Titre.Width, l_Titre.Height)
+                              l_Titre.DrawToBitmap(l_Image, l_Titre.ClientRectangle)
+                              Assert.True(Enumerable.Range(0, l_Image.Width).Any(Function(x) l_Image.GetPixel(x, l_Image.Height \ 2) <> l_Image.GetPixel(0, 0)), l_Titre.Text)
+                          End Using
                           ' La clé temporaire s'ouvre puis se referme (Annuler) ; la permanente s'ouvre et se supprime
                           Avec_Reponses(Sub() Membre(Of Button)(f, "TemporaryActivationButton").PerformClick(),
                                         Sub(c)
                                             l_Vues.Add(Partie(c, 1))
+                                            Assert.Contains(New Date(2040, 5, 31).ToShortDateString(), Membre(Of Label)(c, "KeyPart3Label").Text)   ' date de dernier contact
                                             Membre(Of Button)(c, "OkButton").PerformClick()
                                         End Sub)
                           Avec_Reponses(Sub() Membre(Of Button)(f, "ActivationButton").PerformClick(),

@@ -189,6 +189,9 @@ Public Class LicenceWindowTests
                           Dim l_Purge As Button = Membre(Of Button)(f, "PurgeButton")
                           Assert.True(l_Purge.Enabled)
                           l_Purge.PerformClick()
+                          Application.DoEvents()
+                          ' la grille montre le journal relu
+                          Assert.True(Membre(Of DataGrid)(f, "HistoryGrid").VisibleRowCount > 0)
                           f.Close()
                       End Sub,
                       Repondre(DialogResult.Yes), Repondre(DialogResult.OK))
@@ -276,6 +279,29 @@ Public Class LicenceWindowTests
         Dim l_Lignes() As String = File.ReadAllLines(l_Fichier)
         Assert.Equal(4, l_Lignes.Length)
         Assert.Contains(l_Lignes, Function(l) l.Contains("lmartin") AndAlso l.Contains("PC1"))
+    End Sub
+
+    ' Export vers le tableur (Excel) après un dialogue : ni erreur sur la colonne d'en-tête sans valeur, ni totaux
+    ' effacés par Mono (qui désactive la fenêtre pendant le dialogue)
+    <Fact>
+    Public Sub Export_tableur_apres_un_dialogue_avec_ses_lignes_et_ses_totaux()
+        Assert.True(Ouvrir(Ecrire_Licence()))
+        Avec_Reponses(Sub() Cliquer(m_Form, "OptionsButton"), Repondre(DialogResult.Cancel))
+
+        Dim l_Erreurs As New List(Of String)
+        Using l_Timer As New Timer With {.Interval = 100, .Enabled = True}
+            AddHandler l_Timer.Tick, Sub()
+                                         For Each l_Boite As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList
+                                             l_Erreurs.Add(CStr(Membre(l_Boite, "msgbox_text")))
+                                             l_Boite.Close()
+                                         Next
+                                     End Sub
+            Membre(Of ToolStripSplitButton)(m_Form, "PrintSplitButton").PerformButtonClick()
+        End Using
+        Assert.Empty(l_Erreurs)
+        Dim l_Feuille As Stubs.ExcelWorksheet = Stubs.ExcelApplication.Instances.Last().Workbooks(1).Worksheets(1)
+        Assert.Contains("lmartin", {l_Feuille.Cells(6, 3).Value, l_Feuille.Cells(7, 3).Value})
+        Assert.Equal("2 / 0", l_Feuille.Cells(8, 2).Value)
     End Sub
 
     ' Répond à la boîte "Enregistrer sous" de Mono : nom du fichier puis bouton d'enregistrement

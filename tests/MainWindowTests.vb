@@ -135,6 +135,8 @@ Public Class MainWindowTests
         Assert.True(Membre(Of ToolStripButton)(l_Main, "ts_btn_Liste_Nouveau").Enabled)
 
         Saisir_Repertoire(l_Main, Path.Combine(m_Racine, "absent"))
+        l_Main.ActiveControl = l_Main.PathTextBox
+        l_Main.ActiveControl = l_Main.LicenceGrid   ' la touche Tab entre dans la liste vide
         Assert.Equal("Répertoire non trouvé", l_Main.ErrorLabel.Text)
         Assert.False(Membre(Of ToolStripButton)(l_Main, "ts_btn_Liste_Nouveau").Enabled)
         Assert.False(l_Main.ModifyButton.Enabled)
@@ -177,13 +179,14 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub Modifier_ouvre_la_licence_puis_recharge_la_liste_et_garde_la_ligne()
-        Ecrire_Licence(m_Licences, 3, 1, "Produit A")
         Ecrire_Licence(m_Licences, 3, 2, "Produit A")
         Ecrire_Licence(m_Licences, 3, 3, "Produit A")
+        Ecrire_Licence(m_Licences, 3, 4, "Produit A")
         Dim l_Main As frmMain = Demarrer(m_Licences)
-        l_Main.LicenceGrid.CurrentRowIndex = 1
+        l_Main.LicenceGrid.CurrentRowIndex = 0
 
-        Avec_Reponses(Sub() l_Main.ModifyButton.PerformClick(), Fermer(Of frmLicenceNommee)(Sub() Ecrire_Licence(m_Licences, 3, 7, "Produit A")))
+        ' une licence écrite pendant ce temps se range avant la ligne ouverte
+        Avec_Reponses(Sub() l_Main.ModifyButton.PerformClick(), Fermer(Of frmLicenceNommee)(Sub() Ecrire_Licence(m_Licences, 3, 1, "Produit A")))
 
         Assert.Equal(4, Lignes(l_Main).Count)
         Assert.Equal(1, l_Main.LicenceGrid.CurrentRowIndex)

@@ -54,7 +54,8 @@ Public Class frmExample
 
         mnuPrincipal.Items.Add(mnuVue)
         mnuArea.Text = "Affichage"
-        mnuArea.Size = New Size(260, 24)
+        mnuArea.AutoSize = False
+        mnuArea.Size = New Size(280, 24)
         mnuArea.Area(0).Text = "Liste"
         mnuArea.Area(1).Text = "Détail"
         mnuArea.CheckOnClick = True

@@ -229,7 +229,7 @@ Partial Public Class VSDataGridView
                 p_ExcelSheet.Cells(m_StartRow + i + 1, m_ColumnIndex).NumberFormat = "@"
                 p_ExcelSheet.Cells(m_StartRow + i + 1, m_ColumnIndex).value = m_CellValue
 
-                m_ValueType = m_CellValue.GetType()
+                m_ValueType = If(m_CellValue, DBNull.Value).GetType()
                 If m_ValueType Is GetType(Date) Then
                     p_ExcelSheet.Cells(m_StartRow + i + 1, m_ColumnIndex).value = String.Format(m_CellValue, System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern & " " & System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortTimePattern)
                 End If

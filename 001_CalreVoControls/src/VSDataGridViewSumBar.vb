@@ -17,6 +17,7 @@ Public Class VSDataGridViewSumBar
   Private _TextBox() As VSTextBox
   Private _SyntaxError As Boolean
   Private _SuspendUpdate As Boolean = False
+  Private _EnabledChanging As Boolean
   Private _SumBackColor As Color
   Private _SumForeColor As Color
   Private _SumErrorColor As Color
@@ -278,10 +279,21 @@ Public Class VSDataGridViewSumBar
 
   Public Overrides Sub Refresh()
     MyBase.Refresh()
+    ' Mono refreshes a control whose Enabled changes (a modal window disables its owner): the totals stay.
+    If _EnabledChanging Then Exit Sub
 
     ' Rebuilding discards text set by SetSumText and resets every box to "0" until Calculate runs
     ' again.
     f_Init_Boxes()
+  End Sub
+
+  Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
+    _EnabledChanging = True
+    Try
+      MyBase.OnEnabledChanged(e)
+    Finally
+      _EnabledChanging = False
+    End Try
   End Sub
 
   Private Sub f_Calculate(ByVal sender As System.Object, ByVal e As System.EventArgs)

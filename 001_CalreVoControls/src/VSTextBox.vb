@@ -20,6 +20,7 @@ Partial Public Class VSTextBox
     Private _BoxRegex As Regex
 
     Private _DataEntryValidated As Boolean = True
+    Private _Refused As Boolean
     Protected _BoxText As String = ""
     Private _LabelText As String = ""
     Private _LabelAlignment As StringAlignment
@@ -2316,7 +2317,11 @@ Public Shadows Property Rbtn2Enabled() As Boolean
 
         ' Read-only boxes skip validation, so the events below are not raised for them.
         If Not _ReadOnly Then
-            If f_Valider_Saisie(TextBox1.Text, objValue) Then
+            If _Refused Then
+                ' Mono validates the box again for each container that Tab enters after a refusal
+                ' (.NET stops at the first): the refusal already shown stands until this key is done.
+                e.Cancel = True
+            ElseIf f_Valider_Saisie(TextBox1.Text, objValue) Then
                 ' Base validation has already passed here, and the sender is the inner TextBox,
                 ' not this control.
                 RaiseEvent Validating(sender, e)
@@ -2332,6 +2337,8 @@ Public Shadows Property Rbtn2Enabled() As Boolean
                 End If
             Else
                 e.Cancel = True
+                _Refused = True
+                BeginInvoke(New MethodInvoker(Sub() _Refused = False))
             End If
         End If
     End Sub

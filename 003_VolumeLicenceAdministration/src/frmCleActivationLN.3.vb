@@ -53,7 +53,7 @@ Partial Public Class frmCleActivationLN
             End If
 
             If _activationKey.Temporaire Then
-                KeyPart3Label.Text &= _localisation.GetText(0, "FM7_Label_DDL", "Date de dernier contact : ", New String() {_activationKey.DL_Date.ToShortDateString()}) & vbNewLine
+                KeyPart3Label.Text &= _localisation.GetText(0, "FM7_Label_DDL", "Date de dernier contact : {0}", New String() {_activationKey.DL_Date.ToShortDateString()}) & vbNewLine
             Else
                 KeyPart3Label.Text &= _localisation.GetText(0, "FM7_LabelDDL", "", New String() {}) & vbNewLine
             End If

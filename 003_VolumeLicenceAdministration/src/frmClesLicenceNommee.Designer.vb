@@ -84,7 +84,7 @@ Partial Class frmClesLicenceNommee
         Me.TitleLabel.ImeMode = System.Windows.Forms.ImeMode.NoControl
         Me.TitleLabel.Location = New System.Drawing.Point(7, 9)
         Me.TitleLabel.Name = "TitleLabel"
-        Me.TitleLabel.Size = New System.Drawing.Size(505, 16)
+        Me.TitleLabel.Size = New System.Drawing.Size(505, 17)
         Me.TitleLabel.TabIndex = 73
         Me.TitleLabel.Text = ""
         Me.TitleLabel.TextAlign = System.Drawing.ContentAlignment.MiddleCenter

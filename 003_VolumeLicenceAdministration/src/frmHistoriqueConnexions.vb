@@ -407,6 +407,9 @@ Public Class frmHistoriqueConnexions
                 mview.Table = Nothing
                 mlicence_nommee.Lire_Fichier_Journal_Connexions()
                 mview.Table = mlicence_nommee.dt_Cnx
+                ' Mono's DataGrid shows no row after its view changes table: bind it again
+                Me.HistoryGrid.DataSource = Nothing
+                Me.HistoryGrid.DataSource = mview
                 Afficher_Compteur_Lignes(True)
 
                 Me.Cursor = Windows.Forms.Cursors.Default

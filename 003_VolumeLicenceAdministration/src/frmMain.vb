@@ -474,7 +474,7 @@ Public Class frmMain
     Public Sub Grille_Memoriser_Ligne_Courante()
         Dim ldr_LigneCourante As DataRow
 
-        If LicenceGrid.CurrentRowIndex <= 0 Then
+        If LicenceGrid.CurrentRowIndex < 0 Then
             _idProduitCourant = -1
             _numeroLicenceCourant = -1
 
@@ -629,6 +629,8 @@ Public Class frmMain
         'Mono garde sinon l'ancien style de même MappingName à la liaison suivante : on le retire tant que la grille est liée
         If LicenceGrid.TableStyles.Count > 0 Then LicenceGrid.TableStyles.RemoveAt(0)
         LicenceGrid.DataSource = Nothing
+        'Mono garde sinon les colonnes de l'ancienne liste sans ligne (affichées, et l'entrée ou le clavier y lèvent une exception) : une liste vide sans colonne les retire
+        LicenceGrid.DataSource = New DataTable
         _dv_Liste = New DataView
     End Sub
 
