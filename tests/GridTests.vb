@@ -46,7 +46,7 @@ Public Class GridTests
     Private m_Vue As DataView
 
     ' Liste du programme : produit joint par relation, nom coloré, colonnes typées
-    Private Function Grille(Optional ByVal p_Barres As Boolean = False) As VSDataGrid
+    Private Function Grille(Optional ByVal p_Barres As Boolean = False, Optional ByVal p_Table As Boolean = False) As VSDataGrid
         m_Licences = New DataSet("Licences")
         Dim l_Produits As DataTable = m_Licences.Tables.Add("Produit")
         l_Produits.Columns.Add("Id", GetType(Integer))
@@ -82,8 +82,8 @@ Public Class GridTests
         l_Style.GridColumnStyles.AddRange(l_Colonnes)
         l_Grille.TableStyles.Add(l_Style)
         m_Form.Controls.Add(l_Grille)
-        m_Vue = New DataView(l_Licences)
-        l_Grille.DataSource = m_Vue
+        m_Vue = If(p_Table, l_Licences.DefaultView, New DataView(l_Licences))
+        l_Grille.DataSource = If(p_Table, CObj(l_Licences), m_Vue)
         l_Grille.CaptionText = "Licences"
         Montrer()
         Return l_Grille
@@ -113,7 +113,7 @@ Public Class GridTests
         Assert.Equal(12.75D, CDec(l_Sommes(3)))
     End Sub
 
-    ' Un clic sur l'en-tête trie, un clic sur une ligne la sélectionne seule et signale le clic
+    ' Un clic sur l'en-tête trie, un second clic inverse le tri, un clic sur une ligne la sélectionne seule et signale le clic
     <Fact>
     Public Sub Grille_Clics_TrientEtSelectionnent()
         Dim l_Grille As VSDataGrid = Grille()
@@ -124,6 +124,8 @@ Public Class GridTests
         Cliquer(l_Grille, l_Entete.X + 20, l_Entete.Y - 5)
         Assert.Equal("pierre martin", m_Vue(0)("Nom"))
         Assert.Contains("Postes", m_Vue.Sort)
+        Cliquer(l_Grille, l_Entete.X + 20, l_Entete.Y - 5)
+        Assert.Equal("jean dupont", m_Vue(0)("Nom"))
 
         Dim l_Cellule As Rectangle = l_Grille.GetCellBounds(2, 1)
         l_Grille.Select(0)
@@ -132,6 +134,21 @@ Public Class GridTests
         Assert.Equal(2, l_Grille.GetSelection_FirstRowIndex())
         Assert.Equal(2, l_Grille.CurrentRowIndex)
         Assert.Equal(2, l_Clic.Row)
+    End Sub
+
+    ' Table liée (exemple des contrôles), triée sur une colonne sans style (historique des connexions, trié
+    ' sur son ID) : le clic sur l'en-tête trie en croissant, le second en décroissant
+    <Fact>
+    Public Sub Grille_ClicsEntete_TableTrieeSurColonneCachee()
+        Dim l_Grille As VSDataGrid = Grille(p_Table:=True)
+        m_Vue.Table.Columns.Add("ID", GetType(Integer))
+        m_Vue.Sort = "ID DESC"
+        Dim l_Entete As Rectangle = l_Grille.GetCellBounds(0, 2)
+
+        Cliquer(l_Grille, l_Entete.X + 20, l_Entete.Y - 5)
+        Assert.Equal({3, 5, 7}, m_Vue.Cast(Of DataRowView).Select(Function(l) CInt(l("Postes"))))
+        Cliquer(l_Grille, l_Entete.X + 20, l_Entete.Y - 5)
+        Assert.Equal({7, 5, 3}, m_Vue.Cast(Of DataRowView).Select(Function(l) CInt(l("Postes"))))
     End Sub
 
     ' Un en-tête glissé sur un autre déplace la colonne ; la barre de filtre suit

@@ -3077,7 +3077,8 @@ Partial Public Class VSDataGrid
                 RaiseEvent RightClick(Me, pos)
             End If
         Else
-            MyBase.OnMouseDown(e)
+            ' A left press on a column header sorts in f_Sort_Column, not in the base.
+            If Not (e.Button = MouseButtons.Left AndAlso ht.Type = DataGrid.HitTestType.ColumnHeader AndAlso f_Sort_Column(ht.Column)) Then MyBase.OnMouseDown(e)
             If ht.Type = DataGrid.HitTestType.ColumnHeader Then
                 ' Type-ahead then searches the clicked column.
                 f_KeySearch_Init(ht.Column)
@@ -3096,6 +3097,36 @@ Partial Public Class VSDataGrid
             _DragBox = New Rectangle(e.X - _DragSize.Width \ 2, e.Y - _DragSize.Height \ 2, _DragSize.Width, _DragSize.Height)
         End If
     End Sub
+
+    ' Mono's DataGrid keeps the sort arrow of each header in this internal property (No, Ascending, Descending).
+    Private Shared ReadOnly _SortArrow As System.Reflection.PropertyInfo = GetType(DataGridColumnStyle).GetProperty("ArrowDrawingMode", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic)
+
+    ''' <summary>
+    ''' Sorts the list on the column whose header is pressed, as .NET's DataGrid does: ascending, then the
+    ''' other way on the column already sorted. Mono's DataGrid sorts ascending every time (it compares the
+    ''' list's sort descriptor by reference, and a DataView makes a new one each time) and fails when the
+    ''' list is sorted on a column the style doesn't show. Both the grid's and the table style's AllowSorting
+    ''' must allow it. Returns False when the grid shows none of its table styles: the base handles the press.
+    ''' </summary>
+    Private Function f_Sort_Column(ByVal p_Column As Integer) As Boolean
+        Dim l_Style As DataGridTableStyle = Me.TableStyles(GetCurrentTableName())
+        If l_Style Is Nothing OrElse p_Column >= l_Style.GridColumnStyles.Count Then Return False
+        Dim l_List As IBindingList = TryCast(If(Me.ListManager Is Nothing, Nothing, Me.ListManager.List), IBindingList)
+        Dim l_Column As DataGridColumnStyle = l_Style.GridColumnStyles(p_Column)
+        If Not (Me.AllowSorting AndAlso l_Style.AllowSorting) OrElse l_List Is Nothing OrElse Not l_List.SupportsSorting _
+            OrElse l_List.Count = 0 OrElse l_Column.PropertyDescriptor Is Nothing Then Return True
+
+        Dim l_Direction As ListSortDirection = ListSortDirection.Ascending
+        If l_Column.PropertyDescriptor.Equals(l_List.SortProperty) AndAlso l_List.SortDirection = ListSortDirection.Ascending Then l_Direction = ListSortDirection.Descending
+        l_List.ApplySort(l_Column.PropertyDescriptor, l_Direction)
+        If _SortArrow IsNot Nothing Then
+            For Each l_Col As DataGridColumnStyle In l_Style.GridColumnStyles
+                _SortArrow.SetValue(l_Col, [Enum].ToObject(_SortArrow.PropertyType, If(l_Col Is l_Column, l_Direction + 1, 0)))
+            Next
+        End If
+        Me.Refresh()
+        Return True
+    End Function
 
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
         If Not _CancelMouseUpEvent Then MyBase.OnMouseUp(e)
