@@ -26,7 +26,6 @@ Namespace Stubs
         Public Property ScreenUpdating As Boolean = True
         ''' <summary>xlNormal (-4143) until the caller sets another state</summary>
         Public Property WindowState As Integer = -4143
-        Public Property Quitted As Boolean
 
         Public ReadOnly Property Workbooks As ExcelWorkbooks
             Get
@@ -35,7 +34,6 @@ Namespace Stubs
         End Property
 
         Public Sub Quit()
-            Quitted = True
         End Sub
 
     End Class
@@ -68,9 +66,6 @@ Namespace Stubs
             _Sheets.Add(New ExcelWorksheet("Feuil1"))
         End Sub
 
-        Public Property Closed As Boolean
-        Public Property SavedPath As String
-
         ''' <summary>One-based, as in Excel</summary>
         Public ReadOnly Property Worksheets(ByVal index As Integer) As ExcelWorksheet
             Get
@@ -80,11 +75,9 @@ Namespace Stubs
 
         Public Sub SaveAs(ByVal fileName As String)
             File.WriteAllLines(fileName, _Sheets(0).TextLines())
-            SavedPath = fileName
         End Sub
 
         Public Sub Close(Optional ByVal saveChanges As Object = Nothing)
-            Closed = True
         End Sub
 
     End Class

@@ -66,8 +66,6 @@ Namespace Stubs
 
     Public Class OpenOfficeDesktop
 
-        Public Property Terminated As Boolean
-
         Public Function loadComponentFromURL(ByVal url As String, ByVal targetFrameName As String, ByVal searchFlags As Integer, ByVal arguments() As Object) As Object
             If url <> "private:factory/scalc" Then Throw New ArgumentException("Cannot load " & url)
             Dim hidden As Boolean = False
@@ -82,7 +80,6 @@ Namespace Stubs
         End Function
 
         Public Sub Terminate()
-            Terminated = True
         End Sub
 
     End Class
@@ -92,13 +89,10 @@ Namespace Stubs
         Private ReadOnly _Sheets As New OpenOfficeSheets()
         Private ReadOnly _NumberFormats As New OpenOfficeNumberFormats()
         Private ReadOnly _Window As New OpenOfficeWindow()
-        Private _LockCount As Integer
 
         Friend Sub New(ByVal visible As Boolean)
             _Window.Visible = visible
         End Sub
-
-        Public Property Closed As Boolean
 
         Public ReadOnly Property IsVisible As Boolean
             Get
@@ -120,16 +114,10 @@ Namespace Stubs
             Return _NumberFormats
         End Function
 
-        Public Function hasControllersLocked() As Boolean
-            Return _LockCount > 0
-        End Function
-
         Public Sub LockControllers()
-            _LockCount += 1
         End Sub
 
         Public Sub UnlockControllers()
-            If _LockCount > 0 Then _LockCount -= 1
         End Sub
 
         Public Function getCurrentController() As OpenOfficeController
@@ -137,7 +125,6 @@ Namespace Stubs
         End Function
 
         Public Sub close(Optional ByVal deliverOwnership As Boolean = False)
-            Closed = True
         End Sub
 
     End Class

@@ -230,13 +230,20 @@ Public Class GridTests
         End Using
     End Sub
 
-    ' Sans liste liée (premier démarrage du programme), quitter la grille ne lève pas d'erreur
+    ' Sans liste liée (premier démarrage du programme), on quitte la grille : le focus passe au contrôle suivant
     <Fact>
     Public Sub Grille_SansSource_QuitterLaGrille()
         Dim l_Grille As New VSDataGrid With {.Dock = DockStyle.Fill}
-        m_Form.Controls.Add(l_Grille)
+        Dim l_Suivant As New TextBox With {.Dock = DockStyle.Top}
+        Dim l_Quittee As Boolean = False
+        AddHandler l_Grille.Leave, Sub() l_Quittee = True
+        m_Form.Controls.AddRange(New Control() {l_Grille, l_Suivant})
         Montrer()
-        GetType(Control).GetMethod("OnLeave", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(l_Grille, New Object() {EventArgs.Empty})
+        l_Grille.Focus()
+        l_Suivant.Focus()
+        Application.DoEvents()
+        Assert.True(l_Quittee)
+        Assert.Same(l_Suivant, m_Form.ActiveControl)
     End Sub
 
     ' Export vers le tableur : Excel, puis OpenOffice Calc
@@ -449,19 +456,17 @@ Public Class GridTests
         Assert.Equal(1, CInt(m_Sommes.Value(6)))
     End Sub
 
-    ' Exports en fichiers relus : OpenXML (titre, groupes, totaux) et CSV
+    ' Export en fichier relu : OpenXML (titre, groupes, totaux) ; le CSV est exporté par la fenêtre de licence (LicenceWindowTests)
     <Fact>
-    Public Sub Vue_ExportsOpenXmlEtCsv_Relus()
+    Public Sub Vue_ExportOpenXml_Relu()
         Dim l_Vue As VSDataGridView = Vue()
         Dim l_Xlsx As String = Path.Combine(m_Dossier, "licences.xlsx")
-        Dim l_Csv As String = Path.Combine(m_Dossier, "licences.csv")
         l_Vue.Title = "Client : Dupont"
         l_Vue.ClearTitleLine()
         l_Vue.AddTitleLine("Date : 01/01/2024", False)
         l_Vue.Export_Sum_Values = True
 
         Assert.True(l_Vue.ExportOpenXML(l_Xlsx))
-        Assert.True(l_Vue.ExportCSV(l_Csv, ";"))
 
         Using l_Classeur As New ClosedXML.Excel.XLWorkbook(l_Xlsx)
             Dim l_Feuille = l_Classeur.Worksheet("Export")
@@ -471,26 +476,17 @@ Public Class GridTests
             Assert.Equal("jean", l_Feuille.Cell(10, 3).GetString())
             Assert.Equal("3 / 5", l_Feuille.Cell(11, 2).GetString())
         End Using
-        Dim l_Lignes() As String = File.ReadAllLines(l_Csv)
-        Assert.Equal(";Poste;Utilisateur;Compteur;Dernière;J1;J2", l_Lignes(1))
-        Assert.Equal("2;PC-B;paul;5;2024-02-03 11:00:00;False;False", l_Lignes(3))
     End Sub
 
-    ' Export vers le tableur : Excel, puis OpenOffice Calc
+    ' Export vers OpenOffice Calc ; Excel est exporté par la fenêtre de licence (LicenceWindowTests)
     <Fact>
-    Public Sub Vue_ExportTableur_ExcelEtOpenOffice()
+    Public Sub Vue_ExportTableur_OpenOffice()
         Dim l_Vue As VSDataGridView = Vue()
         l_Vue.Title = "Client : Dupont"
         l_Vue.Export_Sum_Values = True
 
-        l_Vue.ExportExcel()
         l_Vue.ExportOpenOffice()
 
-        Dim l_Excel As Stubs.ExcelWorksheet = Stubs.ExcelApplication.Instances.Last().Workbooks(1).Worksheets(1)
-        Assert.Equal("Client : Dupont", l_Excel.Cells(1, 2).Value)
-        Assert.Equal("Poste", l_Excel.Cells(5, 2).Value)
-        Assert.Equal("paul", l_Excel.Cells(7, 3).Value)
-        Assert.Equal("2 / 2", l_Excel.Cells(9, 6).Value)
         Dim l_Calc As Stubs.OpenOfficeSheet = Stubs.OpenOfficeServiceManager.Documents.Last().getSheets().getByIndex(0)
         Assert.Equal("Poste", l_Calc.getCellByPosition(1, 2).String)
         Assert.Equal("paul", l_Calc.getCellByPosition(2, 4).String)

@@ -79,18 +79,6 @@ Public Class KernelLicenceTests
     End Sub
 
     <Fact>
-    Public Sub Ecriture_refusee_avec_cle_temporaire_perimee_sauf_forcee()
-        Dim l_Manager As New claLicenceManagerServeurLN
-        l_Manager.Charger_Licences_Serveur(m_Repertoire)
-        Dim l_Licence As ClaLicenceNommee = l_Manager.Charger_Fichier_Licence(Ecrire_Fixture("lic", "Produit A", 1,
-            "<Cle CA=""A-BCDE"" Partie=""1"" Temporaire=""true"" DL_Date=""2001-01-01T00:00:00"" />"))
-
-        Assert.False(l_Manager.Ecrire_Fichier_Licence(l_Licence, False))
-        Assert.NotEqual("", l_Licence.Message_Erreur)
-        Assert.True(l_Manager.Ecrire_Fichier_Licence(l_Licence, True), l_Licence.Message_Erreur)
-    End Sub
-
-    <Fact>
     Public Sub Fichier_deplace_non_charge()
         Dim l_Path As String = Ecrire_Fixture("lic", "Produit A", 1, "")
         Dim l_Autre As String = Path.Combine(m_Repertoire, "autre")

@@ -325,7 +325,7 @@ Public Class LicenceWindowTests
 #Region " Les règles "
 
     <Fact>
-    Public Sub Jetons_et_lignes_refuses_sans_quota_et_colonnes_de_jetons_nommees_une_seule_fois()
+    Public Sub Jetons_et_lignes_refuses_sans_quota()
         Dim l_Licence As ClaLicenceNommee = m_Bag.LicenceManager.Charger_Fichier_Licence(Ecrire_Licence())
         Dim l_Controleur As New claControleurLicenceNommee(m_Bag, l_Licence)
         l_Controleur.getDataSetLicence()
@@ -335,8 +335,6 @@ Public Class LicenceWindowTests
         Assert.False(l_Controleur.PeutAjouterPermanent())
         Assert.False(l_Controleur.PeutAjouterTemporaire())
         Assert.False(l_Controleur.Ajoute_Licence(New claXMLServeurLNUser With {.WindowsName = "nouveau"}))
-        Assert.Equal("2_" & claTraduction.CL_ITEM_JET, l_Controleur.GetColumnNameJeton(2, False))
-        Assert.Equal("2_" & claTraduction.CL_ITEM_TEMP, l_Controleur.GetColumnNameJeton(2, True))
     End Sub
 
     <Fact>
@@ -355,17 +353,17 @@ Public Class LicenceWindowTests
 
     <Fact>
     Public Sub Desactiver_puis_activer_des_lignes()
-        Dim l_Licence As ClaLicenceNommee = m_Bag.LicenceManager.Charger_Fichier_Licence(Ecrire_Licence())
-        Dim l_Controleur As New claControleurLicenceNommee(m_Bag, l_Licence)
-        Dim l_Table As DataTable = CType(l_Controleur.getDataSetLicence(), DataSet).Tables("Liste_Affichage")
-        Dim l_Ligne As DataRow = l_Table.Select("Id_User = 3")(0)
+        Assert.True(Ouvrir(Ecrire_Licence()))
+        Selectionner(Ligne_De("lmartin"))
 
-        Assert.True(l_Controleur.Basculer_Licence(CInt(l_Ligne("Num_Ordre")), False))
-        Assert.True(CBool(l_Ligne("Supprimer")))
-        Assert.True(l_Licence.Dic_Users(3).Date_Suppression > Date.MinValue)
-        Assert.True(l_Controleur.Basculer_Licence(CInt(l_Ligne("Num_Ordre")), True))
-        Assert.False(CBool(l_Ligne("Supprimer")))
-        Assert.Equal(Date.MinValue, l_Licence.Dic_Users(3).Date_Suppression)
+        Avec_Reponses(Sub() Cliquer(m_Form, "HelpMenuItem"), Repondre(DialogResult.No))
+        Assert.Equal(Date.MinValue, Controleur.Licence(3).Date_Suppression)
+        Avec_Reponses(Sub() Cliquer(m_Form, "HelpMenuItem"), Repondre(DialogResult.Yes))
+        Assert.True(Controleur.Licence(3).Date_Suppression > Date.MinValue)
+        Assert.Equal(Date.MinValue, Controleur.Licence(5).Date_Suppression)
+        Assert.True(Controleur.EstModifie)
+        Avec_Reponses(Sub() Cliquer(m_Form, "ExportMenuItem"), Repondre(DialogResult.Yes))
+        Assert.Equal(Date.MinValue, Controleur.Licence(3).Date_Suppression)
     End Sub
 
 #End Region

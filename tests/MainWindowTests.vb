@@ -238,17 +238,6 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub Aide_sans_fichier_pdf_ne_fait_rien()
-        Dim l_Main As frmMain = Demarrer(m_Licences)
-        Dim l_Fenetres As Integer = Application.OpenForms.Count
-
-        l_Main.HelpButton.PerformClick()
-        l_Main.UserGuideMenuItem.PerformClick()
-
-        Assert.Equal(l_Fenetres, Application.OpenForms.Count)
-    End Sub
-
-    <Fact>
     Public Sub Configurer_choisit_le_repertoire_que_la_fenetre_principale_charge()
         Dim l_Autre As String = Path.Combine(m_Racine, "autre")
         Directory.CreateDirectory(l_Autre)

@@ -464,10 +464,9 @@ Public Class VsDataGridViewColumnHeaderCell
             ' _CurrentBounds, which already excludes it.
             If blnGroupExiste Then HeaderHeightPadding = 30
             Dim textSize As SizeF = MyBase.MeasureTextSize(graphics, CStr(Me.Value), cellStyle.Font, System.Windows.Forms.TextFormatFlags.Default)
-            ' The caption is centred in the clip height below the band. For clip height 55, band
+            ' The caption is centred in the header height below the band. For header height 55, band
             ' 30 and text height 15: y = 30 + (55 − 45) / 2 = 35. Width and height each lose one
-            ' pixel to stay inside the border. The header height stands for the clip height: .NET clips
-            ' header painting to the header strip, Mono passes the whole grid's clip.
+            ' pixel to stay inside the border. (Mono passes the whole grid's clip, not the header strip's.)
             graphics.DrawString(CStr(value), cellStyle.Font, Brushes.Black, New Rectangle(cellBounds.Left + 3, CInt(HeaderHeightPadding + (Me.VSDataGridView.ColumnHeadersHeight - (HeaderHeightPadding + textSize.Height)) / 2), cellBounds.Width - 1, cellBounds.Height - 1), New StringFormat(StringFormatFlags.NoWrap))
 
         End If

@@ -65,7 +65,7 @@ Partial Public Class frmCleActivationLN
             Exit Sub
         End If
 
-        If _licence.LIC_NbParties = 2 AndAlso _activationKey2.Message_Erreur.Length > 0 Then
+        If _activationKey2.Message_Erreur.Length > 0 Then
             KeyPart3Label.Text &= _activationKey2.Message_Erreur & vbCrLf & " " & _localisation.GetText(0, "FM7_LabelModifier", "texte à modifier", New String() {2}) & " "
         End If
     End Sub

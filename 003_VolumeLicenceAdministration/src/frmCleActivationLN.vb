@@ -26,6 +26,33 @@ Partial Public Class frmCleActivationLN
     ''' Stays Nothing if no component was registered, which is why Dispose checks it before use.
     ''' </summary>
     Private _components As System.ComponentModel.IContainer
+    ''' <summary>
+    ''' WithEvents fields move any Handles-bound event handlers to whichever control is assigned, so
+    ''' reassigning one of these fields also moves its handlers.
+    ''' </summary>
+    Friend WithEvents _label2 As Label
+    Friend WithEvents _button2 As Button
+    Friend WithEvents _keyPart1TextBox2 As TextBox
+    Friend WithEvents _keyPart2TextBox2 As TextBox
+    Friend WithEvents _keyPart3TextBox2 As TextBox
+    Friend WithEvents _keyPart4TextBox2 As TextBox
+    Friend WithEvents _keyPart5TextBox2 As TextBox
+    Friend WithEvents _keyPart6TextBox2 As TextBox
+    Friend WithEvents _keyPart7TextBox2 As TextBox
+    Friend WithEvents _keyPart8TextBox2 As TextBox
+    Friend WithEvents _keyPart9TextBox2 As TextBox
+    Friend WithEvents _button3 As Button
+    Friend WithEvents _keyPart10TextBox2 As TextBox
+    Friend WithEvents _button4 As Button
+    Friend WithEvents _label9 As Label
+    Friend WithEvents _label10 As Label
+    Friend WithEvents _label11 As Label
+    Friend WithEvents _label12 As Label
+    Friend WithEvents _button5 As Button
+    Friend WithEvents _button6 As Button
+    Friend WithEvents _label14 As Label
+    Friend WithEvents _label15 As Label
+    Friend WithEvents _label16 As Label
 
 #Region " Variables de la classe "
 

@@ -1,5 +1,3 @@
-Imports VLA_AppData
-
 ''' <summary>Choix du répertoire par défaut des fichiers de licence de tous les produits</summary>
 Public Class frmConfig
 

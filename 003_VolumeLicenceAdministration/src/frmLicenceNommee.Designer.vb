@@ -17,6 +17,27 @@ Partial Class frmLicenceNommee
     'Requise par le Concepteur Windows Form
     Private _components As System.ComponentModel.IContainer
 
+    Friend WithEvents _licenceGrid As CalreVo.Controls.VSDataGridView
+    Friend WithEvents _listToolStrip As System.Windows.Forms.ToolStrip
+    Friend WithEvents _newListButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents _bottomPanel As System.Windows.Forms.Panel
+    Friend WithEvents _closeButton As System.Windows.Forms.Button
+    Friend WithEvents _secondaryPanel As System.Windows.Forms.Panel
+    Friend WithEvents _extraButton As System.Windows.Forms.Button
+    Friend WithEvents _gridSumBar As CalreVo.Controls.VSDataGridViewSumBar
+    Friend WithEvents _codeTextBox As CalreVo.Controls.VSTextBox
+    Friend WithEvents _dateTextBox2 As CalreVo.Controls.VSTextBox
+    Friend WithEvents _commentTextBox As CalreVo.Controls.VSTextBox
+    Friend WithEvents _captionLabel As System.Windows.Forms.Label
+    Friend WithEvents _deleteButton2 As System.Windows.Forms.Button
+    Friend WithEvents _exportToolButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents _cancelButton2 As System.Windows.Forms.Button
+    Friend WithEvents _browseButton As System.Windows.Forms.Button
+    Friend WithEvents _saveButton As System.Windows.Forms.Button
+    Friend WithEvents _infoLabel2 As System.Windows.Forms.Label
+    Friend WithEvents _activateButton As System.Windows.Forms.Button
+    Friend WithEvents _filterTextBox As CalreVo.Controls.VSTextBox
+
     Private _licenceBag As ContextBag
     Private _localisation As CalreVo.Kernel.ClaLocalisation
     Private _licenceManagerServer As CalreVo.Kernel.claLicenceManagerServeurLN

@@ -625,7 +625,7 @@ Public Class frmMain
     End Sub
 
     Private Sub Grille_Initialiser_Vide_Sans_Licence()
-        'pas de source pour la grille on positionne les deux au nothing pour la suprression
+        'pas de source pour la grille : on la délie puis on lui lie une liste vide, et la vue repart à vide pour la suppression
         'Mono garde sinon l'ancien style de même MappingName à la liaison suivante : on le retire tant que la grille est liée
         If LicenceGrid.TableStyles.Count > 0 Then LicenceGrid.TableStyles.RemoveAt(0)
         LicenceGrid.DataSource = Nothing
