@@ -98,7 +98,8 @@ Public Class frmProgression
     End Sub
 
     Private Sub Fermer()
-        Me.Close()
+        ' Mono ignore Close tant qu'une autre fenêtre modale (celle qui exporte) est la fenêtre active : le résultat ferme
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     Private Shared Sub Afficher_Progression(ByVal p_Barre As ProgressBar, ByVal p_Libelle As Label, ByVal p_Valeur As Integer, ByVal p_Texte As String)
