@@ -73,4 +73,15 @@ Public Class HistoryAndProgressTests
         Assert.False(l_Ouverte)
     End Sub
 
+    ' La purge garde les 1000 connexions les plus récentes, montrées d'abord comme à l'ouverture
+    <Fact>
+    Public Sub Purge_garde_les_connexions_les_plus_recentes_d_abord()
+        Dim l_Premiere As Integer
+        Historique(Sub(f)
+                       Membre(Of Button)(f, "PurgeButton").PerformClick()
+                       l_Premiere = CInt(Membre(Of DataView)(f, "mview")(0)("ID"))
+                   End Sub, Repondre(DialogResult.Yes), Repondre(DialogResult.OK))
+        Assert.Equal(1000, l_Premiere)
+    End Sub
+
 End Class

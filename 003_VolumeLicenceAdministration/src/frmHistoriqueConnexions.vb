@@ -407,6 +407,8 @@ Public Class frmHistoriqueConnexions
                 mview.Table = Nothing
                 mlicence_nommee.Lire_Fichier_Journal_Connexions()
                 mview.Table = mlicence_nommee.dt_Cnx
+                ' The view loses its sort with its table: newest first again, as on opening
+                mview.Sort = "ID DESC"
                 ' Mono's DataGrid shows no row after its view changes table: bind it again
                 Me.HistoryGrid.DataSource = Nothing
                 Me.HistoryGrid.DataSource = mview
