@@ -84,4 +84,20 @@ Public Class HistoryAndProgressTests
         Assert.Equal(1000, l_Premiere)
     End Sub
 
+    ' L'export (la fenêtre de progression désactive l'historique) laisse à la barre de filtre ses cases et leur texte
+    <Fact>
+    Public Sub Barre_de_filtre_garde_son_texte_et_filtre_encore_apres_l_export()
+        Historique(Sub(f)
+                       Dim l_Barre As VSDataGridFilterBar = Membre(Of VSDataGridFilterBar)(f, "FilterBar")
+                       l_Barre.SetFilterText(3, "user1")
+                       l_Barre.BuildFilter()
+                       Membre(Of Button)(f, "ExportButton").PerformClick()
+                       Assert.Equal("user1", l_Barre(3))
+
+                       l_Barre.SetFilterText(3, "user2")
+                       l_Barre.BuildFilter()
+                       Assert.Equal(335, Membre(Of DataView)(f, "mview").Count)
+                   End Sub)
+    End Sub
+
 End Class

@@ -18,6 +18,7 @@ Public Class VSDataGridFilterBar
 	Private _SuspendUpdate As Boolean = False
 	Private _TextChanged As Boolean = False
 	Private _KeySensitive As Boolean = False
+	Private _EnabledChanging As Boolean
 	Private Const _ct_Indicateur_erreur As String = " (?)"
 
 	Public Sub New()
@@ -280,7 +281,18 @@ Public Class VSDataGridFilterBar
 
 	Public Overrides Sub Refresh()
 		MyBase.Refresh()
+		' Mono refreshes a control whose Enabled changes (a modal window, even of another thread, disables its owner): the boxes stay.
+		If _EnabledChanging Then Exit Sub
 		f_Init_Boxes()
+	End Sub
+
+	Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
+		_EnabledChanging = True
+		Try
+			MyBase.OnEnabledChanged(e)
+		Finally
+			_EnabledChanging = False
+		End Try
 	End Sub
 
 	Private Sub f_OnTextBoxKeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
