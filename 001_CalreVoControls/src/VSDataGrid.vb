@@ -161,6 +161,7 @@ Partial Public Class VSDataGrid
 
 
     Private _CancelMouseUpEvent As Boolean = False
+    Private _DoubleClickUnreleased As Boolean = False
     Private _DragBox As Rectangle = Rectangle.Empty
     Private _DragSize As Size = SystemInformation.DragSize
     Private _DragSource As VSGridDragEventArgs = Nothing
@@ -3069,7 +3070,10 @@ Partial Public Class VSDataGrid
                     Me.Select(ht.Row)
                 End If
             End If
-            If e.Clicks > 1 Then
+            If e.Clicks > 1 AndAlso Not _DoubleClickUnreleased Then
+                ' Mono counts clicks until a release: when the double-click opens a modal window, its release never
+                ' reaches the grid and the next presses still count 2 until one is released here.
+                _DoubleClickUnreleased = True
                 RaiseEvent DoubleClick(Me, pos)
             ElseIf e.Button = MouseButtons.Left Then
                 RaiseEvent LeftClick(Me, pos)
@@ -3130,6 +3134,7 @@ Partial Public Class VSDataGrid
 
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
         If Not _CancelMouseUpEvent Then MyBase.OnMouseUp(e)
+        _DoubleClickUnreleased = False
         ' Any pending drag ends on button release, whether or not the base handler ran.
         _DragBox = Rectangle.Empty
         _DragSource = Nothing
