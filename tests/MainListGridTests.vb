@@ -62,4 +62,18 @@ Public Class MainListGridTests
         Assert.Equal(2, l_Grille.CurrentRowIndex)
     End Sub
 
+    ' Après un clic sur l'en-tête NC, la colonne jointe peint le produit de chaque ligne à sa nouvelle place
+    <Fact>
+    Public Sub Tri_par_en_tete_le_produit_peint_suit_sa_ligne()
+        Dim l_Grille As VSDataGrid = Liste()
+        Dim l_Peint As New Dictionary(Of Integer, String)
+        AddHandler CType(l_Grille.TableStyles(0).GridColumnStyles(0), VSDataGridTextBoxColumn).CellFormat, Sub(s, e) l_Peint(e.Row) = CStr(l_Grille.Item(e.Row, 0))
+        Dim l_Entete As Rectangle = l_Grille.GetCellBounds(0, 1)
+
+        Cliquer(l_Grille, l_Entete.X + 20, l_Entete.Y - 5)
+
+        Assert.Equal(1, m_Vue(0)("NC"))
+        Assert.Equal("Ancienne version", l_Peint(0))
+    End Sub
+
 End Class

@@ -3128,6 +3128,8 @@ Partial Public Class VSDataGrid
                 _SortArrow.SetValue(l_Col, [Enum].ToObject(_SortArrow.PropertyType, If(l_Col Is l_Column, l_Direction + 1, 0)))
             Next
         End If
+        ' The join columns cache their values by row position: emptied before the repaint, not after it.
+        f_Refresh_Columns()
         Me.Refresh()
         Return True
     End Function
