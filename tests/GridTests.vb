@@ -543,6 +543,27 @@ Public Class GridTests
         Assert.IsType(Of VsDataGridViewDateTimeEditingControl)(l_Vue.EditingControl)
     End Sub
 
+    ' Colonne liste après une autre colonne : l'éditeur s'ouvre sur la valeur de sa propre cellule
+    <Fact>
+    Public Sub Vue_ColonneListe_EditeeApresUneAutreColonne()
+        Dim l_Table As New DataTable("Postes")
+        l_Table.Columns.Add("Nom", GetType(String))
+        l_Table.Columns.Add("Site", GetType(String))
+        l_Table.Rows.Add("Martin", "L")
+        Dim l_Vue As New VSDataGridView With {.Dock = DockStyle.Fill, .ReadOnly = False}
+        m_Form.Controls.Add(l_Vue)
+        l_Vue.AddColumn("Nom", "Nom", eTextBoxColumnType.String, eDataGridViewTypeSaisie.Standard, 100, False)
+        l_Vue.AddColumnComboBox("Site", "Site", eTextBoxColumnType.String, 100, False, New List(Of VSDataGridViewItemDataSource) From {
+            New VSDataGridViewItemDataSource With {.Code = "P", .Libelle = "Paris"},
+            New VSDataGridViewItemDataSource With {.Code = "L", .Libelle = "Lyon"}})
+        l_Vue.Datasource = New DataView(l_Table)
+        Montrer()
+
+        l_Vue.CurrentCell = l_Vue.Rows(0).Cells(1)
+        l_Vue.BeginEdit(False)
+        Assert.Equal("Lyon", l_Vue.EditingControl.Text)
+    End Sub
+
 #End Region
 
 End Class
