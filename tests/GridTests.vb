@@ -564,6 +564,24 @@ Public Class GridTests
         Assert.Equal("Lyon", l_Vue.EditingControl.Text)
     End Sub
 
+    ' Grille éditée par programme : un clic droit sur la cellule courante ouvre le menu sans l'éditeur
+    ' (qui écrirait sa valeur sur celle collée par le menu) ; le double clic ouvre l'éditeur, prêt à la frappe
+    <Fact>
+    Public Sub Vue_EditionAuDoubleClicSeulement()
+        Dim l_Vue As VSDataGridView = Vue()
+        l_Vue.RowSelectionChange(0)
+        l_Vue.CurrentCell = l_Vue.Rows(0).Cells(4)
+        Dim l_Cellule As Rectangle = l_Vue.GetCellDisplayRectangle(4, 0, False)
+        Cliquer(l_Vue, l_Cellule.X + 5, l_Cellule.Y + 5, True)
+        Assert.False(l_Vue.IsCurrentCellInEditMode)
+
+        Dim l_Pos As Integer = ((l_Cellule.Y + 5) << 16) Or (l_Cellule.X + 5)
+        Cursor.Position = l_Vue.PointToScreen(New Point(l_Cellule.X + 5, l_Cellule.Y + 5))
+        Envoyer(l_Vue, &H203, 1, l_Pos)
+        Envoyer(l_Vue, &H202, 0, l_Pos)
+        Assert.True(l_Vue.EditingControl.ContainsFocus)
+    End Sub
+
 #End Region
 
 End Class

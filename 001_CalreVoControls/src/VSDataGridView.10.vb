@@ -278,7 +278,7 @@ Partial Public Class VSDataGridView
   End Function
 
   Public Overloads Function BeginEdit(ByVal p_SelectAll As Boolean) As Boolean
-    MyBase.BeginEdit(p_SelectAll)
+    Return MyBase.BeginEdit(p_SelectAll)
 
   End Function
 

@@ -277,7 +277,11 @@ Partial Public Class VSDataGridView
 
     End Sub
 
-
+    ' Mono begins editing on any click on the current cell; in EditProgrammatically mode only
+    ' BeginEdit does, as in .NET.
+    Protected Overrides Function SetCurrentCellAddressCore(ByVal columnIndex As Integer, ByVal rowIndex As Integer, ByVal setAnchorCellAddress As Boolean, ByVal validateCurrentCell As Boolean, ByVal throughMouseClick As Boolean) As Boolean
+        Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick AndAlso EditMode <> DataGridViewEditMode.EditProgrammatically)
+    End Function
 
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         Dim hti As HitTestInfo
