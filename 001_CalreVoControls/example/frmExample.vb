@@ -39,7 +39,9 @@ Public Class frmExample
     Friend WithEvents pagGrilles As New VSCustomTabPage
     Friend WithEvents pagDiagramme As New VSCustomTabPage
     Friend WithEvents grdLicences As New VSDataGrid
+    Friend WithEvents sumLicences As New VSDataGridSumBar
     Friend WithEvents dgvUtilisateurs As New VSDataGridView
+    Friend WithEvents fltUtilisateurs As New VSDataGridViewFilterBar
     Friend WithEvents dgmLiens As New VSDiagram1
     Friend WithEvents lblStatut As New Label
 
@@ -331,40 +333,82 @@ Public Class frmExample
         Dim dt As New DataTable("Licences")
         dt.Columns.Add("Produit", GetType(String))
         dt.Columns.Add("Postes", GetType(Integer))
-        dt.Rows.Add("Comptabilité", 5)
-        dt.Rows.Add("Paie", 3)
-        dt.Rows.Add("Stocks", 8)
+        dt.Columns.Add("Client", GetType(String))
+        dt.Rows.Add("Comptabilité", 5, "Durand SA")
+        dt.Rows.Add("Paie", 3, "Durand SA")
+        dt.Rows.Add("Stocks", 8, "Martin et Durand")
         Dim style As New DataGridTableStyle
         style.MappingName = "Licences"
         Dim col0 As New VSDataGridTextBoxColumn(0)
         col0.HeaderText = "Produit"
         col0.MappingName = "Produit"
         col0.Width = 150
+        col0.ReadOnly = False
         Dim col1 As New VSDataGridTextBoxColumn(1)
         col1.HeaderText = "Postes"
         col1.MappingName = "Postes"
         col1.ColumnType = eTextBoxColumnType.Integer
         col1.Width = 80
+        col1.ReadOnly = False
+        col1.SumVisible = True
+        Dim col2 As New VSDataGridColorTextBoxColumn(2)
+        col2.HeaderText = "Client"
+        col2.MappingName = "Client"
+        col2.Width = 200
+        col2.ReadOnly = False
         style.GridColumnStyles.Add(col0)
         style.GridColumnStyles.Add(col1)
+        style.GridColumnStyles.Add(col2)
         grdLicences.TableStyles.Add(style)
         grdLicences.DataSource = dt
-        grdLicences.SetBounds(6, 6, 790, 250)
+        grdLicences.SetBounds(6, 6, 790, 220)
         pagGrilles.Controls.Add(grdLicences)
+        pagGrilles.Controls.Add(sumLicences)
+        sumLicences.DataGrid = grdLicences
+        sumLicences.Calculate()
+        AddHandler dt.RowChanged, Sub() sumLicences.Calculate()
 
         Dim du As New DataTable("Utilisateurs")
         du.Columns.Add("Nom", GetType(String))
         du.Columns.Add("Poste", GetType(String))
         du.Columns.Add("Temporaire", GetType(Boolean))
-        du.Rows.Add("Martin", "PC-01", False)
-        du.Rows.Add("Bernard", "PC-02", True)
-        du.Rows.Add("Petit", "PC-03", False)
-        dgvUtilisateurs.AddColumn("Nom", "Nom", eTextBoxColumnType.String, eDataGridViewTypeSaisie.Standard, 150, True)
-        dgvUtilisateurs.AddColumn("Poste", "Poste", eTextBoxColumnType.String, eDataGridViewTypeSaisie.Standard, 100, True)
-        dgvUtilisateurs.AddColumn("Temporaire", "Temporaire", eTextBoxColumnType.Boolean, eDataGridViewTypeSaisie.Standard, 80, True)
+        du.Columns.Add("Site", GetType(String))
+        du.Columns.Add("Profil", GetType(String))
+        du.Columns.Add("Service", GetType(String))
+        du.Columns.Add("Forme", GetType(Integer))
+        du.Rows.Add("Martin", "PC-01", False, "LY", "U", "CO", 0)
+        du.Rows.Add("Bernard", "PC-02", True, "PA", "A", "PA", 1)
+        du.Rows.Add("Petit", "PC-03", False, "LY", "U", "CO", 2)
+        Dim formes As List(Of VSDataGridViewItemDataSource) = Liste("0", "Carré rouge", "1", "Carré vert", "2", "Carré bleu")
+        For i As Integer = 0 To 2
+            formes(i).Image = icbFormes.ImageList.Images(i)
+        Next
+        dgvUtilisateurs.ReadOnly = False
+        dgvUtilisateurs.AllowGridManageCopyPasteCut = True
+        dgvUtilisateurs.AddColumn("Nom", "Nom", eTextBoxColumnType.String, eDataGridViewTypeSaisie.Standard, 110, False)
+        dgvUtilisateurs.AddColumn("Poste", "Poste", eTextBoxColumnType.String, eDataGridViewTypeSaisie.Standard, 80, False)
+        dgvUtilisateurs.AddColumn("Temporaire", "Temporaire", eTextBoxColumnType.Boolean, eDataGridViewTypeSaisie.Standard, 80, False)
+        dgvUtilisateurs.AddColumnComboBox("Site", "Site", eTextBoxColumnType.String, 90, False, Liste("LY", "Lyon", "PA", "Paris"))
+        dgvUtilisateurs.AddColumnList("Profil", "Profil", eTextBoxColumnType.String, 90, False, Liste("U", "Utilisateur", "A", "Administrateur"))
+        dgvUtilisateurs.AddColumnTreeView("Service", "Service", eTextBoxColumnType.String, 110, False, Liste("CO", "Comptabilité", "PA", "Paie"))
+        dgvUtilisateurs.AddColumn("Forme", "Forme", eTextBoxColumnType.Integer, eDataGridViewTypeSaisie.ImageComboBox, 110, False, formes)
         dgvUtilisateurs.DataSource = du
-        dgvUtilisateurs.SetBounds(6, 262, 790, 280)
+        dgvUtilisateurs.SetBounds(6, 285, 790, 255)
         pagGrilles.Controls.Add(dgvUtilisateurs)
+        pagGrilles.Controls.Add(fltUtilisateurs)
+        fltUtilisateurs.DataGridView = dgvUtilisateurs
+    End Sub
+
+    Private Function Liste(ByVal ParamArray p_CodeLibelle() As String) As List(Of VSDataGridViewItemDataSource)
+        Dim l As New List(Of VSDataGridViewItemDataSource)
+        For i As Integer = 0 To p_CodeLibelle.Length - 1 Step 2
+            l.Add(New VSDataGridViewItemDataSource With {.Code = p_CodeLibelle(i), .Libelle = p_CodeLibelle(i + 1)})
+        Next
+        Return l
+    End Function
+
+    Private Sub dgvUtilisateurs_ContextMenuShow(ByVal sender As Object, ByVal e As VSDataGridViewContextMenuEventArg) Handles dgvUtilisateurs.ContextMenuShow
+        e.ContextMenu.Items.Add("Exporter en CSV", Nothing, Sub() lblStatut.Text = "Export CSV : " & dgvUtilisateurs.ExportCSV(IO.Path.Combine(IO.Path.GetTempPath(), "utilisateurs.csv"), ";"))
     End Sub
 
     Private Sub SetUpDiagram()
