@@ -539,6 +539,45 @@ Public Class GridTests
         Assert.IsType(Of VsDataGridViewDateTimeEditingControl)(l_Vue.EditingControl)
     End Sub
 
+    ' Colonne liste après une autre colonne : l'éditeur s'ouvre sur la valeur de sa propre cellule
+    <Fact>
+    Public Sub Vue_ColonneListe_EditeeApresUneAutreColonne()
+        Dim l_Table As New DataTable("Postes")
+        l_Table.Columns.Add("Nom", GetType(String))
+        l_Table.Columns.Add("Site", GetType(String))
+        l_Table.Rows.Add("Martin", "L")
+        Dim l_Vue As New VSDataGridView With {.Dock = DockStyle.Fill, .ReadOnly = False}
+        m_Form.Controls.Add(l_Vue)
+        l_Vue.AddColumn("Nom", "Nom", eTextBoxColumnType.String, eDataGridViewTypeSaisie.Standard, 100, False)
+        l_Vue.AddColumnComboBox("Site", "Site", eTextBoxColumnType.String, 100, False, New List(Of VSDataGridViewItemDataSource) From {
+            New VSDataGridViewItemDataSource With {.Code = "P", .Libelle = "Paris"},
+            New VSDataGridViewItemDataSource With {.Code = "L", .Libelle = "Lyon"}})
+        l_Vue.Datasource = New DataView(l_Table)
+        Montrer()
+
+        l_Vue.CurrentCell = l_Vue.Rows(0).Cells(1)
+        l_Vue.BeginEdit(False)
+        Assert.Equal("Lyon", l_Vue.EditingControl.Text)
+    End Sub
+
+    ' Grille éditée par programme : un clic droit sur la cellule courante ouvre le menu sans l'éditeur
+    ' (qui écrirait sa valeur sur celle collée par le menu) ; le double clic ouvre l'éditeur, prêt à la frappe
+    <Fact>
+    Public Sub Vue_EditionAuDoubleClicSeulement()
+        Dim l_Vue As VSDataGridView = Vue()
+        l_Vue.RowSelectionChange(0)
+        l_Vue.CurrentCell = l_Vue.Rows(0).Cells(4)
+        Dim l_Cellule As Rectangle = l_Vue.GetCellDisplayRectangle(4, 0, False)
+        Cliquer(l_Vue, l_Cellule.X + 5, l_Cellule.Y + 5, True)
+        Assert.False(l_Vue.IsCurrentCellInEditMode)
+
+        Dim l_Pos As Integer = ((l_Cellule.Y + 5) << 16) Or (l_Cellule.X + 5)
+        Cursor.Position = l_Vue.PointToScreen(New Point(l_Cellule.X + 5, l_Cellule.Y + 5))
+        Envoyer(l_Vue, &H203, 1, l_Pos)
+        Envoyer(l_Vue, &H202, 0, l_Pos)
+        Assert.True(l_Vue.EditingControl.ContainsFocus)
+    End Sub
+
 #End Region
 
 End Class
