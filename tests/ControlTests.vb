@@ -559,4 +559,58 @@ Public Class ControlTests
 
 #End Region
 
+#Region " Refus de saisie sous Mono "
+
+    ' Tab comme le clavier le remet : la boîte le passe à son formulaire, qui déplace le focus
+    Private Shared Sub Tab(ByVal p_Ctl As Control)
+        Dim l_Msg As Message = Message.Create(p_Ctl.Handle, &H100, New IntPtr(Keys.Tab), IntPtr.Zero)
+        p_Ctl.PreProcessMessage(l_Msg)
+        Application.DoEvents()
+    End Sub
+
+    ' Refus puis correction : un seul message, même quand le gestionnaire de fenêtres réactive la fenêtre à sa
+    ' fermeture ; le Tab suivant prend la valeur et passe à la boîte suivante sans erreur
+    Private Sub Refus_puis_correction(ByVal p_Saisie As TextBox, ByVal p_Refus As String, ByVal p_Correction As String, ByVal p_Suivante As Control)
+        Dim l_Messages As New List(Of String), l_Erreurs As New List(Of Exception)
+        Dim l_Gestion As Threading.ThreadExceptionEventHandler = Sub(s, e) l_Erreurs.Add(e.Exception)
+        AddHandler Application.ThreadException, l_Gestion
+        Try
+            Using l_Fermeur As New Timer With {.Interval = 50, .Enabled = True}
+                AddHandler l_Fermeur.Tick, Sub()
+                                               For Each l_Msg As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso f.DialogResult = DialogResult.None).ToList()
+                                                   l_Messages.Add(CStr(Membre(l_Msg, "msgbox_text")))
+                                                   l_Msg.DialogResult = DialogResult.OK
+                                               Next
+                                           End Sub
+                Taper(p_Saisie, p_Refus)
+                Tab(p_Saisie)
+                Envoyer(m_Form, &H6, 1, 0)   ' WM_ACTIVATE
+                p_Saisie.SelectAll()
+                Taper(p_Saisie, p_Correction)
+                Tab(p_Saisie)
+            End Using
+        Finally
+            RemoveHandler Application.ThreadException, l_Gestion
+        End Try
+        Assert.Single(l_Messages)
+        Assert.Empty(l_Erreurs)
+        Assert.True(p_Suivante.ContainsFocus)
+    End Sub
+
+    <Fact>
+    Public Sub VSTextBox_valeur_corrigee_apres_un_refus_prise_au_Tab()
+        Dim l_Box As VSTextBox = Heberger(New VSTextBox With {.BoxDataType = eTextBoxDataType.Integer, .MinValue = 1, .MaxValue = 100})
+        Refus_puis_correction(Boite(l_Box), "250", "50", Heberger(New VSUniteTextBox))
+        Assert.Equal("50", l_Box.BoxText)
+    End Sub
+
+    <Fact>
+    Public Sub VSUniteTextBox_valeur_corrigee_apres_un_refus_prise_au_Tab()
+        Dim l_Box As VSUniteTextBox = Heberger(New VSUniteTextBox)
+        Refus_puis_correction(Boite(l_Box), "9h9h9", "2h15", Heberger(New VSDateTimeBox))
+        Assert.Equal(135, l_Box.Valeur)
+    End Sub
+
+#End Region
+
 End Class

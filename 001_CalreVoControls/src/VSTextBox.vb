@@ -20,7 +20,7 @@ Partial Public Class VSTextBox
     Private _BoxRegex As Regex
 
     Private _DataEntryValidated As Boolean = True
-    Private _Refused As Boolean
+    Private _Refused As String
     Protected _BoxText As String = ""
     Private _LabelText As String = ""
     Private _LabelAlignment As StringAlignment
@@ -2184,6 +2184,14 @@ Public Shadows Property Rbtn2Enabled() As Boolean
         End If
     End Sub
 
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        ' After a refusal Mono leaves the box out of the form's active controls, so that the next
+        ' Tab would stay in it: the box is selected again before the key acts.
+        If _Refused IsNot Nothing Then TextBox1.Select()
+        _Refused = Nothing
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
+
     Private Sub TextBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox1.KeyDown
         RaiseEvent KeyDown(Me, e)
         If e.Handled Then Exit Sub
@@ -2317,11 +2325,13 @@ Public Shadows Property Rbtn2Enabled() As Boolean
 
         ' Read-only boxes skip validation, so the events below are not raised for them.
         If Not _ReadOnly Then
-            If _Refused Then
-                ' Mono validates the box again for each container that Tab enters after a refusal
-                ' (.NET stops at the first): the refusal already shown stands until this key is done.
+            If TextBox1.Text.Equals(_Refused) Then
+                ' Mono validates the box again for each container that Tab enters after a refusal,
+                ' and when the window is activated again as the message closes (.NET stops at the
+                ' first): the refusal already shown stands until the next key or a new text.
                 e.Cancel = True
             ElseIf f_Valider_Saisie(TextBox1.Text, objValue) Then
+                f_Oublier_Refus(TextBox1)
                 ' Base validation has already passed here, and the sender is the inner TextBox,
                 ' not this control.
                 RaiseEvent Validating(sender, e)
@@ -2337,10 +2347,28 @@ Public Shadows Property Rbtn2Enabled() As Boolean
                 End If
             Else
                 e.Cancel = True
-                _Refused = True
-                BeginInvoke(New MethodInvoker(Sub() _Refused = False))
+                _Refused = TextBox1.Text
             End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Mono: a container (a box made of several controls) that focus was entering when a box
+    ''' refused its entry keeps that box's TextBox as its active control, and focusing the
+    ''' container later throws "Cannot activate invisible or disabled control". Once the entry
+    ''' is taken, every such container of the form forgets it.
+    ''' </summary>
+    Friend Shared Sub f_Oublier_Refus(ByVal p_Saisie As TextBox)
+        Dim l_Controles As New Stack(Of Control)({p_Saisie.TopLevelControl})
+        Do While l_Controles.Count > 0
+            Dim l_Ctl As Control = l_Controles.Pop()
+            If TypeOf l_Ctl Is ContainerControl AndAlso CType(l_Ctl, ContainerControl).ActiveControl Is p_Saisie AndAlso Not l_Ctl.Contains(p_Saisie) Then
+                GetType(ContainerControl).GetField("active_control", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(l_Ctl, Nothing)
+            End If
+            For Each l_Enfant As Control In l_Ctl.Controls
+                l_Controles.Push(l_Enfant)
+            Next
+        Loop
     End Sub
 
     Private Sub TextBox1_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.Validated

@@ -20,6 +20,7 @@ Public Class VSUniteTextBox
     Private _BoxFormat As String = ""
     Private _BoxRegex(3) As Regex
     Private _DataEntryValidated As Boolean = True
+    Private _Refused As String
     Protected _BoxText As String = ""
     Private _LabelText As String = ""
     Private _LabelAlignment As StringAlignment
@@ -1972,7 +1973,12 @@ Public Class VSUniteTextBox
         ' The control's own check comes first. The Validating event follows, then ValidatingValue
         ' with the parsed value, and any of them can cancel the focus change.
         If Not _ReadOnly Then
-            If f_Valider_Saisie(txt_Texte.Text, oValue) = True Then
+            If txt_Texte.Text.Equals(_Refused) Then
+                ' Mono validates again after a refusal, as VSTextBox tells: the refusal already shown
+                ' stands until the next key or a new text.
+                e.Cancel = True
+            ElseIf f_Valider_Saisie(txt_Texte.Text, oValue) = True Then
+                VSTextBox.f_Oublier_Refus(txt_Texte)
                 RaiseEvent Validating(sender, e)
                 If Not e.Cancel Then
                     Dim args As New VSCancelEventArgs(e.Cancel, oValue)
@@ -1981,10 +1987,18 @@ Public Class VSUniteTextBox
                 End If
             Else
                 e.Cancel = True
+                _Refused = txt_Texte.Text
             End If
         End If
 
     End Sub
+
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        ' As in VSTextBox: after a refusal the box is selected again before the key acts.
+        If _Refused IsNot Nothing Then txt_Texte.Select()
+        _Refused = Nothing
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
 
     Private Sub TextBox1_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txt_Texte.Validated
         If Not _ReadOnly Then
