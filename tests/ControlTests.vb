@@ -559,7 +559,7 @@ Public Class ControlTests
 
 #End Region
 
-#Region " Refus de saisie sous Mono "
+#Region " Sous Mono "
 
     ' Tab comme le clavier le remet : la boîte le passe à son formulaire, qui déplace le focus
     Private Shared Sub Tab(ByVal p_Ctl As Control)
@@ -609,6 +609,22 @@ Public Class ControlTests
         Dim l_Box As VSUniteTextBox = Heberger(New VSUniteTextBox)
         Refus_puis_correction(Boite(l_Box), "9h9h9", "2h15", Heberger(New VSDateTimeBox))
         Assert.Equal(135, l_Box.Valeur)
+    End Sub
+
+    <Fact>
+    Public Sub VSDateTimeBox_menu_des_heures_montre_chaque_creneau()
+        Dim l_Box As VSDateTimeBox = Heberger(New VSDateTimeBox With {.BoxDataType = eDateTimeBoxDataType.DateTime})
+        l_Box.AddPlage(New VSTimeSlot(New TimeSpan(8, 0, 0), New TimeSpan(12, 0, 0)))
+        l_Box.AddPlage(New VSTimeSlot(New TimeSpan(14, 0, 0), New TimeSpan(18, 0, 0)))
+        l_Box.BoxDate = New Date(2024, 3, 15, 9, 30, 0)
+        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(l_Box, "_TimeBtnBounds")
+        Boite(l_Box, 1).Focus()
+        Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2)
+        Dim l_Menu As ContextMenuStrip = Membre(Of ContextMenuStrip)(l_Box, "_cms_Heure")
+        Dim l_Dernier As ToolStripItem = l_Menu.Items(l_Menu.Items.Count - 1)
+        Assert.True(l_Menu.ClientRectangle.Contains(l_Dernier.Bounds))
+        Cliquer(l_Menu, l_Dernier.Bounds.X + 5, l_Dernier.Bounds.Y + 5)
+        Assert.Equal(New Date(2024, 3, 15, 18, 0, 0), l_Box.BoxDate)
     End Sub
 
 #End Region

@@ -52,7 +52,6 @@ Partial Class VSDateTimeBox
         'cms_Heure
         '
         Me.cms_Heure.AutoSize = False
-        Me.cms_Heure.MaximumSize = New System.Drawing.Size(500, 200)
         Me.cms_Heure.Name = "ContextMenuStrip1"
         Me.cms_Heure.ShowImageMargin = False
         Me.cms_Heure.ShowItemToolTips = False
