@@ -627,6 +627,31 @@ Public Class ControlTests
         Assert.Equal(New Date(2024, 3, 15, 18, 0, 0), l_Box.BoxDate)
     End Sub
 
+    <Fact>
+    Public Sub VSPhoneTextBox_pays_choisi_dans_la_liste_apres_effacement()
+        Dim l_Pays As New DataTable()
+        For Each l_Col As String In {"cod_pays", "lib_pays", "indicatif", "masque"}
+            l_Pays.Columns.Add(l_Col)
+        Next
+        l_Pays.Columns.Add("nb_digits_min", GetType(Integer))
+        l_Pays.Columns.Add("nb_digits_max", GetType(Integer))
+        l_Pays.PrimaryKey = {l_Pays.Columns(0)}
+        l_Pays.Rows.Add("FR", "France", "33", "(0)# ## ## ## ##", 9, 10)
+        l_Pays.Rows.Add("BE", "Belgique", "32", "", 8, 9)
+        Dim l_Box As VSPhoneTextBox = Heberger(New VSPhoneTextBox With {.CountryTable = l_Pays, .DefaultCountryCode = "FR", .RbtnVisible = True, .BoxText = "0123456789"})
+        Boite(l_Box).Focus()
+        Boite(l_Box).SelectAll()
+        Taper(Boite(l_Box), vbBack)
+        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(l_Box, "_RbtnBounds")
+        Avec_Reponses(Sub() Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2),
+                      Puis(Sub(f) f.Controls.OfType(Of ListBox).Single().SelectedItem = "Belgique (32)", Repondre(DialogResult.OK)))
+        Envoyer(m_Form, &H6, 1, 0)   ' WM_ACTIVATE, quand la liste se ferme
+        Assert.Equal("+32 ", Boite(l_Box).Text)
+        Taper(Boite(l_Box), "25123456")
+        Quitter()
+        Assert.Equal("+32 25123456", Boite(l_Box).Text)
+    End Sub
+
 #End Region
 
 End Class

@@ -2192,6 +2192,14 @@ Public Shadows Property Rbtn2Enabled() As Boolean
         Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
 
+    ' Mono validates the box again each time its window is activated (a dialog or message closes),
+    ' unless the box, as the form's active control, is focused: it is while its TextBox is.
+    Public Overrides ReadOnly Property Focused As Boolean
+        Get
+            Return MyBase.Focused OrElse TextBox1.Focused
+        End Get
+    End Property
+
     Private Sub TextBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox1.KeyDown
         RaiseEvent KeyDown(Me, e)
         If e.Handled Then Exit Sub
