@@ -652,6 +652,21 @@ Public Class ControlTests
         Assert.Equal("+32 25123456", Boite(l_Box).Text)
     End Sub
 
+    <Fact>
+    Public Sub VSTreeView_multi_selection_lisible_hors_focus()
+        Dim l_Arbre As VSTreeView = Heberger(New VSTreeView With {.EnableMultiSelection = True}, 100)
+        Dim l_A As TreeNode = l_Arbre.Nodes.Add("Licences"), l_B As TreeNode = l_Arbre.Nodes.Add("Journaux")
+        Cliquer(l_Arbre, l_A.Bounds.X + 2, l_A.Bounds.Y + 2)
+        Ctrl(True)
+        Try
+            Cliquer(l_Arbre, l_B.Bounds.X + 2, l_B.Bounds.Y + 2)
+        Finally
+            Ctrl(False)
+        End Try
+        Quitter()
+        Assert.NotEqual(0, Encre(Ecran(l_Arbre), l_B.Bounds))
+    End Sub
+
 #End Region
 
 End Class

@@ -187,7 +187,9 @@ Partial Public Class VSTreeView
             ' node does not record the highlight as its original color.
             If Node.TreeView Is Nothing = False AndAlso _SelectedNodesColor.ContainsKey(Node.FullPath) = False Then _SelectedNodesColor.Add(Node.FullPath, Node.BackColor)
             Node.BackColor = System.Drawing.SystemColors.Highlight
-            Node.ForeColor = System.Drawing.SystemColors.HighlightText
+            ' Mono paints the tree's own selected node on the tree's back color while the tree is
+            ' not focused: that node keeps the tree's text color, or it turned blank.
+            Node.ForeColor = If(Node Is MyBase.SelectedNode, Me.ForeColor, System.Drawing.SystemColors.HighlightText)
         Next
     End Sub
     Protected Sub f_RemovePaintFromNodes()
