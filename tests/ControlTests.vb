@@ -559,4 +559,114 @@ Public Class ControlTests
 
 #End Region
 
+#Region " Sous Mono "
+
+    ' Tab comme le clavier le remet : la boîte le passe à son formulaire, qui déplace le focus
+    Private Shared Sub Tab(ByVal p_Ctl As Control)
+        Dim l_Msg As Message = Message.Create(p_Ctl.Handle, &H100, New IntPtr(Keys.Tab), IntPtr.Zero)
+        p_Ctl.PreProcessMessage(l_Msg)
+        Application.DoEvents()
+    End Sub
+
+    ' Refus puis correction : un seul message, même quand le gestionnaire de fenêtres réactive la fenêtre à sa
+    ' fermeture ; le Tab suivant prend la valeur et passe à la boîte suivante sans erreur
+    Private Sub Refus_puis_correction(ByVal p_Saisie As TextBox, ByVal p_Refus As String, ByVal p_Correction As String, ByVal p_Suivante As Control)
+        Dim l_Messages As New List(Of String), l_Erreurs As New List(Of Exception)
+        Dim l_Gestion As Threading.ThreadExceptionEventHandler = Sub(s, e) l_Erreurs.Add(e.Exception)
+        AddHandler Application.ThreadException, l_Gestion
+        Try
+            Using l_Fermeur As New Timer With {.Interval = 50, .Enabled = True}
+                AddHandler l_Fermeur.Tick, Sub()
+                                               For Each l_Msg As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso f.DialogResult = DialogResult.None).ToList()
+                                                   l_Messages.Add(CStr(Membre(l_Msg, "msgbox_text")))
+                                                   l_Msg.DialogResult = DialogResult.OK
+                                               Next
+                                           End Sub
+                Taper(p_Saisie, p_Refus)
+                Tab(p_Saisie)
+                Envoyer(m_Form, &H6, 1, 0)   ' WM_ACTIVATE
+                p_Saisie.SelectAll()
+                Taper(p_Saisie, p_Correction)
+                Tab(p_Saisie)
+            End Using
+        Finally
+            RemoveHandler Application.ThreadException, l_Gestion
+        End Try
+        Assert.Single(l_Messages)
+        Assert.Empty(l_Erreurs)
+        Assert.True(p_Suivante.ContainsFocus)
+    End Sub
+
+    <Fact>
+    Public Sub VSTextBox_valeur_corrigee_apres_un_refus_prise_au_Tab()
+        Dim l_Box As VSTextBox = Heberger(New VSTextBox With {.BoxDataType = eTextBoxDataType.Integer, .MinValue = 1, .MaxValue = 100})
+        Refus_puis_correction(Boite(l_Box), "250", "50", Heberger(New VSUniteTextBox))
+        Assert.Equal("50", l_Box.BoxText)
+    End Sub
+
+    <Fact>
+    Public Sub VSUniteTextBox_valeur_corrigee_apres_un_refus_prise_au_Tab()
+        Dim l_Box As VSUniteTextBox = Heberger(New VSUniteTextBox)
+        Refus_puis_correction(Boite(l_Box), "9h9h9", "2h15", Heberger(New VSDateTimeBox))
+        Assert.Equal(135, l_Box.Valeur)
+    End Sub
+
+    <Fact>
+    Public Sub VSDateTimeBox_menu_des_heures_montre_chaque_creneau()
+        Dim l_Box As VSDateTimeBox = Heberger(New VSDateTimeBox With {.BoxDataType = eDateTimeBoxDataType.DateTime})
+        l_Box.AddPlage(New VSTimeSlot(New TimeSpan(8, 0, 0), New TimeSpan(12, 0, 0)))
+        l_Box.AddPlage(New VSTimeSlot(New TimeSpan(14, 0, 0), New TimeSpan(18, 0, 0)))
+        l_Box.BoxDate = New Date(2024, 3, 15, 9, 30, 0)
+        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(l_Box, "_TimeBtnBounds")
+        Boite(l_Box, 1).Focus()
+        Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2)
+        Dim l_Menu As ContextMenuStrip = Membre(Of ContextMenuStrip)(l_Box, "_cms_Heure")
+        Dim l_Dernier As ToolStripItem = l_Menu.Items(l_Menu.Items.Count - 1)
+        Assert.True(l_Menu.ClientRectangle.Contains(l_Dernier.Bounds))
+        Cliquer(l_Menu, l_Dernier.Bounds.X + 5, l_Dernier.Bounds.Y + 5)
+        Assert.Equal(New Date(2024, 3, 15, 18, 0, 0), l_Box.BoxDate)
+    End Sub
+
+    <Fact>
+    Public Sub VSPhoneTextBox_pays_choisi_dans_la_liste_apres_effacement()
+        Dim l_Pays As New DataTable()
+        For Each l_Col As String In {"cod_pays", "lib_pays", "indicatif", "masque"}
+            l_Pays.Columns.Add(l_Col)
+        Next
+        l_Pays.Columns.Add("nb_digits_min", GetType(Integer))
+        l_Pays.Columns.Add("nb_digits_max", GetType(Integer))
+        l_Pays.PrimaryKey = {l_Pays.Columns(0)}
+        l_Pays.Rows.Add("FR", "France", "33", "(0)# ## ## ## ##", 9, 10)
+        l_Pays.Rows.Add("BE", "Belgique", "32", "", 8, 9)
+        Dim l_Box As VSPhoneTextBox = Heberger(New VSPhoneTextBox With {.CountryTable = l_Pays, .DefaultCountryCode = "FR", .RbtnVisible = True, .BoxText = "0123456789"})
+        Boite(l_Box).Focus()
+        Boite(l_Box).SelectAll()
+        Taper(Boite(l_Box), vbBack)
+        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(l_Box, "_RbtnBounds")
+        Avec_Reponses(Sub() Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2),
+                      Puis(Sub(f) f.Controls.OfType(Of ListBox).Single().SelectedItem = "Belgique (32)", Repondre(DialogResult.OK)))
+        Envoyer(m_Form, &H6, 1, 0)   ' WM_ACTIVATE, quand la liste se ferme
+        Assert.Equal("+32 ", Boite(l_Box).Text)
+        Taper(Boite(l_Box), "25123456")
+        Quitter()
+        Assert.Equal("+32 25123456", Boite(l_Box).Text)
+    End Sub
+
+    <Fact>
+    Public Sub VSTreeView_multi_selection_lisible_hors_focus()
+        Dim l_Arbre As VSTreeView = Heberger(New VSTreeView With {.EnableMultiSelection = True}, 100)
+        Dim l_A As TreeNode = l_Arbre.Nodes.Add("Licences"), l_B As TreeNode = l_Arbre.Nodes.Add("Journaux")
+        Cliquer(l_Arbre, l_A.Bounds.X + 2, l_A.Bounds.Y + 2)
+        Ctrl(True)
+        Try
+            Cliquer(l_Arbre, l_B.Bounds.X + 2, l_B.Bounds.Y + 2)
+        Finally
+            Ctrl(False)
+        End Try
+        Quitter()
+        Assert.NotEqual(0, Encre(Ecran(l_Arbre), l_B.Bounds))
+    End Sub
+
+#End Region
+
 End Class
