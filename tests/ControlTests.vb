@@ -176,8 +176,8 @@ Public Class ControlTests
         Assert.Equal(195, l_Box.BoxDuration)
     End Sub
 
-    <Fact>
-    Public Sub VSPhoneTextBox_formate_selon_le_pays()
+    ' Table des pays de VSPhoneTextBox : la France et un autre pays
+    Private Shared Function Table_Pays(ByVal p_Autre() As Object) As DataTable
         Dim l_Pays As New DataTable()
         For Each l_Col As String In {"cod_pays", "lib_pays", "indicatif", "masque"}
             l_Pays.Columns.Add(l_Col)
@@ -186,7 +186,13 @@ Public Class ControlTests
         l_Pays.Columns.Add("nb_digits_max", GetType(Integer))
         l_Pays.PrimaryKey = {l_Pays.Columns(0)}
         l_Pays.Rows.Add("FR", "France", "33", "(0)# ## ## ## ##", 9, 10)
-        l_Pays.Rows.Add("CH", "Suisse", "41", "", 9, 9)
+        l_Pays.Rows.Add(p_Autre)
+        Return l_Pays
+    End Function
+
+    <Fact>
+    Public Sub VSPhoneTextBox_formate_selon_le_pays()
+        Dim l_Pays As DataTable = Table_Pays({"CH", "Suisse", "41", "", 9, 9})
         Dim l_Box As VSPhoneTextBox = Heberger(New VSPhoneTextBox With {.CountryTable = l_Pays, .DefaultCountryCode = "FR"})
         Taper(Boite(l_Box), "0123456789")
         Quitter()
@@ -629,15 +635,7 @@ Public Class ControlTests
 
     <Fact>
     Public Sub VSPhoneTextBox_pays_choisi_dans_la_liste_apres_effacement()
-        Dim l_Pays As New DataTable()
-        For Each l_Col As String In {"cod_pays", "lib_pays", "indicatif", "masque"}
-            l_Pays.Columns.Add(l_Col)
-        Next
-        l_Pays.Columns.Add("nb_digits_min", GetType(Integer))
-        l_Pays.Columns.Add("nb_digits_max", GetType(Integer))
-        l_Pays.PrimaryKey = {l_Pays.Columns(0)}
-        l_Pays.Rows.Add("FR", "France", "33", "(0)# ## ## ## ##", 9, 10)
-        l_Pays.Rows.Add("BE", "Belgique", "32", "", 8, 9)
+        Dim l_Pays As DataTable = Table_Pays({"BE", "Belgique", "32", "", 8, 9})
         Dim l_Box As VSPhoneTextBox = Heberger(New VSPhoneTextBox With {.CountryTable = l_Pays, .DefaultCountryCode = "FR", .RbtnVisible = True, .BoxText = "0123456789"})
         Boite(l_Box).Focus()
         Boite(l_Box).SelectAll()
