@@ -94,6 +94,18 @@ Public Class ControlTests
         Assert.Equal(1, l_Clic)
     End Sub
 
+    ' Ferme chaque boîte de message dès qu'elle s'ouvre, tant que le minuteur rendu vit, et note son texte
+    Private Shared Function Fermer_Les_Messages(ByVal p_Messages As List(Of String)) As Timer
+        Dim l_Fermeur As New Timer With {.Interval = 50, .Enabled = True}
+        AddHandler l_Fermeur.Tick, Sub()
+                                       For Each l_Msg As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso f.DialogResult = DialogResult.None).ToList()
+                                           p_Messages.Add(CStr(Membre(l_Msg, "msgbox_text")))
+                                           l_Msg.DialogResult = DialogResult.OK
+                                       Next
+                                   End Sub
+        Return l_Fermeur
+    End Function
+
     <Fact>
     Public Sub VSTextBox_refuse_hors_bornes_et_cache_le_zero()
         Dim l_Box As VSTextBox = Heberger(New VSTextBox With {.BoxDataType = eTextBoxDataType.Integer, .MinValue = 1, .MaxValue = 200})
@@ -102,13 +114,7 @@ Public Class ControlTests
 
         ' Tab vers une boîte composée : un seul message (Mono revalidait pour chaque conteneur traversé)
         Dim l_Messages As New List(Of String)
-        Using l_Fermeur As New Timer With {.Interval = 50, .Enabled = True}
-            AddHandler l_Fermeur.Tick, Sub()
-                                           For Each l_Msg As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso f.DialogResult = DialogResult.None).ToList()
-                                               l_Messages.Add(CStr(Membre(l_Msg, "msgbox_text")))
-                                               l_Msg.DialogResult = DialogResult.OK
-                                           Next
-                                       End Sub
+        Using Fermer_Les_Messages(l_Messages)
             Taper(l_Box.Controls(0), "999")
             m_Form.SelectNextControl(l_Box, True, True, True, True)
         End Using
@@ -581,13 +587,7 @@ Public Class ControlTests
         Dim l_Gestion As Threading.ThreadExceptionEventHandler = Sub(s, e) l_Erreurs.Add(e.Exception)
         AddHandler Application.ThreadException, l_Gestion
         Try
-            Using l_Fermeur As New Timer With {.Interval = 50, .Enabled = True}
-                AddHandler l_Fermeur.Tick, Sub()
-                                               For Each l_Msg As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso f.DialogResult = DialogResult.None).ToList()
-                                                   l_Messages.Add(CStr(Membre(l_Msg, "msgbox_text")))
-                                                   l_Msg.DialogResult = DialogResult.OK
-                                               Next
-                                           End Sub
+            Using Fermer_Les_Messages(l_Messages)
                 Taper(p_Saisie, p_Refus)
                 Tab(p_Saisie)
                 Envoyer(m_Form, &H6, 1, 0)   ' WM_ACTIVATE
