@@ -618,7 +618,7 @@ Public Class ControlTests
     End Sub
 
     <Fact>
-    Public Sub VSDateTimeBox_menu_des_heures_montre_chaque_creneau()
+    Public Sub VSDateTimeBox_menu_des_heures_montre_chaque_creneau_apres_la_molette()
         Dim l_Box As VSDateTimeBox = Heberger(New VSDateTimeBox With {.BoxDataType = eDateTimeBoxDataType.DateTime})
         l_Box.AddPlage(New VSTimeSlot(New TimeSpan(8, 0, 0), New TimeSpan(12, 0, 0)))
         l_Box.AddPlage(New VSTimeSlot(New TimeSpan(14, 0, 0), New TimeSpan(18, 0, 0)))
@@ -629,6 +629,7 @@ Public Class ControlTests
         Dim l_Menu As ContextMenuStrip = Membre(Of ContextMenuStrip)(l_Box, "_cms_Heure")
         Dim l_Dernier As ToolStripItem = l_Menu.Items(l_Menu.Items.Count - 1)
         Assert.True(l_Menu.ClientRectangle.Contains(l_Dernier.Bounds))
+        Envoyer(l_Menu, &H20A, -120 << 16, 0)
         Cliquer(l_Menu, l_Dernier.Bounds.X + 5, l_Dernier.Bounds.Y + 5)
         Assert.Equal(New Date(2024, 3, 15, 18, 0, 0), l_Box.BoxDate)
     End Sub

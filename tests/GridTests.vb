@@ -111,6 +111,10 @@ Public Class GridTests
 
         Assert.Equal(8D, CDec(l_Sommes(2)))
         Assert.Equal(12.75D, CDec(l_Sommes(3)))
+
+        ' Une fenêtre modale (Mono rafraîchit alors la barre désactivée) laisse les totaux
+        Avec_Reponses(Sub() MessageBox.Show("?"), Repondre(DialogResult.OK))
+        Assert.Equal(8D, CDec(l_Sommes(2)))
     End Sub
 
     ' Un clic sur l'en-tête trie, un second clic inverse le tri, un clic sur une ligne la sélectionne seule et signale le clic
@@ -193,6 +197,34 @@ Public Class GridTests
         Assert.Same(l_Cible, l_Depot.Grid)
         Assert.Equal(1, l_Depot.Row)
         Assert.Equal("paul martin", l_Depot.Data)
+    End Sub
+
+    ' Un clic sur l'en-tête pendant une saisie la valide sur sa propre ligne avant de trier (exemple des contrôles)
+    <Fact>
+    Public Sub Grille_TriPendantUneSaisie_ValideSurSaLigne()
+        Dim l_Table As New DataTable("Licences")
+        l_Table.Columns.Add("Produit", GetType(String))
+        l_Table.Columns.Add("Postes", GetType(Integer))
+        l_Table.Rows.Add("Comptabilité", 5)
+        l_Table.Rows.Add("Paie", 3)
+        l_Table.Rows.Add("Stocks", 8)
+        Dim l_Grille As New VSDataGrid With {.Bounds = New Rectangle(0, 0, 400, 200)}
+        Dim l_Style As New DataGridTableStyle With {.MappingName = "Licences"}
+        For i As Integer = 0 To 1
+            l_Style.GridColumnStyles.Add(New VSDataGridTextBoxColumn(i) With {.MappingName = l_Table.Columns(i).ColumnName, .ReadOnly = False, .Width = 120})
+        Next
+        l_Grille.TableStyles.Add(l_Style)
+        m_Form.Controls.Add(l_Grille)
+        l_Grille.DataSource = l_Table
+        Montrer()
+        Dim l_Cellule As Rectangle = l_Grille.GetCellBounds(0, 1)
+
+        Cliquer(l_Grille, l_Cellule.X + 5, l_Cellule.Y + 3)
+        Taper(l_Grille.Controls.OfType(Of TextBox)().First(Function(t) t.Visible), "7")
+        Cliquer(l_Grille, l_Cellule.X + 5, l_Cellule.Y - 5)
+        Cliquer(l_Grille, l_Cellule.X + 5, l_Grille.GetCellBounds(2, 0).Y + 3)
+
+        Assert.Equal({"Comptabilité7", "Paie3", "Stocks8"}, l_Table.Rows.Cast(Of DataRow).Select(Function(l) CStr(l(0)) & CStr(l(1, DataRowVersion.Current))))
     End Sub
 
     ' Couleurs des lignes : ligne courante, lignes sélectionnées, couleur alternée

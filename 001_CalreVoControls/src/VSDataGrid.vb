@@ -3122,6 +3122,9 @@ Partial Public Class VSDataGrid
 
         Dim l_Direction As ListSortDirection = ListSortDirection.Ascending
         If l_Column.PropertyDescriptor.Equals(l_List.SortProperty) AndAlso l_List.SortDirection = ListSortDirection.Ascending Then l_Direction = ListSortDirection.Descending
+        ' As .NET's DataGrid does, an open edit ends, committed to its own row, before the list is sorted.
+        Me.EndEdit(l_Style.GridColumnStyles(Me.CurrentCell.ColumnNumber), Me.CurrentCell.RowNumber, False)
+        Me.ListManager.EndCurrentEdit()
         l_List.ApplySort(l_Column.PropertyDescriptor, l_Direction)
         If _SortArrow IsNot Nothing Then
             For Each l_Col As DataGridColumnStyle In l_Style.GridColumnStyles

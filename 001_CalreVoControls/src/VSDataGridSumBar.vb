@@ -284,8 +284,20 @@ Partial Public Class VSDataGridSumBar
 
     Public Overrides Sub Refresh()
         MyBase.Refresh()
+        ' Mono refreshes a control whose Enabled changes (a modal window disables its owner): the totals stay.
+        If _EnabledChanging Then Exit Sub
         ' Rebuilding resets every box to "0"; call Calculate afterwards to show sums again.
         f_Init_Boxes()
+    End Sub
+
+    Private _EnabledChanging As Boolean
+    Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
+        _EnabledChanging = True
+        Try
+            MyBase.OnEnabledChanged(e)
+        Finally
+            _EnabledChanging = False
+        End Try
     End Sub
 
     ''' <summary>

@@ -1987,7 +1987,8 @@ Public Class VSDateTimeBox
                     System.Windows.Forms.SendKeys.Flush()
                 End If
             Else
-                If _Last_cms_Item Is LastItem = False Then
+                ' No item at the bottom edge: the whole menu shows, there is nothing to scroll.
+                If LastItem IsNot Nothing AndAlso _Last_cms_Item Is LastItem = False Then
                     LastItem.Select()
                     System.Windows.Forms.SendKeys.SendWait("{DOWN}")
                     System.Windows.Forms.SendKeys.Flush()
