@@ -153,16 +153,21 @@ Public Class ControlTests
         Assert.Equal(New Date(2024, 4, 2, 9, 30, 0), l_Box.BoxDate)
     End Sub
 
+    ' Deux plages (8 h à p_Fin1, 14 h à p_Fin2), l'heure saisie, puis le menu des heures ouvert par son bouton
+    Private Function Menu_des_heures(ByVal p_Box As VSDateTimeBox, ByVal p_Fin1 As Integer, ByVal p_Fin2 As Integer, ByVal p_Date As Date) As ContextMenuStrip
+        p_Box.AddPlage(New VSTimeSlot(New TimeSpan(8, 0, 0), New TimeSpan(p_Fin1, 0, 0)))
+        p_Box.AddPlage(New VSTimeSlot(New TimeSpan(14, 0, 0), New TimeSpan(p_Fin2, 0, 0)))
+        p_Box.BoxDate = p_Date
+        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(p_Box, "_TimeBtnBounds")
+        Boite(p_Box, 1).Focus()
+        Cliquer(p_Box, l_Bouton.X + 2, l_Bouton.Y + 2)
+        Return Membre(Of ContextMenuStrip)(p_Box, "_cms_Heure")
+    End Function
+
     <Fact>
     Public Sub VSDateTimeBox_menu_des_heures_suit_les_plages()
         Dim l_Box As VSDateTimeBox = Heberger(New VSDateTimeBox With {.BoxDataType = eDateTimeBoxDataType.DateTime, .Creneau = 60})
-        l_Box.AddPlage(New VSTimeSlot(New TimeSpan(8, 0, 0), New TimeSpan(10, 0, 0)))
-        l_Box.AddPlage(New VSTimeSlot(New TimeSpan(14, 0, 0), New TimeSpan(15, 0, 0)))
-        l_Box.BoxDate = New Date(2024, 3, 15, 9, 0, 0)
-        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(l_Box, "_TimeBtnBounds")
-        Boite(l_Box, 1).Focus()
-        Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2)
-        Dim l_Menu As ContextMenuStrip = Membre(Of ContextMenuStrip)(l_Box, "_cms_Heure")
+        Dim l_Menu As ContextMenuStrip = Menu_des_heures(l_Box, 10, 15, New Date(2024, 3, 15, 9, 0, 0))
         Assert.Equal("08:00 09:00 10:00 - 14:00 15:00", String.Join(" ", l_Menu.Items.Cast(Of ToolStripItem).Select(Function(i) If(TypeOf i Is ToolStripSeparator, "-", i.Text))))
         l_Menu.Items(4).PerformClick()
         Application.DoEvents()
@@ -620,13 +625,7 @@ Public Class ControlTests
     <Fact>
     Public Sub VSDateTimeBox_menu_des_heures_montre_chaque_creneau_apres_la_molette()
         Dim l_Box As VSDateTimeBox = Heberger(New VSDateTimeBox With {.BoxDataType = eDateTimeBoxDataType.DateTime})
-        l_Box.AddPlage(New VSTimeSlot(New TimeSpan(8, 0, 0), New TimeSpan(12, 0, 0)))
-        l_Box.AddPlage(New VSTimeSlot(New TimeSpan(14, 0, 0), New TimeSpan(18, 0, 0)))
-        l_Box.BoxDate = New Date(2024, 3, 15, 9, 30, 0)
-        Dim l_Bouton As Rectangle = Membre(Of Rectangle)(l_Box, "_TimeBtnBounds")
-        Boite(l_Box, 1).Focus()
-        Cliquer(l_Box, l_Bouton.X + 2, l_Bouton.Y + 2)
-        Dim l_Menu As ContextMenuStrip = Membre(Of ContextMenuStrip)(l_Box, "_cms_Heure")
+        Dim l_Menu As ContextMenuStrip = Menu_des_heures(l_Box, 12, 18, New Date(2024, 3, 15, 9, 30, 0))
         Dim l_Dernier As ToolStripItem = l_Menu.Items(l_Menu.Items.Count - 1)
         Assert.True(l_Menu.ClientRectangle.Contains(l_Dernier.Bounds))
         Envoyer(l_Menu, &H20A, -120 << 16, 0)
