@@ -281,6 +281,8 @@ Partial Public Class VSDiagramBox
             g.DrawLine(penLine, p1, p2)
         End If
 
+        penLine.Dispose()
+        l_ArrowCap.Dispose()
     End Sub
 
 
@@ -743,7 +745,7 @@ Partial Public Class VSDiagramLink
             End If
         End If
 
-        If _LabelImageIndex > -1 AndAlso _
+        If _LabelVisible AndAlso _LabelImageIndex > -1 AndAlso _
            Not _Diagram.ImageList Is Nothing Then
             f_DrawImage(g)
         End If
