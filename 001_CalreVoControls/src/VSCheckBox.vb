@@ -69,16 +69,19 @@ Public Class VSCheckBox
         Dim linfo As System.Drawing.Icon
         Dim lresMan As System.Resources.ResourceManager
 
+        If Not _RbtnImage Is Nothing Then _RbtnImage.Dispose()
         If _RbtnVisible Then
             ' Without an image list or an index, the embedded icon is used. If that resource is
             ' absent, no image is kept.
             If _ImageList Is Nothing OrElse _RbtnImageIndex = -1 Then
                 lresMan = New System.Resources.ResourceManager("Calrevo.Controls.resImages", Me.GetType().Assembly)
                 linfo = CType(lresMan.GetObject("RightButtonIcon"), System.Drawing.Icon)
+                lresMan.ReleaseAllResources()
                 If linfo Is Nothing Then
                     _RbtnImage = Nothing
                 Else
                     _RbtnImage = linfo.ToBitmap()
+                    linfo.Dispose()
                 End If
             Else
                 _RbtnImage = _ImageList.Images.Item(_RbtnImageIndex)
@@ -182,14 +185,14 @@ Public Class VSCheckBox
         rcScreenBounds = System.Windows.Forms.SystemInformation.WorkingArea
         ptRes = New Point
         'Horizontal
-        If rcRightBtn.Left + FormSize.Width > rcScreenBounds.Width Then
-            ptRes.X = rcScreenBounds.Width - FormSize.Width
+        If rcRightBtn.Left + FormSize.Width > rcScreenBounds.Right Then
+            ptRes.X = rcScreenBounds.Right - FormSize.Width
         Else
             ptRes.X = rcRightBtn.Left
         End If
         'Vertical
-        If rcRightBtn.Top + FormSize.Height > rcScreenBounds.Height Then
-            ptRes.Y = rcScreenBounds.Height - FormSize.Height
+        If rcRightBtn.Top + FormSize.Height > rcScreenBounds.Bottom Then
+            ptRes.Y = rcScreenBounds.Bottom - FormSize.Height
         Else
             ptRes.Y = rcRightBtn.Top
         End If
@@ -298,6 +301,7 @@ Public Class VSCheckBox
         End Get
         Set(ByVal Value As Color)
             _LineColor = Value
+            Invalidate()
         End Set
     End Property
 
@@ -334,6 +338,7 @@ Public Class VSCheckBox
                 ' Clearing the list resets the index so the embedded icon is used.
                 _RbtnImageIndex = -1
             End If
+            _ImageLoaded = False
             Invalidate()
         End Set
     End Property
@@ -405,6 +410,7 @@ Public Class VSCheckBox
         Invalidate()
     End Sub
     Protected Overrides Sub OnPaint(ByVal pe As System.Windows.Forms.PaintEventArgs)
+        MyBase.OnPaint(pe)
         ' Images load lazily on the first paint after a change.
         If Not _ImageLoaded Then f_LoadIcons()
         f_SetButtonsBounds()
@@ -414,6 +420,7 @@ Public Class VSCheckBox
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
+        MyBase.OnResize(e)
         ' Layout is worked out during paint, so a resize only needs a full repaint.
         Invalidate()
     End Sub
@@ -438,9 +445,9 @@ Public Class VSCheckBox
         MyBase.OnMouseUp(e)
         If DesignMode Then Exit Sub
         ' Read-only blocks both the label toggle and the right button event.
-        If _ReadOnly Then Exit Sub
-        ' Mouse up does nothing unless a child control has focus.
-        If Me.ActiveControl Is Nothing Then Exit Sub
+        If _ReadOnly Then _LabelClic = False : _RbtnClic = False : Invalidate(_RbtnBounds) : Exit Sub
+        ' Mouse up only clears a pending press unless a child control has focus.
+        If Me.ActiveControl Is Nothing Then _LabelClic = False : _RbtnClic = False : Invalidate(_RbtnBounds) : Exit Sub
         If _LabelClic Then
             _LabelClic = False
             CheckBox1.Checked = Not CheckBox1.Checked
