@@ -8,7 +8,7 @@ Partial Class VSComboBox
 
             End If
         End If
-        Me.Dispose()
+        f_Liberer_Ressources()
         MyBase.Dispose(disposing)
     End Sub
 
