@@ -61,7 +61,7 @@ Public Class VSComboBox
         InitializeProperties()
     End Sub
 
-    Public Overloads Sub Dispose()
+    Private Sub f_Liberer_Ressources()
         If Not _ColorMan Is Nothing Then _ColorMan.Dispose()
         ' This removes the Format handler added in BindData.
         If Not _BindData Is Nothing Then RemoveHandler _BindData.Format, AddressOf Me.OnBindingFormat
@@ -207,6 +207,7 @@ Public Class VSComboBox
                 m_Pen = New Pen(Color.Black, 1)
 
                 g.DrawRectangle(m_Pen, _LbtnBounds)
+                m_Pen.Dispose()
             Else
                 ' The pushed highlight is painted first so the image is drawn over it.
                 If _LbtnClic Then _ColorMan.DrawButtonHighlight(g, _LbtnBounds, False, VSColorManager.HighlightMode.Pushed)
@@ -223,6 +224,7 @@ Public Class VSComboBox
                 m_Pen = New Pen(Color.Black, 1)
 
                 g.DrawRectangle(m_Pen, _RbtnBounds)
+                m_Pen.Dispose()
             Else
                 If _RbtnClic Then _ColorMan.DrawButtonHighlight(g, _RbtnBounds, False, VSColorManager.HighlightMode.Pushed)
                 If _RbtnEnabled Then
@@ -934,6 +936,7 @@ Public Class VSComboBox
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
+        MyBase.OnResize(e)
         Me.Invalidate()
     End Sub
 
