@@ -200,7 +200,10 @@ Public Class VSCtlManager
         End If
 
         ' Si pas de date, on arrête ici l'impression
-        If p_DateTimeBox.IsNullDate Then Exit Sub
+        If p_DateTimeBox.IsNullDate Then
+            _Color.Dispose()
+            Exit Sub
+        End If
 
         ' ================================
         ' Impression du contenu
