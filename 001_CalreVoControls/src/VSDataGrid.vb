@@ -200,7 +200,7 @@ Partial Public Class VSDataGrid
     ''' Removes the columns named in _tabSupRelation from the table behind a DataView source,
     ''' then frees the row brushes.
     ''' </summary>
-    Public Sub Dispose()
+    Public Overloads Sub Dispose()
         Dim dvDataSource As DataView
         'Suppression des colonnes ajoutées à la table
         If Not Me.DataSource Is Nothing AndAlso Me.DataSource.GetType Is GetType(DataView) Then
@@ -220,6 +220,15 @@ Partial Public Class VSDataGrid
             If _AltBrush IsNot Nothing Then _AltBrush.Dispose()
             If _ForeBrush IsNot Nothing Then _ForeBrush.Dispose()
         End If
+        MyBase.Dispose()
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso _Graphics IsNot Nothing Then
+            _Graphics.Dispose()
+            _Graphics = Nothing
+        End If
+        MyBase.Dispose(disposing)
     End Sub
     'La propriété _Graphics est en lecture seule
 
@@ -866,7 +875,7 @@ Partial Public Class VSDataGrid
                 ' shown as 25%.
                 m_value = m_integer / 100
             End If
-        ElseIf p_TextColumn.ColumnType = eTextBoxColumnType.Boolean Then
+        ElseIf p_TextColumn.ColumnType = eTextBoxColumnType.Boolean AndAlso Not m_value.Equals("") Then
             m_value = CBool(m_value)
         End If
 
@@ -1256,12 +1265,14 @@ Partial Public Class VSDataGrid
 
         p.Dispose()
         b.Dispose()
+        sf.Dispose()
     End Sub
 
     Private Sub f_PrintLine()
         Dim p As New Pen(Color.Black)
         ' Draws a rule across the printed columns and leaves 3 px below it.
         _ePrint.Graphics.DrawLine(p, _LeftXPrint, _CurrentYPrint, _RightXPrint, _CurrentYPrint)
+        p.Dispose()
         _CurrentYPrint += 3
     End Sub
 
@@ -1409,6 +1420,7 @@ Partial Public Class VSDataGrid
         _CurrentYPrint += h_r
 
         b.Dispose()
+        sf.Dispose()
     End Sub
 
     Private Sub f_PrintReportSum()
@@ -1481,6 +1493,7 @@ Partial Public Class VSDataGrid
         _CurrentYPrint += h_r
 
         b.Dispose()
+        sf.Dispose()
     End Sub
 
 
@@ -1568,7 +1581,7 @@ Partial Public Class VSDataGrid
         Try
             _Phase_Tableur = "Hide Excel"
             ' Excel stays hidden with screen updating off while the sheet is filled. Finally
-            ' restores both whenever the result is shown.
+            ' restores both whenever Excel is left running.
             oXls.visible = False
             _Phase_Tableur = "Suspend Screen Updating"
             oXls.ScreenUpdating = False
@@ -1633,11 +1646,14 @@ Partial Public Class VSDataGrid
                         _Phase_Tableur = "Show Application"
                         oXls.visible = True
                         oXls.ScreenUpdating = True
-                        If oXls.WindowState = 2 Then oXls.WindowState = 0
+                        If oXls.WindowState = -4140 Then oXls.WindowState = -4143
                     Else
-                        oWb.close(False)
+                        If oWb IsNot Nothing Then oWb.close(False)
                         If m_Excel_Started Then
                             oXls.quit()
+                        Else
+                            oXls.visible = True
+                            oXls.ScreenUpdating = True
                         End If
                     End If
                 End If
@@ -1984,10 +2000,10 @@ Partial Public Class VSDataGrid
                     ElseIf m_column.ColumnType = eTextBoxColumnType.Pourcent Then
                         ' This path divides without the integer check used in
                         ' f_Export_Get_Valeur, so 12.5 is written as 0.125.
-                        m_dt = m_dt / 100
+                        If IsDBNull(m_dt) Then m_dt = "" Else m_dt = m_dt / 100
 
                     ElseIf m_column.ColumnType = eTextBoxColumnType.Boolean Then
-                        m_dt = CBool(m_dt)
+                        If IsDBNull(m_dt) Then m_dt = "" Else m_dt = CBool(m_dt)
                     End If
 
                     c_c1 = c_c1 + 1
@@ -2760,10 +2776,14 @@ Partial Public Class VSDataGrid
 
         If Not f_Fire_StepEvent(5, _ExportStartStepMessage) Then
             m_Annule = True
+            p_oCSV.Close()
             Return True
         End If
 
-        If Not f_Definir_Tables_Travail() Then Return False
+        If Not f_Definir_Tables_Travail() Then
+            p_oCSV.Close()
+            Return False
+        End If
 
         Cursor.Current = Cursors.WaitCursor
 
@@ -2785,6 +2805,12 @@ Partial Public Class VSDataGrid
             MsgBox(m_msg, MsgBoxStyle.Critical, m_Context)
 
         Finally
+            If Not m_Terminer Then
+                Try
+                    p_oCSV.Close()
+                Catch
+                End Try
+            End If
             Cursor.Current = Cursors.Default
         End Try
 
@@ -2868,7 +2894,7 @@ Partial Public Class VSDataGrid
                         End If
                     ElseIf m_column.ColumnType = eTextBoxColumnType.Boolean Then
                         ' Booleans are written as the text True or False.
-                        m_dt = CBool(m_dt).ToString
+                        If Not m_dt.Equals("") Then m_dt = CBool(m_dt).ToString
                     End If
                     p_oCSV.AddValue(m_dt)
                 End If
