@@ -26,15 +26,21 @@ Public Class VSDataGridColorTextBoxColumn
 		MyBase.New(p_ColumnIndex)
 	End Sub
 
-	Public Sub Dispose()
+	Public Overloads Sub Dispose()
 		If _ForeBrush Is Nothing = False Then _ForeBrush.Dispose()
 		_EqualBrush.Dispose()
 		_WordBrush.Dispose()
 	End Sub
 
+	Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+		If disposing Then Me.Dispose()
+		MyBase.Dispose(disposing)
+	End Sub
+
 	Protected Overrides Sub Paint(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal backbrush As Brush, ByVal forebrush As Brush, ByVal alignToRight As Boolean)
 		' f_DrawCell compares this colour with the colour it is handed. When a format handler
 		' has changed the fore colour, that colour wins and no match colouring is done.
+		If _ForeBrush Is Nothing = False Then _ForeBrush.Dispose()
 		_ForeBrush = CType(forebrush.Clone(), Brush)
 		' Row 0 has no row above and the last row has none below, so those neighbours are left
 		' empty. The stored values are lowercased, so later word lookups ignore case.
@@ -72,6 +78,8 @@ Public Class VSDataGridColorTextBoxColumn
 			pen1 = New Pen(e.ForeBrush)
 			pen2 = New Pen(_ForeBrush)
 			If pen1.Color.Equals(pen2.Color) = False Then
+				pen1.Dispose()
+				pen2.Dispose()
 				g.DrawString(pi_str, e.TextFont, e.ForeBrush, p_CellBounds, _StringFormat)
 				Exit Sub
 			End If
@@ -120,22 +128,22 @@ Public Class VSDataGridColorTextBoxColumn
 				Exit Sub
 			End If
 			pi_cell = ""
-			For i2 = 0 To lst_AllTokens.Count - 1
+			For i2 = 0 To pi_Words.Length - 1
 				If i2 = 0 Then
-					pi_cell = lst_AllTokens(i2)
+					pi_cell = pi_Words(i2)
 				Else
 					' Each piece is drawn at the previous piece's measured width, floored to
 					' whole pixels. A "-" token gets no leading space, so hyphenated words
 					' stay joined.
 					deltaText = g.MeasureString(pi_cell, e.TextFont).Width
 					p_CellBounds.X += CInt(Math.Floor(deltaText))
-					If lst_AllTokens(i2).StartsWith("-") Then
-						pi_cell = lst_AllTokens(i2)
+					If pi_Words(i2).StartsWith("-") Then
+						pi_cell = pi_Words(i2)
 					Else
-						pi_cell = " " & lst_AllTokens(i2)
+						pi_cell = " " & pi_Words(i2)
 					End If
 				End If
-				If lst_PreviousTokens.Contains(lst_AllTokens(i2).ToLower) Then
+				If lst_PreviousTokens.Contains(pi_Words(i2).ToLower) Then
 					g.DrawString(pi_cell, e.TextFont, _WordBrush, p_CellBounds, _StringFormat)
 				Else
 					g.DrawString(pi_cell, e.TextFont, e.ForeBrush, p_CellBounds, _StringFormat)
