@@ -43,6 +43,16 @@ Public Class VSDataGridFilterBar
 			Return _DataGrid
 		End Get
 		Set(ByVal Value As VSDataGrid)
+			If Not _DataGrid Is Nothing Then
+				RemoveHandler _DataGrid.Resize, AddressOf f_OnDatagridResize
+				RemoveHandler _DataGrid.ColumnMoved, AddressOf f_OnDataGridColumnMoved
+				If _DataGrid.TableStyles.Count > 0 Then
+					For Each l_Col As DataGridColumnStyle In _DataGrid.TableStyles(0).GridColumnStyles
+						RemoveHandler l_Col.WidthChanged, AddressOf f_OnColumnWidthChanged
+						If TypeOf l_Col Is VSDataGridTextBoxColumn Then RemoveHandler CType(l_Col, VSDataGridTextBoxColumn).LocationChanged, AddressOf f_OnColumnLocationChanged
+					Next
+				End If
+			End If
 			_DataGrid = Value
 			If Value Is Nothing Then
 				f_Clear()
@@ -61,7 +71,7 @@ Public Class VSDataGridFilterBar
 	Default Public ReadOnly Property FilterText(ByVal Index As Integer) As String
 		Get
 			' An index out of range gives an empty string instead of an error.
-			If Index >= 0 And Index <= _TextBox.GetUpperBound(0) Then
+			If Index >= 0 AndAlso Index <= _TextBox.GetUpperBound(0) AndAlso Not _TextBox(Index) Is Nothing Then
 				Return _TextBox(Index).BoxText
 			End If
 			Return ""
@@ -69,7 +79,7 @@ Public Class VSDataGridFilterBar
 	End Property
 
 	Public Sub SetFilterText(ByVal index As Integer, ByVal Text As String)
-		If index >= 0 And index <= _TextBox.GetUpperBound(0) Then
+		If index >= 0 AndAlso index <= _TextBox.GetUpperBound(0) AndAlso Not _TextBox(index) Is Nothing Then
 			' Any Validated raised while the text is set is ignored. Clearing _TextChanged stops a
 			' later Validated from filtering on text the user did not type.
 			_SuspendUpdate = True
@@ -122,11 +132,13 @@ Public Class VSDataGridFilterBar
 	Private Sub f_Clear()
 		Dim i As Integer
 		For i = 0 To _TextBox.GetUpperBound(0)
+			If _TextBox(i) Is Nothing Then GoTo NextBox
 			RemoveHandler _TextBox(i).KeyUp, AddressOf f_OnTextBoxKeyUp
 			RemoveHandler _TextBox(i).Validated, AddressOf f_OnTextBoxValidated
 			Me.Controls.Remove(_TextBox(i))
 			_TextBox(i).Dispose()
 			_TextBox(i) = Nothing
+NextBox:
 		Next
 		ReDim _TextBox(-1)
 		_Filter = ""
@@ -410,8 +422,16 @@ Public Class VSDataGridFilterBar
 
 		ts = _DataGrid.TableStyles(0)
 
-		' The first column must be a VSDataGridTextBoxColumn, otherwise this cast fails.
-		xpos = CType(ts.GridColumnStyles(0), VSDataGridTextBoxColumn).Left
+		' The start is the Left of the first VSDataGridTextBoxColumn less the widths before it.
+		xpos = 0
+		For i = 0 To ts.GridColumnStyles.Count - 1
+			cs = ts.GridColumnStyles(i)
+			If TypeOf cs Is VSDataGridTextBoxColumn Then
+				xpos = CType(cs, VSDataGridTextBoxColumn).Left - xpos
+				Exit For
+			End If
+			xpos += cs.Width
+		Next
 
 		For i = 0 To ts.GridColumnStyles.Count - 1
 			cs = ts.GridColumnStyles(i)
@@ -421,7 +441,7 @@ Public Class VSDataGridFilterBar
 					.Left = xpos + 2
 					.Width = cs.Width - 1
 					.BoxWidth = .Width
-					_TextBox(i).Height += 1
+					.Height = Me.Height
 				End With
 			End If
 
@@ -434,7 +454,7 @@ Public Class VSDataGridFilterBar
 		Dim i As Integer
 
 		For i = 0 To _TextBox.GetUpperBound(0)
-			_TextBox(i).BoxText = ""
+			If Not _TextBox(i) Is Nothing Then _TextBox(i).BoxText = ""
 		Next
 		_Filter = ""
 		_SyntaxError = False
