@@ -29,6 +29,16 @@ Partial Public Class VSDataGridSumBar
         End Get
 
         Set(ByVal Value As VSDataGrid)
+            If _DataGrid IsNot Nothing Then
+                RemoveHandler _DataGrid.Resize, AddressOf f_OnDatagridResize
+                RemoveHandler _DataGrid.ColumnMoved, AddressOf f_OnDataGridColumnMoved
+                If _DataGrid.TableStyles.Count > 0 Then
+                    For Each l_Col As DataGridColumnStyle In _DataGrid.TableStyles(0).GridColumnStyles
+                        RemoveHandler l_Col.WidthChanged, AddressOf f_OnColumnWidthChanged
+                        If TypeOf l_Col Is VSDataGridTextBoxColumn Then RemoveHandler CType(l_Col, VSDataGridTextBoxColumn).LocationChanged, AddressOf f_OnColumnLocationChanged
+                    Next
+                End If
+            End If
             _DataGrid = Value
             ' Setting Nothing removes all boxes, and setting a grid rebuilds them.
             If Value Is Nothing Then
@@ -47,7 +57,7 @@ Partial Public Class VSDataGridSumBar
     Default Public ReadOnly Property SumText(ByVal Index As Integer) As String
         Get
             ' An out-of-range index returns an empty string instead of raising an error.
-            If Index >= 0 And Index <= _TextBox.GetUpperBound(0) Then
+            If Index >= 0 And Index <= _TextBox.GetUpperBound(0) AndAlso _TextBox(Index) IsNot Nothing Then
                 Return _TextBox(Index).BoxText
             Else
                 Return ""
@@ -56,7 +66,7 @@ Partial Public Class VSDataGridSumBar
     End Property
 
     Public Sub SetSumText(ByVal index As Integer, ByVal Text As String)
-        If index >= 0 And index <= _TextBox.GetUpperBound(0) Then
+        If index >= 0 And index <= _TextBox.GetUpperBound(0) AndAlso _TextBox(index) IsNot Nothing Then
             _SuspendUpdate = True
             _TextBox(index).BoxText = Text
             _SuspendUpdate = False
@@ -479,9 +489,16 @@ Partial Public Class VSDataGridSumBar
 
         With _DataGrid.TableStyles(0)
 
-            ' Positions start from the first column's current Left instead of 0, so the boxes
-            ' follow its offset.
-            pos = CType(.GridColumnStyles(0), VSDataGridTextBoxColumn).Left
+            ' The start is the Left of the first VSDataGridTextBoxColumn less the widths before it.
+            pos = 0
+            For I = 0 To .GridColumnStyles.Count - 1
+                C = .GridColumnStyles(I)
+                If TypeOf (C) Is VSDataGridTextBoxColumn Then
+                    pos = CType(C, VSDataGridTextBoxColumn).Left - pos
+                    Exit For
+                End If
+                pos = pos + C.Width
+            Next
 
             For I = 0 To .GridColumnStyles.Count - 1
 
@@ -490,7 +507,7 @@ Partial Public Class VSDataGridSumBar
                     _TextBox(I).Width = C.Width - 1
                     _TextBox(I).BoxWidth = _TextBox(I).Width
                     _TextBox(I).Left = pos + 2
-                    _TextBox(I).Height = _TextBox(I).Height + 1
+                    _TextBox(I).Height = Me.Height
                 End If
 
                 pos = pos + C.Width
