@@ -394,13 +394,13 @@ Public Class VSDataGridTextBoxColumn
     End Sub
 
     Private Function f_Format_Integer(ByVal [Value] As String) As String
-        Dim IntegerValue As Integer
+        Dim IntegerValue As Long
         Dim ThisCell As String
 
         If Not _FormatLoaded Then f_Init_BoxFormat()
         If IsNumeric([Value]) Then
-            ' CInt rounds to even, so "2.5" shows as 2 and "3.5" as 4.
-            IntegerValue = CInt([Value])
+            ' CLng rounds to even, so "2.5" shows as 2 and "3.5" as 4.
+            IntegerValue = CLng([Value])
             ' With ZeroYesHide a zero value is drawn as an empty cell.
             If IntegerValue = 0 AndAlso _ZeroValue = eTextBoxZero.ZeroYesHide Then
                 ThisCell = ""
@@ -507,6 +507,7 @@ Public Class VSDataGridTextBoxColumn
                         ' The icon is 16x16, centred across the cell width and aligned to the top
                         ' edge.
                         Img = New Rectangle(p_CellBounds.X + (p_CellBounds.Width - 16) \ 2, p_CellBounds.Y, 16, 16)
+                        If IsDBNull(p_CellValue) Then Exit Sub
                         If TypeOf (p_CellValue) Is String Then
                             Select Case CStr(p_CellValue).ToLower()
                                 Case "false"
@@ -550,6 +551,7 @@ Public Class VSDataGridTextBoxColumn
         End With
         g.DrawString(headerTextValue.ToString(), p_HeaderFont, foreBrush, p_HeaderBounds, headerFormat)
         foreBrush.Dispose()
+        headerFormat.Dispose()
     End Sub
 
     Public Sub PrintCell(ByVal g As Drawing.Graphics, ByRef p_CellBounds As Rectangle, ByVal p_CellValue As Object, ByVal p_RowNum As Integer)
@@ -584,7 +586,7 @@ Public Class VSDataGridTextBoxColumn
 
         ' The base editor is opened only when the column is writable. The constructor makes it
         ' read-only, so editing is off by default.
-        If Not MyBase.ReadOnly Then MyBase.Edit(Source, Rownum, Bounds, False, InstantText, CellIsVisible)
+        If Not MyBase.ReadOnly Then MyBase.Edit(Source, Rownum, Bounds, [ReadOnly], InstantText, CellIsVisible)
 
     End Sub
 
