@@ -150,6 +150,7 @@ Partial Public Class VSDataGridView
             ' Clicking the row that is already the only selected row changes nothing.
             ' Returning here also avoids clearing and redrawing the same row.
             If (_TypeSelectionCourante = eDataGridViewTypeSelection.Ligne) AndAlso _ListSelectionLignes.Count = 1 AndAlso _ListSelectionLignes.ContainsValue(p_RowIndex) Then
+                If blnForce Then _blnSelectionEncours = False
                 Exit Sub
             Else
                 EffaceSelection(_TypeSelectionCourante, True)
@@ -192,6 +193,7 @@ Partial Public Class VSDataGridView
             If _TypeSelectionCourante <> eDataGridViewTypeSelection.Ligne Then
                 Me.EffaceSelection(eDataGridViewTypeSelection.Tout, True)
             ElseIf _ListSelectionLignes.ContainsValue(p_RowIndex) Then
+                If blnForce Then _blnSelectionEncours = False
                 Exit Sub
             End If
             With _sLastSelection
@@ -252,12 +254,12 @@ Partial Public Class VSDataGridView
             ' shift-clicks all extend from the same row.
             If lnglastSelection < p_RowIndex Then ' sélection descendante  
                 For i As Integer = lnglastSelection To p_RowIndex
-                    Me.AjouteSelectionLigne(i)
+                    If Not _ListSelectionLignes.ContainsValue(i) Then Me.AjouteSelectionLigne(i)
                     _blnSelectionChange = True
                 Next
             Else 'sélection montante  
                 For i As Integer = lnglastSelection To p_RowIndex Step -1
-                    Me.AjouteSelectionLigne(i)
+                    If Not _ListSelectionLignes.ContainsValue(i) Then Me.AjouteSelectionLigne(i)
                     _blnSelectionChange = True
                 Next
             End If
@@ -344,10 +346,11 @@ Partial Public Class VSDataGridView
             End If
             ' FirstDisplayedScrollingRowIndex is -1 when no row is displayed; in that case the
             ' current cell is left alone.
-            If Me.FirstDisplayedScrollingRowIndex >= 0 Then
+            If Me.FirstDisplayedScrollingRowIndex >= 0 AndAlso Me.FirstDisplayedScrollingRowIndex < Me.Rows.Count Then
                 Me.CurrentCell = Me(Me.FirstDisplayedScrollingRowIndex)(p_ColumnIndex)
             End If
             If (_TypeSelectionCourante = eDataGridViewTypeSelection.Colonne) AndAlso _ListSelectionColonnes.Count = 1 AndAlso _ListSelectionColonnes.ContainsValue(p_ColumnIndex) Then
+                If B Then _blnSelectionEncours = False
                 Exit Sub
             Else
                 EffaceSelection(_TypeSelectionCourante, True)
@@ -386,6 +389,7 @@ Partial Public Class VSDataGridView
             If _TypeSelectionCourante <> eDataGridViewTypeSelection.Colonne Then
                 Me.EffaceSelection(eDataGridViewTypeSelection.Tout, True)
             ElseIf _ListSelectionColonnes.ContainsValue(p_ColumnIndex) Then
+                If B Then _blnSelectionEncours = False
                 Exit Sub
             End If
             With _sLastSelection
@@ -550,6 +554,7 @@ Partial Public Class VSDataGridView
                 ' validation, the selection stays as it was and the user remains in the cell.
                 If Me.IsCurrentCellInEditMode Then
                     If Not Me.EndEdit Then
+                        If blnSelectTaille Then _blnSelectionEncours = False
                         Exit Sub
                     End If
                 End If
@@ -558,6 +563,7 @@ Partial Public Class VSDataGridView
                 If (_TypeSelectionCourante = eDataGridViewTypeSelection.Cellule) AndAlso _ListSelectionCellules.Count = 1 Then
                     For Each o As sDataGridViewCellCoordinate In _ListSelectionCellules.Values
                         If o.Column = p_ColumnIndex AndAlso o.Row = p_RowIndex Then
+                            If blnSelectTaille Then _blnSelectionEncours = False
                             Exit Sub
                         End If
                     Next
@@ -594,7 +600,11 @@ Partial Public Class VSDataGridView
                 If p_ColumnIndex > Me.Columns.Count Then
                     Exit Sub
                 End If
-                _blnSelectionEncours = True
+                Dim blnForce As Boolean
+                If _blnSelectionEncours = False Then
+                    _blnSelectionEncours = True
+                    blnForce = True
+                End If
                 Me.CurrentCell = Me(p_RowIndex)(p_ColumnIndex)
                 If _TypeSelectionCourante <> eDataGridViewTypeSelection.Cellule Then
                     Me.EffaceSelection(eDataGridViewTypeSelection.Tout, True)
@@ -603,6 +613,7 @@ Partial Public Class VSDataGridView
                     ' selection.
                     For Each o As sDataGridViewCellCoordinate In _ListSelectionCellules.Values
                         If o.Column = p_ColumnIndex AndAlso o.Row = p_RowIndex Then
+                            If blnForce Then _blnSelectionEncours = False
                             Exit Sub
                         End If
                     Next
@@ -616,7 +627,7 @@ Partial Public Class VSDataGridView
                 AjoutSelectionCellule(p_RowIndex, p_ColumnIndex)
                 f_ForceSelectionCellules()
                 _blnSelectionChange = True
-                _blnSelectionEncours = False
+                If blnForce Then _blnSelectionEncours = False
                 OnSelectionChanged(EventArgs.Empty)
             End If
         End If
@@ -648,9 +659,13 @@ Partial Public Class VSDataGridView
         ' CellSelectionAdd replaces the anchor set above with the first displayed cell. The
         ' range then extends from there to the last row and column, keeping that anchor
         ' (p_blnNewPosition False) and adding to the cell just selected (p_blnAjoute True).
-        Me.CellSelectionAdd(oFirstcell.RowIndex, oFirstcell.ColumnIndex)
-        Me.CellSelectionRange(RowCount - 1, ColumnCount - 1, False, True, True)
-        Me.FirstDisplayedCell = oFirstcell
+        Dim oStart As VsDataGridViewCell = oFirstcell
+        If oStart Is Nothing AndAlso RowCount > 0 Then oStart = Me(0).GetFirstVisibleCell
+        If oStart IsNot Nothing Then
+            Me.CellSelectionAdd(oStart.RowIndex, oStart.ColumnIndex)
+            Me.CellSelectionRange(RowCount - 1, ColumnCount - 1, False, True, True)
+        End If
+        If oFirstcell IsNot Nothing Then Me.FirstDisplayedCell = oFirstcell
         Me.ResumeLayout(True)
         If blnForce Then
             _blnSelectionEncours = False
@@ -682,7 +697,7 @@ Partial Public Class VSDataGridView
         Me.RowSelectionChange(0)
         ' The range starts from row 0, which RowSelectionChange has just made the row anchor.
         Me.RowSelectionRange(RowCount - 1, False)
-        Me.FirstDisplayedCell = oFirstcell
+        If oFirstcell IsNot Nothing Then Me.FirstDisplayedCell = oFirstcell
         Me.ResumeLayout(True)
         If B Then
             _blnSelectionEncours = False
@@ -722,7 +737,7 @@ Partial Public Class VSDataGridView
         Next
         Me.ColumnSelectionRange(Columns.Count - 1)
 
-        Me.FirstDisplayedCell = oFirstcell
+        If oFirstcell IsNot Nothing Then Me.FirstDisplayedCell = oFirstcell
         Me.ResumeLayout(True)
         If B Then
             _blnSelectionEncours = False
