@@ -402,6 +402,7 @@ Partial Public Class VSDataGridView
         ' With no reference cell given, the origin is derived from the current selection.
         If p_CellRef Is Nothing Then
             li_Cell = f_Determine_Origine()
+            If li_Cell Is Nothing Then Return False
         Else
             li_Cell = p_CellRef
         End If
@@ -433,7 +434,7 @@ Partial Public Class VSDataGridView
             Dim value As Object = _CopieCell.Item(0).Value
             For Each li_cellule In Me.SelectedCells
                 If li_cellule.OwningColumn.ReadOnly = False Then
-                    If li_cellule.OwningColumn.ValueType Is value.GetType Then
+                    If value IsNot Nothing AndAlso li_cellule.OwningColumn.ValueType Is value.GetType Then
                         _oModifications.CurrentModification.AddModification(li_cellule)
                         li_cellule.Value = value
                     End If
@@ -443,6 +444,7 @@ Partial Public Class VSDataGridView
         Else
             Dim li_CopieCell As VsDataGridViewCopyElement
             For Each li_CopieCell In _CopieCell
+                If li_CopieCell.Value Is Nothing Then Continue For
                 ' Offsets are relative to the copy origin. Example: an element with offsets Y
                 ' = 1 and X = 2, pasted at row 4, column 3, lands on row 5, column 5.
                 li_intRowIndex = p_Cell.RowIndex + li_CopieCell.Decalage_Reference_Y
@@ -475,6 +477,7 @@ Partial Public Class VSDataGridView
 
         _oModifications.CurrentModification.Valider()
         _blnPasteInProgress = False
+        Return True
     End Function
 
     Private Function f_Determine_Origine() As VsDataGridViewCell
@@ -503,7 +506,7 @@ Partial Public Class VSDataGridView
             End If
         Next
 
-        If intColumn > -1 AndAlso intRow > -1 Then
+        If intColumn > -1 AndAlso intRow > -1 AndAlso intColumn < Integer.MaxValue AndAlso intRow < Integer.MaxValue Then
             Origine = Item(intRow)(intColumn)
         End If
 
@@ -563,6 +566,7 @@ Partial Public Class VSDataGridView
             p_CellOrigine.CopyReference = True
         End If
 
+        Return True
     End Function
 
 
