@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Drawing
 Imports System.Drawing.Printing, System.Drawing.Drawing2D
 Imports System.Runtime.InteropServices
+Imports System.Globalization
 Imports ClosedXML.Excel
 Partial Public Class VSDataGridView
     Inherits DataGridView
@@ -75,6 +76,7 @@ Partial Public Class VSDataGridView
         If _KeySearchRow < RowCount - 1 Then
             For intStart = _KeySearchRow + 1 To RowCount - 1
                 If Not IsDBNull(Me(_KeySearchColumn, intStart).Value) AndAlso _
+                    Me(_KeySearchColumn, intStart).Value IsNot Nothing AndAlso _
                     CType(Me(_KeySearchColumn, intStart).Value, String) _
                     .ToLower.StartsWith(p_KeyChar) Then
                     intFirstOccurRow = intStart
@@ -88,6 +90,7 @@ Partial Public Class VSDataGridView
 
             For i = 0 To _KeySearchRow - 1
                 If Not IsDBNull(Me(_KeySearchColumn, i).Value) AndAlso _
+                Me(_KeySearchColumn, i).Value IsNot Nothing AndAlso _
                 CType(Me(_KeySearchColumn, i).Value, String) _
                 .ToLower.StartsWith(p_KeyChar) Then
                     intFirstOccurRow = i
@@ -215,6 +218,12 @@ Partial Public Class VSDataGridView
 
         Return A = B
 
+    End Function
+
+    Private Function f_SumValue(ByVal p_Text As Object, ByVal p_Provider As IFormatProvider) As Double
+        Dim d As Double
+        If Double.TryParse(CStr(p_Text), NumberStyles.Any, If(p_Provider, CultureInfo.CurrentCulture), d) Then Return d
+        Return Val(p_Text)
     End Function
 
     Private Sub f_PrintHeaders(ByVal p_flag_Page As Boolean)
@@ -503,14 +512,14 @@ Partial Public Class VSDataGridView
                             ' Sums are stored by display position (colnum), not by column index,
                             ' so _ReportSum and _BreakSum need at least Columns.Count entries.
                             ' f_PrintBreakSum and f_PrintReportSum read them back by the same
-                            ' position. Val reads only a leading number with "." as the decimal
-                            ' point, whatever the culture: Val("12.5 kg") = 12.5, Val("12,50") =
-                            ' 12, and text with no leading number adds 0.
-                            _ReportSum(colnum) +=Val(s)
+                            ' position. The text is read as a number in the cell's format culture;
+                            ' otherwise Val reads a leading number with "." as the decimal point:
+                            ' Val("12.5 kg") = 12.5, and text with no leading number adds 0.
+                            _ReportSum(colnum) +=f_SumValue(s, style.FormatProvider)
                         End If
 
                         If _BreakSumPrinted THen
-                            _BreakSum(colnum) +=Val(s)
+                            _BreakSum(colnum) +=f_SumValue(s, style.FormatProvider)
                         End If
 
                     End If
@@ -536,6 +545,8 @@ Partial Public Class VSDataGridView
                     bt = New Bitmap(btn.Width, btn.Height)
                     btn.DrawToBitmap(bt, New Rectangle(0, 0, bt.Width, bt.Height))
                     _ePrint.Graphics.DrawImage(bt, New Point(bounds.X, bounds.Y))
+                    bt.Dispose()
+                    btn.Dispose()
 
                 ElseIf TypeOf(col) Is DataGridViewCheckBoxColumn THen
 
@@ -552,6 +563,9 @@ Partial Public Class VSDataGridView
                     chk.DrawToBitmap(bmp, New Rectangle(CInt((bmp.Width - chk.Width) / 2), CInt((bmp.Height - chk.Height) / 2), chk.Width, chk.Height))
 
                     _ePrint.Graphics.DrawImage(bmp, New Point(bounds.X, bounds.Y))
+                    g.Dispose()
+                    bmp.Dispose()
+                    chk.Dispose()
 
                 ElseIf TypeOf(col) Is DataGridViewComboBoxColumn THen
 
@@ -562,6 +576,8 @@ Partial Public Class VSDataGridView
                     bm = New Bitmap( box.Width, box.Height)
                     box.DrawToBitmap(bm, New Rectangle(0, 0, bm.Width, bm.Height))
                     _ePrint.Graphics.DrawImage(bm, New Point(bounds.X, bounds.Y))
+                    bm.Dispose()
+                    box.Dispose()
                     'Impression du texte par dessus l'image de la combo vide
                     _ePrint.Graphics.DrawString( _
                         s.ToString(), _
@@ -631,10 +647,10 @@ Partial Public Class VSDataGridView
         RowBounds.X = _LeftXPrint
         RowBounds.Y = _CurrentYPrint
         RowBounds.Width = 0
-        RowBounds.Height = 0
+        RowBounds.Height = CInt(Font.GetHeight(_ePrint.Graphics))
 
         For Each colc In RowTemplate.HeaderCell.Columns.Values
-            RowBounds.X += RowBounds.Width
+            RowBounds.X += colc.Width
         Next
 
         For colnum = 0 to Columns.Count-1
@@ -667,6 +683,8 @@ Partial Public Class VSDataGridView
             End If
         Next
         _CurrentYPrint += maxheight
+
+        BreakSumBrush.Dispose()
 
     End Sub
 
@@ -710,10 +728,10 @@ Partial Public Class VSDataGridView
         RowBounds.X = _LeftXPrint
         RowBounds.Y = _CurrentYPrint
         RowBounds.Width = 0
-        RowBounds.Height = 0
+        RowBounds.Height = CInt(Font.GetHeight(_ePrint.Graphics))
 
         For Each colc In RowTemplate.HeaderCell.Columns.Values
-            RowBounds.X += RowBounds.Width
+            RowBounds.X += colc.Width
         Next
 
 
