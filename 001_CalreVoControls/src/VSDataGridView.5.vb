@@ -59,7 +59,7 @@ Partial Public Class VSDataGridView
         If (Not _Title.Equals("")) Then
             m_Premiere_Ligne = m_Premiere_Ligne + 1
             p_ExcelSheet.Range(f_Excel_GetRangeText(1, 2, 1, m_Intervalle_Cellule)).Merge()
-            m_Cell = p_ExcelSheet.Cells(1, 1)
+            m_Cell = p_ExcelSheet.Cells(1, 2)
             m_Cell.Value = _Title
             m_Cell.Font.Bold = True
             m_Cell.HorizontalAlignment = -4108
@@ -82,12 +82,12 @@ Partial Public Class VSDataGridView
             m_Cell.Value = _SubTitle
             m_Cell.Font.Bold = True
             m_Cell.HorizontalAlignment = -4108
-            m_Premiere_Ligne = m_Premiere_Ligne + 1
+            m_Premiere_Ligne = 4
         End If
 
         For Each m_TextLine In _lstTitleLine
 
-            m_Cell = p_ExcelSheet.Cells(m_Premiere_Ligne - 1, 2)
+            m_Cell = p_ExcelSheet.Cells(m_Premiere_Ligne, 2)
             m_Cell.Value = m_TextLine
             m_Cell.Font.Bold = False
             m_Premiere_Ligne = m_Premiere_Ligne + 1
@@ -95,7 +95,7 @@ Partial Public Class VSDataGridView
         Next
 
         ' Leaves one blank row between the extra title lines and the column headers. With a title,
-        ' a subtitle and two lines, the header lands on row 6.
+        ' a subtitle and two lines, the header lands on row 7.
         If (_lstTitleLine.Count > 0) Then
             m_Premiere_Ligne = m_Premiere_Ligne + 1
         End If
