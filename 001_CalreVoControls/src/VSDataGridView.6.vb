@@ -383,14 +383,14 @@ Partial Public Class VSDataGridView
 
                     ElseIf oColumn.ColumnType = eTextBoxColumnType.Pourcent Then
 
-                        Dim iValueInteger As Integer
+                        Dim dValuePourcent As Double
 
-                        ' A whole-number percentage is divided by 100 so the % format shows it
+                        ' A percentage is divided by 100 so the % format shows it
                         ' back: 15 becomes 0.15, shown as 15%. Other text leaves the cell
                         ' untouched.
-                        If Integer.TryParse(CType(oValue, String), iValueInteger) Then
+                        If Double.TryParse(CType(oValue, String), dValuePourcent) Then
 
-                            ooCell.Value = iValueInteger / 100
+                            ooCell.Value = dValuePourcent / 100
 
                         End If
 
