@@ -12,15 +12,17 @@ Partial Public Class VSDataGridView : Inherits System.Windows.Forms.DataGridView
 #Region "OPEN OFFICE"
     Private Function f_OpenOffice_Get_FormatId(ByVal p_oDoc As Object,
                                          ByVal p_NumberFormat As String) As Integer
-        ' Static locals keep the last format string and its key across calls on this instance;
-        ' asking again for the same string returns the stored key without calling queryKey on
-        ' p_oDoc.
+        ' Static locals keep the last document, format string and key across calls on this
+        ' instance; asking again for the same string on the same document returns the stored key
+        ' without calling queryKey on p_oDoc.
         Static l_DocLocale As Integer = -1
         Static _old_NumberFormat As String = ""
+        Static _old_Doc As Object = Nothing
 
-        If p_NumberFormat = _old_NumberFormat Then Return l_DocLocale
+        If p_NumberFormat = _old_NumberFormat AndAlso p_oDoc Is _old_Doc Then Return l_DocLocale
 
         _old_NumberFormat = p_NumberFormat
+        _old_Doc = p_oDoc
 
         ' p_oDoc is late bound, so these calls resolve at run time. queryKey gives -1 for an
         ' unknown format; then addNew is tried, and -1 comes back if that fails too.
@@ -396,10 +398,10 @@ Partial Public Class VSDataGridView : Inherits System.Windows.Forms.DataGridView
         Dim l_SepMil As String
         Dim l_Format As String
 
-        l_SepDec = NumberFormatInfo.CurrentInfo.NumberDecimalSeparator
-        l_SepMil = NumberFormatInfo.CurrentInfo.NumberGroupSeparator
-        ' Three sections: positive; negative; zero. Separators come from the current culture;
-        ' under en-US this is "#,##0;-#,##0;0".
+        l_SepDec = NumberFormatInfo.InvariantInfo.NumberDecimalSeparator
+        l_SepMil = NumberFormatInfo.InvariantInfo.NumberGroupSeparator
+        ' Three sections: positive; negative; zero. Separators are the invariant ones, as format
+        ' codes expect; this gives "#,##0;-#,##0;0".
         l_NumberFormat_Int = "#" & l_SepMil & "##0;-#" & l_SepMil & "##0;0"
 
         ' Set so an error message names the grid column being formatted.
@@ -468,6 +470,7 @@ Partial Public Class VSDataGridView : Inherits System.Windows.Forms.DataGridView
         'on affiche la barre de progression
         If Not f_Fire_StepEvent(5, _ExportStartStepMessage) Then
             l_Cancel = True
+            p_oCSV.Close()
             Return True 'Cancel
         End If
         Cursor.Current = Cursors.WaitCursor
@@ -491,6 +494,7 @@ Partial Public Class VSDataGridView : Inherits System.Windows.Forms.DataGridView
                 ex.Message
             MsgBox(l_ErrMsg, MsgBoxStyle.Critical, l_MsgBoxTitle)
         Finally
+            If Not l_Ret Then p_oCSV.Close()
             Cursor.Current = Cursors.Default
         End Try
 
@@ -600,12 +604,12 @@ Partial Public Class VSDataGridView : Inherits System.Windows.Forms.DataGridView
                             l_TypeBis = l_value.GetType()
                             If l_TypeBis Is GetType(Integer) Then
                                 l_value = CInt(l_value)
-                                ' Integers are minutes: 95 gives "01:35". "hh" is the hour part
-                                ' only, so 1500 minutes (1 day 1 hour) gives "01:00".
-                                l_value = TimeSpan.FromMinutes(CDbl(l_value)).ToString("hh':'mm")
+                                ' Integers are minutes: 95 gives "01:35". Hours are the total
+                                ' hours, so 1500 minutes (1 day 1 hour) gives "25:00".
+                                l_value = f_Format_Duration(TimeSpan.FromMinutes(CDbl(l_value)))
                             ElseIf l_TypeBis Is GetType(TimeSpan) Then
                                 l_TsDsource = CType(l_value, TimeSpan)
-                                l_value = l_TsDsource.ToString("hh':'mm")
+                                l_value = f_Format_Duration(l_TsDsource)
                             Else
                                 l_value = l_value.ToString()
                             End If
@@ -621,21 +625,27 @@ Partial Public Class VSDataGridView : Inherits System.Windows.Forms.DataGridView
                                 l_value = l_Int / 100
                             End If
 
-                        ElseIf oColumn.ColumnType = eTextBoxColumnType.Boolean Then
+                        ElseIf oColumn.ColumnType = eTextBoxColumnType.Boolean AndAlso Not "".Equals(l_value) Then
                             l_value = CType(l_value, Boolean).ToString()
                         End If
 
                         p_oCSV.AddValue(l_value)
                     Catch ex As Exception
-                        ' A failing cell shows its message and the loop goes on with the next
-                        ' column.
+                        ' A failing cell shows its message, is written empty, and the loop goes
+                        ' on with the next column.
                         MessageBox.Show(ex.Message)
+                        p_oCSV.AddValue(String.Empty)
                     End Try
                 End If
             Next
         Next
 
         Return True
+    End Function
+    Private Shared Function f_Format_Duration(ByVal p_Ts As TimeSpan) As String
+        Dim l_Abs As TimeSpan = p_Ts.Duration()
+        Return If(p_Ts < TimeSpan.Zero, "-", "") & CLng(Math.Floor(l_Abs.TotalHours)).ToString("00") &
+            ":" & l_Abs.Minutes.ToString("00")
     End Function
     ''' <summary>
     ''' Uses the same column rule as the export loops, so this count equals the number of columns
