@@ -264,6 +264,7 @@ Partial Public Class VSDataGridView
                 ' only until the next repaint of that strip.
                 Dim _grfThis As Graphics = Graphics.FromHwnd(Me.Handle)
                 _grfThis.DrawLine(Pens.Black, New Point(e.Location.X, Me.ColumnHeadersHeight + 1), New Point(e.Location.X, Me.Height))
+                _grfThis.Dispose()
                 ' Invalidating the 1 px strip at the previous x erases the guide line drawn on
                 ' the last move.
                 Invalidate(New Rectangle(_lastCursorPos.X, Me.ColumnHeadersHeight + 1, 1, Me.Height))
@@ -718,7 +719,11 @@ Partial Public Class VSDataGridView
                             ' displayed before it. The first scrolled column has no such
                             ' neighbour and gets -1.
                             If e.Location.X >= (Me.Columns(hti.ColumnIndex).GetHeaderCell.CurrentBounds.X - 5) AndAlso e.Location.X <= (Me.Columns(hti.ColumnIndex).GetHeaderCell.CurrentBounds.X + 5) Then
-                                _intResizeColumn = getColumnByDisplayOrder(Me.Columns(hti.ColumnIndex).DisplayIndex - 1).Index
+                                If getColumnByDisplayOrder(Me.Columns(hti.ColumnIndex).DisplayIndex - 1) IsNot Nothing Then
+                                    _intResizeColumn = getColumnByDisplayOrder(Me.Columns(hti.ColumnIndex).DisplayIndex - 1).Index
+                                Else
+                                    _intResizeColumn = -1
+                                End If
                             Else
                                 _intResizeColumn = hti.ColumnIndex
                             End If
@@ -765,10 +770,9 @@ Partial Public Class VSDataGridView
         If _blnresize AndAlso _intResizeColumn <> -1 Then
             If _lastCursorPos.X <> Me.Columns(_intResizeColumn).GetHeaderCell.CurrentBounds.X Then
                 If _lastCursorPos.X < Me.Columns(_intResizeColumn).GetHeaderCell.CurrentBounds.X Then
-                    ' When the pointer is left of the column's left edge, the width is the
-                    ' distance between them. Example: an edge at 100 and a pointer at 70 give
-                    ' 30.
-                    Me.Columns(_intResizeColumn).Width = Me.Columns(_intResizeColumn).GetHeaderCell.CurrentBounds.X - _lastCursorPos.X
+                    ' When the pointer is left of the column's left edge, the column shrinks
+                    ' to its minimum width.
+                    Me.Columns(_intResizeColumn).Width = Me.Columns(_intResizeColumn).MinimumWidth
                     Me.Invalidate(True)
                     Me.Groupes.Invalidate()
 
