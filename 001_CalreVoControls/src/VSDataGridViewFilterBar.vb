@@ -48,6 +48,14 @@ Public Class VSDataGridViewFilterBar
             Return _DataGridView
         End Get
         Set(ByVal Value As VSDataGridView)
+            If _DataGridView IsNot Nothing Then
+                RemoveHandler _DataGridView.Resize, AddressOf Me.f_OnDatagridResize
+                RemoveHandler _DataGridView.ColumnDisplayIndexChanged, AddressOf Me.f_OnDataGridColumnMoved
+                RemoveHandler _DataGridView.ColumnDisplayIndexChanged, AddressOf Me.f_OnColumnWidthChanged
+                RemoveHandler _DataGridView.Scroll, AddressOf f_OnScroll
+                RemoveHandler _DataGridView.ColumnWidthChanged, AddressOf f_OnColumnWidthChanged
+                If _DataGridView.FilterBar Is Me Then _DataGridView.FilterBar = Nothing
+            End If
             _DataGridView = Value
             If Value Is Nothing Then
                 f_Clear()
@@ -401,6 +409,7 @@ Public Class VSDataGridViewFilterBar
         ' filter.
         _TextChanged = True
         RaiseEvent FilterChanged()
+        If _DataGridView IsNot Nothing Then _DataGridView.SetFilter(Filter)
     End Sub
 #End Region
 End Class
