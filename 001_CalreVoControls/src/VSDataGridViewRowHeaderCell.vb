@@ -296,12 +296,16 @@ Public Class VSDataGridViewRowHeaderCell
     Dim p_Brush As New SolidBrush(p_CellStyle.ForeColor)
 
     Try
-      Dim p_Size As SizeF = graphics.MeasureString(CStr(Me.DataGridView.Rows(rowIndex).Cells(p_Col.Index).Value), New Font("Ms Sans Serif", 8))
+      Dim p_Size As SizeF
+      Using p_Font As New Font("Ms Sans Serif", 8)
+        p_Size = graphics.MeasureString(CStr(Me.DataGridView.Rows(rowIndex).Cells(p_Col.Index).Value), p_Font)
+      End Using
       graphics.DrawLine(Pens.LightGray, New Point(cellBounds.X + p_Left, cellBounds.Y), New Point(cellBounds.X + p_Left, cellBounds.Bottom))
       graphics.DrawString(CStr(Me.DataGridView.Rows(rowIndex).Cells(p_Col.Index).Value), p_CellStyle.Font, p_Brush, New Point(cellBounds.X + p_Left, CInt(cellBounds.Y + (cellBounds.Height - p_Size.Height) / 2)))
-      p_Brush.Dispose()
     Catch ex As Exception
 
+    Finally
+      p_Brush.Dispose()
     End Try
   End Sub
 
@@ -318,7 +322,8 @@ Public Class VSDataGridViewRowHeaderCell
                           ByVal p_Left As Integer)
     Dim intTop As Integer
     Try
-      Dim p_Size As SizeF = graphics.MeasureString(p_Col.Name, New Font("Ms Sans Serif", 8))
+      Using p_Font As New Font("Ms Sans Serif", 8)
+      Dim p_Size As SizeF = graphics.MeasureString(p_Col.Name, p_Font)
 
 
       ' With a group, the band starts ColumnHeadersHeight - 50 pixels higher, leaving room for the
@@ -342,7 +347,8 @@ Public Class VSDataGridViewRowHeaderCell
       End If
 
 
-      graphics.DrawString(p_Col.Name, New Font("Ms Sans Serif", 8), Brushes.Black, New Point(cellBounds.X + p_Left + 1, intTop))
+      graphics.DrawString(p_Col.Name, p_Font, Brushes.Black, New Point(cellBounds.X + p_Left + 1, intTop))
+      End Using
     Catch ex As Exception
 
     End Try
