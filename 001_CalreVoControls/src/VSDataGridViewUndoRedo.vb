@@ -126,11 +126,14 @@ Public Class vsDataGridViewUndoRedoCollection
   End Property
 
   ''' <summary>
-  ''' The new step replaces the current step's Follower, so steps that were undone beyond it can no
+  ''' The new step replaces the last applied step's Follower, so steps that were undone beyond it can no
   ''' longer be redone.
   ''' </summary>
   Public Function Add() As VSDataGridViewUndoRedo
     Dim p_new As New VSDataGridViewUndoRedo(_oGrid)
+    If Not _oCurrent Is Nothing AndAlso _oCurrent.StartPosition Then
+      _oCurrent = _oCurrent.Precedent
+    End If
     If _oCurrent Is Nothing Then
       _oCurrent = p_new
     Else
