@@ -425,7 +425,7 @@ Partial Public Class VSDataGridView
         End If
 
         If MyBase.IsCurrentCellInEditMode Then
-            If p_EventArgs.RowIndex >= 0 OrElse p_EventArgs.RowIndex < MyBase.Rows.Count Then
+            If p_EventArgs.RowIndex >= 0 AndAlso p_EventArgs.RowIndex < MyBase.Rows.Count Then
                 ' EndEdit is called only when another cell is clicked, so a click inside the
                 ' editing cell keeps the edit open.
                 If Me.CurrentCell.RowIndex <> p_EventArgs.RowIndex OrElse Me.CurrentCell.ColumnIndex <> p_EventArgs.ColumnIndex Then
@@ -701,17 +701,17 @@ Partial Public Class VSDataGridView
                 ' example, with 5 rows, (5, 2) targets (0, 3).
                 If p_row = Me.Rows.Count Then
                     NextCellRowIndex = 0
-                    If p_Column = Me.Columns.Count Then
+                    If p_Column = Me.Columns.Count - 1 Then
                         NextCellColIndex = 0
                     Else
                         NextCellColIndex = p_Column + 1
-                        While Me.Columns(p_Column).Visible = False
-                            NextCellColIndex = NextCellColIndex + 1
-                            If NextCellColIndex = Me.Columns.Count Then
-                                NextCellColIndex = 0
-                            End If
-                        End While
                     End If
+                    While Me.Columns(NextCellColIndex).Visible = False
+                        NextCellColIndex = NextCellColIndex + 1
+                        If NextCellColIndex = Me.Columns.Count Then
+                            NextCellColIndex = 0
+                        End If
+                    End While
                 Else
                     NextCellRowIndex = p_row + 1
                     NextCellColIndex = p_Column
