@@ -158,7 +158,7 @@ Public Class VSDatagridViewHeaderGroup
         End If
 
         If Me._LastColumn IsNot Nothing AndAlso Me._FirstColumn IsNot Nothing Then
-            cellBounds.Width = Me._LastColumn.CurrentBounds.Right - Me._FirstColumn.CurrentBounds.X
+            cellBounds.Width = Me._LastColumn.CurrentBounds.Right - cellBounds.X
         End If
 
         If cellBounds.Width > 0 Then
