@@ -115,7 +115,7 @@ Public Class VSDatagridViewHeaderGroupCollection
 
     Public Sub Add(ByVal key As Integer, ByVal value As VSDatagridViewHeaderGroup) Implements System.Collections.Generic.IDictionary(Of Integer, VSDatagridViewHeaderGroup).Add
         ' The back-reference is needed by HighLight and Paint to reach sibling groups. The Item
-        ' setter does not set it.
+        ' setter sets it as well.
         value.VsGroupeCollection = Me
         Me._tabGroupes.Add(key, value)
     End Sub
@@ -129,6 +129,7 @@ Public Class VSDatagridViewHeaderGroupCollection
             Return Me._tabGroupes.Item(key)
         End Get
         Set(ByVal value As VSDatagridViewHeaderGroup)
+            value.VsGroupeCollection = Me
             Me._tabGroupes.Item(key) = value
         End Set
     End Property
