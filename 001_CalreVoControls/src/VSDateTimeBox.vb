@@ -527,7 +527,7 @@ Public Class VSDateTimeBox
 
     <Category("Box"), _
     Description("Indique si le bouton de picker des heures est visible."), _
-    DefaultValue(False)> _
+    DefaultValue(True)> _
     Public Property TimeBtnVisible() As Boolean
         Get
             Return Me._TimeBtnVisible
@@ -855,11 +855,11 @@ Public Class VSDateTimeBox
         Dim DayRect As Rectangle
 
         DayRect = New Rectangle
-        TextBrush = New SolidBrush(_LeftTextForeColor)
 
         If _DayNameText.Length = 0 Then
             Exit Sub
         End If
+        TextBrush = New SolidBrush(_LeftTextForeColor)
         'Définir la largeur en fonction du nom du jour
         DayRect.Width = Convert.ToInt32(Math.Ceiling(g.MeasureString(_DayNameText, Me.Font).Width))
 
@@ -928,6 +928,7 @@ Public Class VSDateTimeBox
             If _DateBtnImage Is Nothing Then
                 Dim BtnPen As Pen = New Pen(Color.Black, 1)
                 g.DrawRectangle(BtnPen, _DateBtnBounds)
+                BtnPen.Dispose()
             Else
                 'Dessine le bouton en fond 3D
                 If _DateBtnClic Then
@@ -950,6 +951,7 @@ Public Class VSDateTimeBox
             If _TimeBtnImage Is Nothing Then
                 Dim BtnPen As Pen = New Pen(Color.Black, 1)
                 g.DrawRectangle(BtnPen, _TimeBtnBounds)
+                BtnPen.Dispose()
             Else
                 'Dessine le bouton en fond 3D
                 If _TimeBtnClic Then
@@ -1447,6 +1449,10 @@ Public Class VSDateTimeBox
         Dim strHeureSaisie() As String
         strHeureSaisie = p_chaine_points.Split(":"c)
         p_intMinutes = 0
+        Dim w_Nombre As Integer
+        For i As Integer = 0 To 1
+            If strHeureSaisie(i).Length > 0 AndAlso Not Integer.TryParse(strHeureSaisie(i), w_Nombre) Then Return False
+        Next
         'Si la partie heure est rensignée
         If strHeureSaisie(0).Length > 0 Then
             'Si la partie heure saisie est supérieure à 23 heures, 
@@ -1635,6 +1641,7 @@ Public Class VSDateTimeBox
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
+        MyBase.OnResize(e)
         Invalidate()
     End Sub
 
@@ -1651,7 +1658,7 @@ Public Class VSDateTimeBox
             ' current mode and tied to an editable field reacts.
             _DateBtnClic = True
             Invalidate(_DateBtnBounds)
-        ElseIf _TimeBtnBounds.Contains(e.X, e.Y) AndAlso _
+        ElseIf _TimeBtnVisible AndAlso _TimeBtnBounds.Contains(e.X, e.Y) AndAlso _
         Not Me.TextBox2.ReadOnly AndAlso _
         _BoxDataType <> eDateTimeBoxDataType.Date Then
             _TimeBtnClic = True
@@ -1686,7 +1693,7 @@ Public Class VSDateTimeBox
         If Not Me.TextBox1.ReadOnly AndAlso _DateBtnBounds.Contains(e.X, e.Y) AndAlso _
                 _BoxDataType <> eDateTimeBoxDataType.Time Then
             Me.Cursor = Cursors.Hand
-        ElseIf Not Me.TextBox2.ReadOnly AndAlso _TimeBtnBounds.Contains(e.X, e.Y) AndAlso _
+        ElseIf Not Me.TextBox2.ReadOnly AndAlso _TimeBtnVisible AndAlso _TimeBtnBounds.Contains(e.X, e.Y) AndAlso _
                 _BoxDataType <> eDateTimeBoxDataType.Date Then
             Me.Cursor = Cursors.Hand
         Else
@@ -1709,7 +1716,11 @@ Public Class VSDateTimeBox
         Select Case e.KeyValue
             Case Windows.Forms.Keys.Escape
                 ' on remet la valeur d'origine dans la boite
-                Me.TextBox1.Text = _BoxDate.ToString(_BoxDateFormat)
+                If _BoxDate.Date = INTERNAL_NULLDATE Then
+                    Me.TextBox1.Text = ""
+                Else
+                    Me.TextBox1.Text = _BoxDate.ToString(_BoxDateFormat)
+                End If
                 Me.TextBox1.SelectionLength = 0 ' Désélection du contenu du textbox
 
                 e.Handled = True
@@ -1815,8 +1826,6 @@ Public Class VSDateTimeBox
             If _blnSelectFieldOnFocus Then
                 Me.TextBox1.Focus()         'FIX:Impossible de sélectionner le texte lors du passage par tab 
                 Me.TextBox1.SelectAll()
-            Else
-                MyBase.OnEnter(e)
             End If
         End If
 
@@ -1978,7 +1987,7 @@ Public Class VSDateTimeBox
             Dim isUp As Boolean = e.Delta > 0
             Dim FirstItem, LastItem As ToolStripItem
             FirstItem = cms.GetItemAt(cms.DisplayRectangle.Left, cms.DisplayRectangle.Top + cms.Padding.Top)
-            LastItem = cms.GetItemAt(cms.DisplayRectangle.Left, cms.DisplayRectangle.Bottom + cms.Padding.Bottom)
+            LastItem = cms.GetItemAt(cms.DisplayRectangle.Left, cms.DisplayRectangle.Bottom - cms.Padding.Bottom - 1)
             cms.[Select]() ' prevent execution during reaching the end items
             If isUp Then
                 If FirstItem Is _First_cms_Item = False Then
