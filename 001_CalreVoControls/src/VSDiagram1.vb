@@ -159,6 +159,7 @@ Public Class VSDiagram1
         End Get
         Set(ByVal Value As Integer)
             _ArrowHeight = Value
+            _BoundsOK = False
         End Set
     End Property
 
@@ -169,6 +170,7 @@ Public Class VSDiagram1
         End Get
         Set(ByVal Value As Integer)
             _StackSpacing = Value
+            _BoundsOK = False
         End Set
     End Property
 
@@ -938,6 +940,7 @@ Public Class VSDiagram1
         _StackLinks = New SortedList
         _Id_CentralBox = -1
         _BoundsOK = False
+        _StackExists = False
         _Max_Relation = -1
         ReDim _StackTopHeader(-1)
         ReDim _StackBottomHeader(-1)
