@@ -9,7 +9,7 @@ Partial Class VSDurationBox
                 components.Dispose()
             End If
         End If
-        Me.Dispose()
+        f_Liberer_Ressources()
         MyBase.Dispose(disposing)
     End Sub
 
