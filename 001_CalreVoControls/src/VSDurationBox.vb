@@ -133,7 +133,7 @@ Public Class VSDurationBox
     ''' <summary>
     ''' The Format and Parse handlers added by BindData are detached.
     ''' </summary>
-    Public Overloads Sub Dispose()
+    Private Sub f_Liberer_Ressources()
         If Not _BindData Is Nothing Then
             RemoveHandler _BindData.Format, AddressOf OnBindingFormat
             RemoveHandler _BindData.Parse, AddressOf OnBindingParse
@@ -195,9 +195,9 @@ Public Class VSDurationBox
             Return _BoxUnit
         End Get
         Set(ByVal Value As eDurationBoxUnit)
-            ' Only the field changes here. The boxes are refilled in the new unit on the next
-            ' f_Afficher_Duration call.
+            ' The boxes are refilled in the new unit right away.
             _BoxUnit = Value
+            f_Afficher_Duration()
         End Set
     End Property
 
@@ -771,12 +771,14 @@ Public Class VSDurationBox
         'Dessin du textbox initial
         f_DrawTextBox()
         Me.f_DrawLabel(pe.Graphics)
+        MyBase.OnPaint(pe)
     End Sub
 
     ''' <summary>
     ''' Layout is computed in OnPaint, so a resize only needs a full redraw.
     ''' </summary>
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
         Me.Invalidate()
     End Sub
 #End Region
@@ -842,6 +844,14 @@ Public Class VSDurationBox
 
     Private Sub upd_x_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles upd_Unit1.Validated, upd_Unit2.Validated
         RaiseEvent Validated(Me, e)
+    End Sub
+
+    Private Sub upd_x_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles upd_Unit1.KeyPress, upd_Unit2.KeyPress
+        RaiseEvent KeyPress(Me, e)
+    End Sub
+
+    Private Sub upd_x_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles upd_Unit1.KeyUp, upd_Unit2.KeyUp
+        RaiseEvent KeyUp(Me, e)
     End Sub
 
     ''' -----------------------------------------------------------------------------
