@@ -315,7 +315,8 @@ Public Property Engine() As eFilterTextBoxEngine
                     End If
                 End If
             End If
-            l_Index = p_Text.IndexOf(":", l_Index + 1)
+            l_MaxIndex = l_Filtre_tmp.Length - 2
+            l_Index = l_Filtre_tmp.IndexOf(":", l_Index + 1)
         Loop
         Return l_Filtre_tmp.Replace(" ", "")
     End Function
@@ -352,6 +353,7 @@ Public Property Engine() As eFilterTextBoxEngine
                     If _DatePartCharacter <> l_DatePartCharacter Then Return False
                 End If
                 p_Valeur = p_Valeur.Substring(1)
+                If Not f_Controler_valeur_numerique(p_Valeur) Then Return False
                 Return f_Preparer_Element_Dates_SQL(p_ColumnName, p_Operateur, p_Valeur)
             End If
         Else
@@ -459,6 +461,7 @@ Public Property Engine() As eFilterTextBoxEngine
     Private Function f_Preparer_MinTimeSpan_SQL(ByRef p_Valeur As String) As Boolean
         Dim l_Regex As New Regex("^((?<day>\d+)[dj])?((?<hour>\d+)[h:])?((?<min>\d+)m?)?$", RegexOptions.IgnoreCase)
         Dim l_Match As Match = l_Regex.Match(p_Valeur)
+        If Not l_Match.Success Then Return False
         Dim l_day As Integer = Val(l_Match.Groups("day").Value)
         Dim l_Hour As Integer = Val(l_Match.Groups("hour").Value)
         Dim l_min As Integer = Val(l_Match.Groups("min").Value)
@@ -555,7 +558,7 @@ Public Property Engine() As eFilterTextBoxEngine
         l_Filtre = ""
         Select Case _ColumnType
             Case eFilterTextBoxColumnType.String, eFilterTextBoxColumnType.Text
-                p_Text = p_Text.Replace("%", _Engine_Joker).Replace("*", _Engine_Joker)
+                p_Text = p_Text.Replace("%", _Engine_Joker).Replace("*", _Engine_Joker).Replace("\;", ";")
                 l_Filtre = f_Construire_filtrage_simple_string(p_Text, p_ColumnName)
             Case eFilterTextBoxColumnType.Integer, eFilterTextBoxColumnType.Decimal, eFilterTextBoxColumnType.Pourcent
                 p_Text = p_Text.Replace(" ", "").Replace(",", ".")
@@ -588,6 +591,7 @@ Public Property Engine() As eFilterTextBoxEngine
         Dim l_Etape As Short
         Dim l_Pos As Integer
         Dim l_Egal_present As Boolean
+        Dim l_Exclure As Boolean = False
         Dim l_Valeur1_Operateur As String
         Dim l_Valeur1_Valeur As String
         Dim l_Valeur2_Operateur As String
@@ -831,6 +835,7 @@ Public Property Engine() As eFilterTextBoxEngine
                         l_OK = False
                     Else
                         If Char.IsDigit(l_valeur.Chars(0)) Then
+                            l_Exclure = (l_Operateur_valeur1 = "<>")
                             l_Valeur1_Operateur = "<="
                             l_Valeur1_Valeur = l_valeur
                             l_Valeur2_Operateur = ">="
@@ -846,9 +851,9 @@ Public Property Engine() As eFilterTextBoxEngine
                 If (l_OK) Then l_OK = f_Analyser_Dates_SQL(l_Valeur_SQL, l_Valeur1_Operateur, l_Valeur1_Valeur)
 
             Case eFilterTextBoxColumnType.MinTimeSpan
-                f_Preparer_MinTimeSpan_SQL(l_Valeur1_Valeur)
-                f_Preparer_MinTimeSpan_SQL(l_Valeur2_Valeur)
-                f_Preparer_MinTimeSpan_SQL(l_valeur)
+                If (l_OK) Then l_OK = f_Preparer_MinTimeSpan_SQL(l_Valeur1_Valeur)
+                If (l_OK) Then l_OK = f_Preparer_MinTimeSpan_SQL(l_Valeur2_Valeur)
+                If (l_OK) Then l_OK = f_Preparer_MinTimeSpan_SQL(l_valeur)
             Case Else
                 ';--Controle que l'operateur est toujours accompagne de sa valeur
                 If Not String.IsNullOrEmpty(l_Operateur_valeur1) AndAlso String.IsNullOrEmpty(l_valeur) Then
@@ -877,6 +882,7 @@ Public Property Engine() As eFilterTextBoxEngine
                     l_Filtre = l_Valeur_SQL & l_Valeur1_Operateur & l_Valeur1_Valeur
                 End If
             End If
+            If l_Exclure Then l_Filtre = "NOT (" & l_Filtre & ")"
         Else
             l_Filtre = "?"
         End If
@@ -1241,11 +1247,12 @@ Public Property Engine() As eFilterTextBoxEngine
                     Else
                         l_Saisie_Inverse = True
                         l_Temp = l_Temp.Substring(2).TrimStart
+                        If l_Filtre.Length > 0 Then l_Filtre = "(" & l_Filtre & ")"
                     End If
                 End If
 
                 If l_OK_Compteur Then
-                    l_Filtre = l_Filtre & " AND "
+                    l_Filtre = l_Filtre & IIf(l_Saisie_Inverse, " AND ", " OR ")
                 Else
                     l_OK_Compteur = True
                 End If
