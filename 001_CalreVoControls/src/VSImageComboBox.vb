@@ -26,6 +26,12 @@ Public Class VSImageComboBox
             If Not components Is Nothing Then
                 components.Dispose()
             End If
+            If Not _ImageList Is Nothing Then
+                RemoveHandler _ImageList.RecreateHandle, AddressOf Me.OnImageListHandleRecreated
+            End If
+            If Not _ItemFormat Is Nothing Then
+                _ItemFormat.Dispose()
+            End If
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -133,7 +139,7 @@ Public Class VSImageComboBox
 
         ' Image and item share the same index, so item 3 shows image 3. With no image at that
         ' index, the text starts 2 pixels in, as it does when images are hidden.
-        If Index < 0 Or Index >= _ImageList.Images.Count Then
+        If _ImageList Is Nothing OrElse Index < 0 OrElse Index >= _ImageList.Images.Count Then
             Return 2
         Else
             i = _ImageList.Images(Index)
@@ -165,7 +171,7 @@ Public Class VSImageComboBox
 
         If TypeOf Me.DataSource Is DataTable Then
             ' The cell is compared late-bound with the string "0".
-            If CType(Me.DataSource, DataTable).Rows(e.Index)(Me.ValueMember) = "0" Then
+            If Not CType(Me.DataSource, DataTable).Rows(e.Index).IsNull(Me.ValueMember) AndAlso CType(Me.DataSource, DataTable).Rows(e.Index)(Me.ValueMember) = "0" Then
                 ' A back colour that differs from the control's means the entry is highlighted, so
                 ' the text is written in the control's back colour to stay readable against it.
                 If e.BackColor.Equals(Me.BackColor) Then
@@ -182,7 +188,7 @@ Public Class VSImageComboBox
                 End If
             End If
             ' Item0Text replaces the displayed text only when it is not empty.
-            If CType(Me.DataSource, DataTable).Rows(e.Index)(Me.ValueMember) = "0" AndAlso _Item0Text.Length > 0 Then
+            If Not CType(Me.DataSource, DataTable).Rows(e.Index).IsNull(Me.ValueMember) AndAlso CType(Me.DataSource, DataTable).Rows(e.Index)(Me.ValueMember) = "0" AndAlso _Item0Text.Length > 0 Then
                 e.Graphics.DrawString(_Item0Text, Me.Font, clBrush, rBounds, _ItemFormat)
             Else
                 e.Graphics.DrawString(CStr(CType(Me.DataSource, DataTable).Rows(e.Index)(Me.DisplayMember)), Me.Font, clBrush, rBounds, _ItemFormat)
@@ -216,6 +222,7 @@ Public Class VSImageComboBox
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
         Me.Invalidate()
     End Sub
 
