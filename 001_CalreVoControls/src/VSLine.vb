@@ -152,6 +152,10 @@ Public Class VSLine
 
     End Sub
 
+    Private Sub VSLine_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        _Stylo.Dispose()
+    End Sub
+
 #End Region
 
 End Class
