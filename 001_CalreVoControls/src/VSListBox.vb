@@ -56,7 +56,7 @@ Partial Public Class VSListBox
                 Try
                     ' With no selection the lookup gets a null key and throws; the Catch turns
                     ' that into "-1".
-                    strNumSelected = CStr(_ColKey.Item(Me.SelectedItem))
+                    If _ColKey.ContainsKey(Me.SelectedItem) Then strNumSelected = CStr(_ColKey.Item(Me.SelectedItem))
                 Catch
                     strNumSelected = "-1"
                 End Try
