@@ -71,9 +71,10 @@ Public Class VSPhoneTextBox
         End Get
         Set(value As DataTable)
             _dt_Pays = value
-            ' Assigning a table does not load the default country. That happens in
-            ' DefaultCountryCode's setter or when a value without a code is displayed.
+            ' Assigning a table loads the default country. DefaultCountryCode's setter can
+            ' replace it later.
             _table_Pays_Chargee = (value IsNot Nothing)
+            f_Charger_Pays_ParCode(_Cod_Pays_Defaut)
 
             RbtnEnabled = (value IsNot Nothing)
         End Set
@@ -435,11 +436,13 @@ Public Class VSPhoneTextBox
         If IsDBNull(_BoxText) Then _BoxText = ""
 
         If _Indicatif.Length > 0 AndAlso _Indicatif <> "0" Then
+            Dim Cod_Pays_Choisi As String = _Cod_Pays
             f_Separer_Indicatif_Numero(_BoxText, Indicatif_Saisie, Numero_Saisi, Poste_Saisi)
+            f_Charger_Pays_ParCode(Cod_Pays_Choisi)
 
             ' f_Separer_Indicatif_Numero may have reloaded the country from a typed "+code", so
-            ' _Indicatif here can differ from the one tested above. A typed code that is found is
-            ' therefore kept.
+            ' the active country is loaded again before comparing. A typed code that differs is
+            ' therefore replaced.
             If Indicatif_Saisie <> _Indicatif Then
                 ' On an empty field this produces "+<code> " as a prefill.
                 Texte_Format = "+" & _Indicatif & " " & Numero_Saisi
