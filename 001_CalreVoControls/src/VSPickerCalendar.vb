@@ -305,17 +305,17 @@ Public Class VSPickerCalendar
     ''' and a form 300 wide, X 1100 gives 980.
     ''' </summary>
     Public Function f_Calculer_PopUp_Location(ByVal FormSize As Size, ByVal p_Location As Point) As Point
-        Dim ScreenArea As Rectangle = SystemInformation.WorkingArea
+        Dim ScreenArea As Rectangle = Screen.FromPoint(p_Location).WorkingArea
         Dim retValue As New Point
 
-        If p_Location.X + FormSize.Width > ScreenArea.Width Then
-            retValue.X = ScreenArea.Width - FormSize.Width
+        If p_Location.X + FormSize.Width > ScreenArea.Right Then
+            retValue.X = ScreenArea.Right - FormSize.Width
         Else
             retValue.X = p_Location.X
         End If
 
-        If p_Location.Y + FormSize.Height > ScreenArea.Height Then
-            retValue.Y = ScreenArea.Height - FormSize.Height
+        If p_Location.Y + FormSize.Height > ScreenArea.Bottom Then
+            retValue.Y = ScreenArea.Bottom - FormSize.Height
         Else
             retValue.Y = p_Location.Y
         End If
