@@ -129,7 +129,6 @@ Public Class VSRichTextBox
 #Region " RichTextBox - Insere intelligente "
     Public Sub Inserer_Texte(ByVal p_Texte As String)
         ''Insere un texte intelligent 
-        Dim deb As String = MyBase.Rtf.Substring(0, MyBase.SelectionStart)
         Dim newDeb As String
 
         ' Text gets a trailing space unless it ends with CRLF, so consecutive insertions stay
@@ -144,8 +143,7 @@ Public Class VSRichTextBox
 
         MyBase.SelectedText = newDeb ' ajouter un " " pour arriver apres
 
-        ' deb.Length equals SelectionStart, so this puts the caret just after the inserted text.
-        MyBase.SelectionStart = deb.Length + newDeb.Length
+        ' The control leaves the caret just after the inserted text, however it stores line breaks.
         MyBase.SelectionLength = 0
         MyBase.ScrollToCaret()
         MyBase.Focus()
@@ -275,6 +273,7 @@ Public Class VSRichTextBox
             ' becomes the next page's charFrom.
             HDCWP = SendMessage(MyBase.Handle, EM_FORMATRANGE, IP, stripeSup)
             Marshal.FreeCoTaskMem(stripeSup)
+            SendMessage(MyBase.Handle, EM_FORMATRANGE, IntPtr.Zero, IntPtr.Zero)
 
             ' The HDC is released only after the message returns, because the control draws into
             ' it synchronously.
