@@ -384,6 +384,7 @@ Partial Public Class VSTextBox
                 BtnPen = New Pen(Color.Black, 1)
 
                 g.DrawRectangle(BtnPen, _LbtnBounds)
+                BtnPen.Dispose()
             Else
                 If _LbtnClic Then
                     _ColorMan.DrawButtonHighlight(g, _LbtnBounds, False, VSColorManager.HighlightMode.Pushed)
@@ -404,6 +405,7 @@ Partial Public Class VSTextBox
                 BtnPen = New Pen(Color.Black, 1)
 
                 g.DrawRectangle(BtnPen, _RbtnBounds)
+                BtnPen.Dispose()
             Else
                 If _RbtnClic Then
                     _ColorMan.DrawButtonHighlight(g, _RbtnBounds, False, VSColorManager.HighlightMode.Pushed)
@@ -424,6 +426,7 @@ Partial Public Class VSTextBox
             If _Rbtn2Image Is Nothing Then
                 BtnPen = New Pen(Color.Black, 1)
                 g.DrawRectangle(BtnPen, _Rbtn2Bounds)
+                BtnPen.Dispose()
             Else
                 If _Rbtn2Clic Then
                     _ColorMan.DrawButtonHighlight(g, _Rbtn2Bounds, False, VSColorManager.HighlightMode.Pushed)
@@ -565,6 +568,11 @@ Partial Public Class VSTextBox
                 f_ModifierBoxText_Integer(f_FilterString(p_Text))
             Case eTextBoxDataType.Decimal
                 f_ModifierBoxText_Decimal(f_FilterString(p_Text))
+            Case eTextBoxDataType.MinTimeSpan
+                ' Only the unit that f_Afficher_MinTimeSpan appends to "h:mm" is removed; typed letters stay.
+                Dim l_Duree As Match = Regex.Match(p_Text.Trim(), "^(\d+:\d{2})\s*" & Regex.Escape(_RightUnit) & "$")
+                If _RightUnit.Length > 0 AndAlso l_Duree.Success Then p_Text = l_Duree.Groups(1).Value
+                f_ModifierBoxText_String(p_Text)
             Case Else
                 f_ModifierBoxText_String(p_Text)
         End Select
@@ -597,6 +605,12 @@ Partial Public Class VSTextBox
     Private Sub f_ModifierBoxText_Decimal(ByVal p_Text As String)
         Dim doubleValue As Double
         Dim strText As String
+
+        ' Displayed group separators are dropped and the decimal separator is put in the stored
+        ' "." form before conversion.
+        If _ThousandsVisible AndAlso _NumberInfo.NumberGroupSeparator.Length > 0 Then
+            p_Text = p_Text.Replace(_NumberInfo.NumberGroupSeparator, "").Replace(_NumberInfo.NumberDecimalSeparator, ".")
+        End If
 
         If _ZeroValue = eTextBoxZero.ZeroEmptyYes Then
             If p_Text.Length = 0 Then
@@ -764,6 +778,7 @@ Partial Public Class VSTextBox
             TextBox1.BackColor = _BoxRoBackColor
             TextBox1.ForeColor = _BoxRoForeColor
             ' A new menu is built on every switch into read-only mode.
+            If _cms_Box IsNot Nothing Then _cms_Box.Dispose()
             _cms_Box = New ContextMenuStrip
             If _Msg_Copy.Length > 0 Then
                 _cms_Box.Items.Add(_Msg_Copy, Nothing, AddressOf Me.cms_Copier)
@@ -1155,7 +1170,8 @@ Public Property BoxWidth() As Integer
         End Get
         Set(ByVal Value As String)
             TextBox1.SelectedText = Value
-            f_Valider_Saisie(Value)
+            f_Valider_Saisie(TextBox1.Text)
+            f_ModifierBoxText(TextBox1.Text)
         End Set
     End Property
 
@@ -1953,7 +1969,7 @@ Public Shadows Property Rbtn2Enabled() As Boolean
                     SetValue(0.0)
                 End Try
             Case Else
-                BoxText = Value.ToString
+                BoxText = If(Value Is Nothing, "", Value.ToString)
         End Select
     End Sub
 
@@ -2097,6 +2113,7 @@ Public Shadows Property Rbtn2Enabled() As Boolean
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
         Invalidate()
 
     End Sub
