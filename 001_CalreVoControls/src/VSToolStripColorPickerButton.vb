@@ -71,6 +71,7 @@ Public Class VSToolStripColorPickerButton
     Public Sub InitializeColorPicker()
 
         ' Définit la disposition des items sur la palette.
+        Dim l_OldDropDown As ToolStripDropDown = _DropDownControl
         _DropDownControl = New ToolStripDropDown
         Dim l_TableLayout As TableLayoutSettings
         ' RowCount or ColumnCount below 2 gives a single stacked row or column. Otherwise a table
@@ -109,6 +110,10 @@ Public Class VSToolStripColorPickerButton
 
         ' Ajoute la palette comme menu déroulant du ToolStripButton.
         Me.DropDown = _DropDownControl
+        ' Libère la palette précédente et ses items.
+        If l_OldDropDown IsNot Nothing Then
+            l_OldDropDown.Dispose()
+        End If
     End Sub
 
     Private Sub Item_Click(ByVal sender As Object, ByVal e As EventArgs)
