@@ -20,7 +20,7 @@ Partial Public Class VSTriStateTreeview
     ''' <summary>
     ''' Layout must match the native TVHITTESTINFO: point, flags, item handle.
     ''' </summary>
-    <StructLayout(LayoutKind.Sequential, Pack:=1)> _
+    <StructLayout(LayoutKind.Sequential)> _
     Private Structure sTreeViewHitTestInfo
         Public pt As Point
         Public flags As eTreeViewHit
@@ -121,18 +121,13 @@ Partial Public Class VSTriStateTreeview
 
         ' Create the event args and call the event
         Dim tr1 As New TreeViewCancelEventArgs(node, False, action)
+        Dim priorImage As Integer = node.ImageIndex
+        Dim priorSelected As Integer = node.SelectedImageIndex
         MyBase.OnBeforeCheck(tr1)
         If tr1.Cancel Then
-            ' Set the state back; the test to look for is if
-            ' it is a grey (or a check), because an unchecked
-            ' cannot cancel a check, they can only go to grey
-            If state = eCheckState.Checked Then
-                node.ImageIndex = CInt(eCheckState.Unchecked)
-                node.SelectedImageIndex = CInt(eCheckState.Unchecked)
-            Else
-                node.ImageIndex = CInt(eCheckState.Checked)
-                node.SelectedImageIndex = CInt(eCheckState.Checked)
-            End If
+            ' Set the state back to what the node had before the event
+            node.ImageIndex = priorImage
+            node.SelectedImageIndex = priorSelected
             ' Both exits must call EndUpdate to match BeginUpdate, or drawing stays suspended.
             Me.EndUpdate()
             Exit Sub
