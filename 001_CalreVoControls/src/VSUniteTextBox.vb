@@ -153,7 +153,7 @@ Public Class VSUniteTextBox
                     RemoveHandler _BindData.Parse, AddressOf OnBindingParse_Decimal
                 Case eUniteBoxDataType.Duree
                     RemoveHandler _BindData.Format, AddressOf OnBindingFormat_Duree
-                    RemoveHandler _BindData.Parse, AddressOf OnBindingParse_Decimal
+                    RemoveHandler _BindData.Parse, AddressOf OnBindingParse_Duree
                 Case Else
                     RemoveHandler _BindData.Format, AddressOf OnBindingFormat_String
                     RemoveHandler _BindData.Parse, AddressOf OnBindingParse_String
@@ -259,7 +259,7 @@ Public Class VSUniteTextBox
                 .Width = CInt(15 * Me._XScaleFactor)
                 ' Centres the checkbox vertically on the text box.
                 .Top = txt_Texte.Top + (txt_Texte.Height - chk_Control.Height) / 2
-                .Left = txt_Texte.Left - 2 - (chk_Control.Width * Me._XScaleFactor)
+                .Left = txt_Texte.Left - 2 - chk_Control.Width
                 .Visible = True
             End With
         Else
@@ -267,6 +267,7 @@ Public Class VSUniteTextBox
                 ' The checkbox is removed and dropped when hidden; a new one is built the next
                 ' time it is shown.
                 Me.Controls.Remove(chk_Control)
+                chk_Control.Dispose()
             End If
             chk_Control = Nothing
         End If
@@ -450,7 +451,7 @@ Public Class VSUniteTextBox
             dValue = 0
         Else
             'Adaptation des séparateurs
-            p_Text = p_Text.Replace(".", _NumberInfo.NumberDecimalSeparator)
+            If Not p_Text.Contains(_NumberInfo.NumberDecimalSeparator) Then p_Text = p_Text.Replace(".", _NumberInfo.NumberDecimalSeparator)
             'Conversion en valeurs
             Try
                 dValue = Double.Parse(p_Text, Globalization.NumberStyles.AllowLeadingSign Or Globalization.NumberStyles.AllowDecimalPoint Or Globalization.NumberStyles.AllowThousands)
@@ -602,8 +603,10 @@ Public Class VSUniteTextBox
 
         If _ZeroValue = eTextBoxZero.ZeroEmptyYes AndAlso _BoxText.Length = 0 Then
             txt_Texte.Text = ""
+            _oValeur = 0.0
         Else
             Dim dValue As Double = f_Convertir_String_To_Double(_BoxText)
+            _oValeur = dValue
             If Not Me._FormatLoaded Then
                 f_Init_BoxFormat()
             End If
@@ -621,12 +624,19 @@ Public Class VSUniteTextBox
         If Not Me._FormatLoaded Then
             f_Init_BoxFormat()
         End If
-        Dim dValue As TimeSpan = TimeSpan.FromMinutes(CType(Me._oValeur, Double))
+        Dim dValue As TimeSpan = TimeSpan.FromMinutes(f_Convertir_Duree_To_Minutes(_BoxText))
         ' Shown as "h:mm" plus a trailing space, the same shape as the numeric formats.
         txt_Texte.Text = String.Format("{0}:{1:00}", dValue.Hours + dValue.Days * 24, dValue.Minutes)
         txt_Texte.Text += " "
         _blnSaisieValidee = False
     End Sub
+
+    Private Function f_Convertir_Duree_To_Minutes(ByVal p_Text As String) As Double
+        If p_Text Is Nothing OrElse p_Text.Trim().Length = 0 Then Return 0
+        Dim tab_Parties() As String = p_Text.Trim().Split(":"c)
+        If tab_Parties.Length = 2 Then Return Val(tab_Parties(0)) * 60 + Val(tab_Parties(1))
+        Return Val(p_Text)
+    End Function
 
     Protected Overridable Function f_Valider_Saisie(ByVal p_Text As String) As Boolean
 
@@ -745,6 +755,9 @@ Public Class VSUniteTextBox
         Dim oMatch As Match
         ' The patterns are tried in this order, and the first that matches wins. Input matching
         ' none of them shows the duration format message.
+        If Not Me._FormatLoaded Then
+            f_Init_BoxFormat()
+        End If
         oMatch = _BoxRegex(0).Match(p_Text)
         If oMatch.Success AndAlso oMatch.Groups.Count >= 3 Then
             Dim strHeures As String = oMatch.Groups(2).ToString()
@@ -967,7 +980,7 @@ Public Class VSUniteTextBox
     End Property
 
     <Category("Box")> _
-    <DefaultValue(False)> _
+    <DefaultValue(True)> _
     <DescriptionAttribute("Active ou non la mise à l'échelle automatique par rapport aux propriétés d'affichage de l'ordinateur.")> _
     Public Property Autoscaling() As Boolean
         Get
@@ -1206,7 +1219,7 @@ Public Class VSUniteTextBox
     <DescriptionAttribute("Lit ou définit si la zone de saisie et active ou non")> _
     Public ReadOnly Property SaisieActive() As Boolean
         Get
-            Return _ReadOnlyCheck
+            Return Not _ReadOnlyCheck
         End Get
     End Property
 
@@ -1257,6 +1270,7 @@ Public Class VSUniteTextBox
             Me.SetStyle(ControlStyles.Selectable, False)
             txt_Texte.BackColor = _BoxRoBackColor
             txt_Texte.ForeColor = _BoxRoForeColor
+            If Not _cms_Box Is Nothing Then _cms_Box.Dispose()
             _cms_Box = New ContextMenuStrip()
             If _Msg_Copy.Length > 0 Then
                 _cms_Box.Items.Add(_Msg_Copy, Nothing, AddressOf Me.cms_Copier)
@@ -1575,7 +1589,7 @@ Public Class VSUniteTextBox
                 AddHandler _BindData.Parse, AddressOf OnBindingParse_Decimal
             Case eUniteBoxDataType.Duree
                 AddHandler _BindData.Format, AddressOf OnBindingFormat_Duree
-                AddHandler _BindData.Parse, AddressOf OnBindingParse_Decimal
+                AddHandler _BindData.Parse, AddressOf OnBindingParse_Duree
             Case Else
                 AddHandler _BindData.Format, AddressOf OnBindingFormat_String
                 AddHandler _BindData.Parse, AddressOf OnBindingParse_String
@@ -1764,6 +1778,7 @@ Public Class VSUniteTextBox
     End Sub
 
     Protected Overloads Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
         Me.Invalidate()
     End Sub
 
@@ -2073,7 +2088,7 @@ Public Class VSUniteTextBox
         If cevent.Value = "" Then
             cevent.Value = 0
         ElseIf cevent.DesiredType IsNot GetType(String) Then
-            cevent.Value = Val(cevent.Value)
+            cevent.Value = f_Convertir_Duree_To_Minutes(CStr(cevent.Value))
         End If
 
     End Sub
