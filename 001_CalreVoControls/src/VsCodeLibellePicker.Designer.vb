@@ -9,7 +9,7 @@ Partial Class VsCodeLibellePicker
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
-            Dispose()
+            f_Liberer_Ressources()
         Finally
             MyBase.Dispose(disposing)
         End Try
