@@ -172,7 +172,7 @@ Public Class VsCodeLibellePicker
     ''' Réalise le processus de nettoyage (libération d'espace mémoire par exemple)
     ''' avant la destruction du control.
     ''' </summary>
-    Public Overloads Sub Dispose()
+    Private Sub f_Liberer_Ressources()
 
         ' After Dispose, the option and filter lists are Nothing, and Ajoute_Option,
         ' Ajoute_Filtre_Code_Libelle and opening the picker can no longer be used.
@@ -242,13 +242,13 @@ Public Class VsCodeLibellePicker
             Ret.X = BtnRect.Left
         End If
 
-        If BtnRect.Top + FormSize.Height > ScreenRect.Height Then
+        If BtnRect.Bottom + FormSize.Height > ScreenRect.Height Then
             ' La boite modale déborde en bas -> la caler sur le bord bas
 
             Ret.Y = ScreenRect.Height - FormSize.Height
         Else
-            ' Y starts at the button's top edge, not at its bottom.
-            Ret.Y = BtnRect.Top
+            ' Y starts at the button's bottom edge, so the popup appears below it.
+            Ret.Y = BtnRect.Bottom
         End If
 
         Return Ret
@@ -957,7 +957,7 @@ Public Class VsCodeLibellePicker
                 ' La chaine ne peut être interpétée comme un nombre entier:
                 ' Sélectionner la chaine affichée et retourner faux 
                 txt_Code.Select(0, txt_Code.Text.Length)
-                f_Afficher_message(1)
+                f_Afficher_message(2)
                 Return False
             End Try
         End If
@@ -1009,7 +1009,7 @@ Public Class VsCodeLibellePicker
                 ' La chaine ne peut être interpétée comme un nombre réel:
                 ' Sélectionner la chaine affichée et retourner faux 
                 txt_Code.Select(0, txt_Code.Text.Length)
-                f_Afficher_message(1)
+                f_Afficher_message(2)
                 Return False
             End Try
         End If
@@ -1053,8 +1053,8 @@ Public Class VsCodeLibellePicker
     ''' </summary>
     ''' <param name="Index">Type de message</param>
     Private Sub f_Afficher_message(ByVal Index As Integer)
-        ' Every caller passes 1, so validation failures all show the range message. The message
-        ' box uses LabelText as its title.
+        ' Text that does not parse shows the incorrect-value message; other validation failures
+        ' show the range message. The message box uses LabelText as its title.
         Dim Msg As String
 
         Select Case Index
@@ -1429,6 +1429,7 @@ Public Class VsCodeLibellePicker
                 txt_Code.ForeColor = _BoxRoForeColor
                 ' A new copy menu is built each time the control is set to read-only. Msg_Copy is
                 ' read at that moment, so changing it later does not affect existing menus.
+                If _cms_Box IsNot Nothing Then _cms_Box.Dispose()
                 _cms_Box = New ContextMenuStrip
                 If _Msg_Copy.Length > 0 Then
                     _cms_Box.Items.Add(_Msg_Copy, Nothing, AddressOf Me.cms_Copier)
@@ -2826,6 +2827,7 @@ Public Class VsCodeLibellePicker
     ''' Any resize only schedules a repaint, and the layout is redone in OnPaint.
     ''' </summary>
     Protected Overrides Sub OnResize(e As EventArgs)
+        MyBase.OnResize(e)
         Me.Invalidate()
     End Sub
     ''' <summary>
@@ -3191,12 +3193,12 @@ Public Class VsCodeLibellePicker
         ' Confirmer la saisie en positionnant _DataEntryValidated à True
         _DataEntryValidated = True
 
+        ' Enregistrer la valeur saisie:
+        f_ModifierBoxText(txt_Code.Text)
+
         ' Réaffecter la valeur correctement pour prendre en compte
         ' d'éventuelles modification effectuées dans txt_Code_Validating
         f_Afficher_Valeur()
-
-        ' Enregistrer la valeur saisie:
-        f_ModifierBoxText(txt_Code.Text)
 
         ' Déclencher l'Event du control parent
         RaiseEvent Validated(Me, e)
@@ -3504,7 +3506,7 @@ Public Class VsCodeLibellePicker
     End Sub
 
     Private Sub rdo_Selection_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles rdo_Selection.MouseDown
-        If _blnSelectionnable AndAlso Not _blnReadOnly Then
+        If _blnSelectionnable AndAlso Not _ReadOnly Then
             _blnClickRdoDown = True
         End If
     End Sub
