@@ -202,9 +202,9 @@ Public Class VsDataGridViewCell
                     End If
                 ElseIf VsDataGridView.Datasource.[GetType]() Is GetType(DataTable) OrElse VsDataGridView.Datasource.[GetType]().BaseType Is GetType(DataTable) Then
                     If CType(VsDataGridView.Datasource, DataTable).Columns.Contains(OwningColumn.BackgroundColorFieldReference) Then
-                        ' Rows(rowIndex) follows the table's own row order, not any sorted or
-                        ' filtered view.
-                        oValeurCouleur = CType(VsDataGridView.Datasource, DataTable).Rows(rowIndex).Item(OwningColumn.BackgroundColorFieldReference)
+                        ' DefaultView(rowIndex) follows the sorted or filtered order shown in the
+                        ' grid.
+                        oValeurCouleur = CType(VsDataGridView.Datasource, DataTable).DefaultView(rowIndex).Item(OwningColumn.BackgroundColorFieldReference)
                     Else
                         oValeurCouleur = Color.White
                     End If
@@ -214,13 +214,13 @@ Public Class VsDataGridViewCell
                             ' The relation is checked on the table first. An unknown relation name
                             ' leaves the colour unset.
                             If CType(VsDataGridView.Datasource, DataSet).Tables(VsDataGridView.DataMember).ParentRelations(OwningColumn.BackGroundColorRelationReference) IsNot Nothing Then
-                                Dim odrwParent As DataRow = CType(VsDataGridView.Datasource, DataSet).Tables(VsDataGridView.DataMember).Rows(rowIndex).GetParentRow(OwningColumn.BackGroundColorRelationReference)
+                                Dim odrwParent As DataRow = CType(VsDataGridView.Rows(rowIndex).DataBoundItem, DataRowView).Row.GetParentRow(OwningColumn.BackGroundColorRelationReference)
                                 If odrwParent IsNot Nothing Then
                                     oValeurCouleur = odrwParent(OwningColumn.BackgroundColorFieldReference)
                                 End If
                             End If
                         Else
-                            oValeurCouleur = CType(DataGridView.DataSource, DataSet).Tables(DataGridView.DataMember).Rows(rowIndex).Item(OwningColumn.BackgroundColorFieldReference)
+                            oValeurCouleur = CType(VsDataGridView.Rows(rowIndex).DataBoundItem, DataRowView).Item(OwningColumn.BackgroundColorFieldReference)
                         End If
                     Else
                         oValeurCouleur = Color.White
@@ -314,7 +314,7 @@ Public Class VsDataGridViewCell
                 If Me.RowIndex = -1 Then
                     VsDataGridView.CurrentRow.Cells(OwningColumn.Index).Value = Not VsDataGridView.CurrentRow.Cells(OwningColumn.Index).Value
                 Else
-                    VsDataGridView.CurrentRow.Cells(OwningColumn.Index).Value = Not Me.Value
+                    Me.Value = Not Me.Value
                 End If
             End If
         End If
@@ -347,7 +347,7 @@ Public Class VsDataGridViewCell
 
     Protected Overrides Function GetFormattedValue(ByVal value As Object, ByVal rowIndex As Integer, ByRef cellStyle As System.Windows.Forms.DataGridViewCellStyle, ByVal valueTypeConverter As System.ComponentModel.TypeConverter, ByVal formattedValueTypeConverter As System.ComponentModel.TypeConverter, ByVal context As System.Windows.Forms.DataGridViewDataErrorContexts) As Object
         If OwningColumn.RelationActive Then Return value
-        Return value
+        Return MyBase.GetFormattedValue(value, rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context)
     End Function
     Protected Overrides Function GetValue(ByVal rowIndex As Integer) As Object
         ' Shared cells (row -1) never report a value.
