@@ -70,8 +70,8 @@ Public Class VsDataGridViewCheckBoxCell
                 checkedValue = False
             End Try
         End If
-        ' CBool turns Nothing into False.
-        dataGridViewEditingControl.Checked = CBool(checkedValue)
+        ' CBool turns Nothing into False. DBNull skips the conversion and counts as unchecked.
+        dataGridViewEditingControl.Checked = (Not IsDBNull(checkedValue)) AndAlso CBool(checkedValue)
     End Sub
 
     Public Overrides Sub PositionEditingControl(ByVal setLocation As Boolean, ByVal setSize As Boolean, ByVal cellBounds As System.Drawing.Rectangle, ByVal cellClip As Rectangle, ByVal cellStyle As System.Windows.Forms.DataGridViewCellStyle, ByVal singleVerticalBorderAdded As Boolean, ByVal singleHorizontalBorderAdded As Boolean, ByVal isFirstDisplayedColumn As Boolean, ByVal isFirstDisplayedRow As Boolean)
