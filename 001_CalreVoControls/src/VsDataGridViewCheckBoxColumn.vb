@@ -15,9 +15,9 @@ Public Class VsDataGridViewCheckBoxColumn
         Set(ByVal value As System.Windows.Forms.DataGridViewCell)
             ' Ensure that the cell used for the template is a VsDataGridViewCheckBoxCell.
             If (Not value Is Nothing) AndAlso _
-                Not value.[GetType]().IsAssignableFrom(GetType(VsDataGridViewCheckBoxCell)) Then
+                Not GetType(VsDataGridViewCheckBoxCell).IsAssignableFrom(value.[GetType]()) Then
                 ' Accepts Nothing, VsDataGridViewCheckBoxCell, or any type that
-                ' VsDataGridViewCheckBoxCell derives from. Anything else throws before the base
+                ' derives from VsDataGridViewCheckBoxCell. Anything else throws before the base
                 ' template is replaced.
                 Throw New InvalidCastException("VsDataGridViewCheckBoxCel")
             End If
