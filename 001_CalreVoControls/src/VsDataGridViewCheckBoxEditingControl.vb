@@ -24,6 +24,7 @@ Public Class VsDataGridViewCheckBoxEditingControl
     Protected rowIndex As Integer
     Protected dataGridView As DataGridView
     Protected valueChanged As Boolean = False
+    Private settingFormattedValue As Boolean = False
 
 
 #Region " Property IDataGridViewEditingControl "
@@ -49,9 +50,13 @@ Public Class VsDataGridViewCheckBoxEditingControl
             Return Checked
         End Get
         Set(ByVal value As Object)
-            ' Setting the value also marks the current cell dirty so the grid will commit it.
-            Me.Checked = CBool(value)
-            NotifyDataGridViewOfValueChange()
+            ' Setting the value from the grid loads the control and does not mark the cell dirty.
+            settingFormattedValue = True
+            Try
+                Me.Checked = CBool(value)
+            Finally
+                settingFormattedValue = False
+            End Try
         End Set
     End Property
 
@@ -85,14 +90,15 @@ Public Class VsDataGridViewCheckBoxEditingControl
 
     Protected Overrides Sub OnCheckedChanged(ByVal e As System.EventArgs)
         MyBase.OnCheckedChanged(e)
-        ' Every toggle writes straight into the current cell instead of waiting for the edit to be
-        ' committed. That write runs the cell's SetValue each time.
-        dataGridView.CurrentCell.Value = Checked
-        NotifyDataGridViewOfValueChange()
+        ' A toggle by the user marks the cell dirty; the grid writes the value when the edit is
+        ' committed.
+        If Not settingFormattedValue AndAlso dataGridView IsNot Nothing Then
+            NotifyDataGridViewOfValueChange()
+        End If
     End Sub
 
     Public Overridable Function GetEditingControlFormattedValue(ByVal context As System.Windows.Forms.DataGridViewDataErrorContexts) As Object Implements System.Windows.Forms.IDataGridViewEditingControl.GetEditingControlFormattedValue
-        Return Me.Text
+        Return Me.Checked
     End Function
 
 
