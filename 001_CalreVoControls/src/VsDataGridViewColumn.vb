@@ -81,6 +81,8 @@ Public Class VSDataGridViewColumn
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
+        _StringFormat = StringFormat.GenericDefault
+        Me.HeaderCell = New VsDataGridViewColumnHeaderCell
     End Sub
 
     'Component overrides dispose to clean up the component list.
@@ -115,8 +117,8 @@ Public Class VSDataGridViewColumn
 
         InitializeComponent()
 
-        ' TextAlignment and LineAlignment read and write this object, and it is only assigned in
-        ' this constructor.
+        ' TextAlignment and LineAlignment read and write this object, and it is assigned in each
+        ' constructor.
         _StringFormat = StringFormat.GenericDefault
         ' GetHeaderCell casts HeaderCell to VsDataGridViewColumnHeaderCell, so any header cell set
         ' later must be of that type.
@@ -208,6 +210,7 @@ Public Class VSDataGridViewColumn
         End Get
         Set(ByVal Value As eTextBoxColumnType)
             _ColumnType = Value
+            _FormatLoaded = False
             ' CellTemplate must not be Nothing when this runs.
             Select Case _ColumnType
                 Case eTextBoxColumnType.Boolean
@@ -261,6 +264,7 @@ Public Class VSDataGridViewColumn
             Else
                 _DecimalDigits = 0
             End If
+            _FormatLoaded = False
         End Set
     End Property
 
