@@ -148,10 +148,10 @@ Public Class VsDataGridViewCopyCollection
         ' Columns that are not Selectable are skipped, so a copied cell on their far side still
         ' counts as the neighbour.
         If x > 0 Then
-            While x - intDecalage > 0 AndAlso Me._oDatagridView.Columns(x - intDecalage).Selectable = False
+            While x - intDecalage >= 0 AndAlso Me._oDatagridView.Columns(x - intDecalage).Selectable = False
                 intDecalage += 1
             End While
-            If x - intDecalage > 0 Then
+            If x - intDecalage >= 0 Then
                 Cell = getColonneContigu(x - intDecalage, ContiguLigne)
                 If Cell IsNot Nothing Then
                     Cell.CopyBorderStyle = Cell.CopyBorderStyle And (15 - 1)
@@ -237,7 +237,7 @@ Public Class VsDataGridViewCopyCollection
     End Function
 
     Public Sub CopyTo(ByVal array() As VsDataGridViewCopyElement, ByVal arrayIndex As Integer) Implements IList(Of VsDataGridViewCopyElement).CopyTo
-        Me._oList.CopyTo(array)
+        Me._oList.CopyTo(array, arrayIndex)
     End Sub
 
     Public ReadOnly Property Count() As Integer Implements IList(Of VsDataGridViewCopyElement).Count
