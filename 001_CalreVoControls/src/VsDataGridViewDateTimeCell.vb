@@ -9,8 +9,8 @@ Public Class VsDataGridViewDateTimeCell
     Inherits VsDataGridViewCell
     Public Sub New()
 
-        ' The colon is quoted so it is written literally. hh is the 12-hour clock for dates.
-        Style.Format = "dd/MM/yyyy hh':'mm"
+        ' The colon is quoted so it is written literally. HH is the 24-hour clock for dates.
+        Style.Format = "dd/MM/yyyy HH':'mm"
     End Sub
     Public Overrides ReadOnly Property EditType As Type
         Get
@@ -80,8 +80,8 @@ Public Class VsDataGridViewDateTimeCell
         Select Case OwningColumn.ColumnType
             Case eTextBoxColumnType.Date
                 box.BoxDataType = eDateTimeBoxDataType.Date
-                ' No initial text starts a new entry at the current date and time.
-                If initialFormattedValue Is Nothing Then
+                ' No initial text or an empty stored value starts a new entry at the current date and time.
+                If initialFormattedValue Is Nothing OrElse IsDBNull(oTime) Then
                     oDate = DefaultNewRowValue
                 Else
                     oDate = oTime
@@ -89,7 +89,7 @@ Public Class VsDataGridViewDateTimeCell
                 box.BoxDate = oDate
             Case eTextBoxColumnType.DateTime
                 box.BoxDataType = eDateTimeBoxDataType.DateTime
-                If initialFormattedValue Is Nothing Then
+                If initialFormattedValue Is Nothing OrElse IsDBNull(oTime) Then
                     oDate = DefaultNewRowValue
                 Else
                     oDate = oTime
@@ -97,10 +97,10 @@ Public Class VsDataGridViewDateTimeCell
                 box.BoxDate = oDate
             Case eTextBoxColumnType.MinTimeSpan, eTextBoxColumnType.TimeSpan
                 box.BoxDataType = eDateTimeBoxDataType.Time
-                box.BoxDate = box.MinDate.AddMinutes(oTime.TotalMinutes)
+                box.BoxDate = If(IsDBNull(oTime), box.MinDate, box.MinDate.AddMinutes(oTime.TotalMinutes))
             Case eTextBoxColumnType.IntTimeSpan
                 box.BoxDataType = eDateTimeBoxDataType.Time
-                box.BoxDate = box.MinDate.AddMinutes(oTime)
+                box.BoxDate = If(IsDBNull(oTime), box.MinDate, box.MinDate.AddMinutes(oTime))
         End Select
 
     End Sub
