@@ -69,7 +69,7 @@ Public Class VsDataGridViewDateTimeEditingControl
         ' into a TimeSpan or a minute count.
         Select Case BoxDataType
             Case eDateTimeBoxDataType.Time
-                Return BoxDate.ToString("hh':'mm")
+                Return BoxDate.ToString("HH':'mm")
             Case Else
                 Return BoxDate.ToString
         End Select
