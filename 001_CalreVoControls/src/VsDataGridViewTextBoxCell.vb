@@ -79,6 +79,8 @@ Public Class VsDataGridViewTextBoxCell
 
         Select Case (Me.ValueType)
             Case GetType(Byte), GetType(Integer), GetType(Single)
+                ' Numbers show as plain text: the template's "D" or "hh':'mm" does not fit every number type.
+                Return Convert.ToString(value)
             Case GetType(Decimal)
 
                 ' gestion du format
@@ -98,7 +100,7 @@ Public Class VsDataGridViewTextBoxCell
                 If col.RightUnit.Length > 0 Then FormatString &= " """ & col.RightUnit & """"
 
                 ' DBNull is shown as zero, for example "0.00".
-                decimalValue = CType(IIf(IsDbNull(value), 0, value), Decimal)
+                decimalValue = CType(IIf(IsDbNull(value) OrElse String.Empty.Equals(value), 0, value), Decimal)
                 Return decimalValue.ToString(FormatString)
 
             Case GetType(TimeSpan)
@@ -111,8 +113,8 @@ Public Class VsDataGridViewTextBoxCell
         If IsDbNull(value) Then
             Return String.Format("", Me.Style.Format)
         Else
-            Return [String].Format(value, _
-                Me.Style.Format)
+            Return [String].Format("{0:" & Me.Style.Format & "}", _
+                value)
         End If
     End Function
 End Class
