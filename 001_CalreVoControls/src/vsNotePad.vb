@@ -139,7 +139,7 @@ Public Class VSNotePad
 
     <Category("Box")> _
     <Description("Active ou non la mise à l'échelle automatique par rapport aux propriétés d'affichage de l'ordinateur.")> _
-    <DefaultValue(False)> _
+    <DefaultValue(True)> _
     Public Property Autoscaling() As Boolean
         Get
             Return _AutoScaling
@@ -579,10 +579,9 @@ Public Class VSNotePad
         TexteApres = VsRichTextBox1.Text.Substring(VsRichTextBox1.SelectionStart)
 
         With Me.VsRichTextBox1
-            .Text = TexteAvant & TextetoInsert & TexteApres
-            ' The caret is placed just after the inserted text, then scrolled into view and given
-            ' focus.
-            .SelectionStart = TexteAvant.Length + TextetoInsert.Length
+            .SelectionLength = 0
+            .SelectedText = TextetoInsert
+            ' The caret, left just after the inserted text, is scrolled into view and given focus.
             .SelectionLength = 0
             .ScrollToCaret()
             .Focus()
@@ -673,6 +672,7 @@ Public Class VSNotePad
     'Redimensionnement du controle
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
         ' Resizing only invalidates; the box is repositioned by the following OnPaint.
+        MyBase.OnResize(e)
         Me.Invalidate()
     End Sub
 
