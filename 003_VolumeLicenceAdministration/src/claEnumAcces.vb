@@ -35,8 +35,8 @@ Public Class claEnumAcces
 		Dim src As String = p_SourceDefaut
 
 		Dim info As Reflection.FieldInfo = p_enum.GetType().GetField(p_enum.ToString())
-		' A value that names no member yields an empty string here, not p_SourceDefaut.
-		If info Is Nothing Then Return String.Empty
+		' A value that names no member yields p_SourceDefaut.
+		If info Is Nothing Then Return p_SourceDefaut
 		Dim att As Attribut_Source_Localisation = DirectCast(Attribute.GetCustomAttribute(info, GetType(Attribut_Source_Localisation)), Attribut_Source_Localisation)
 		If att Is Nothing Then
 			Return p_SourceDefaut
