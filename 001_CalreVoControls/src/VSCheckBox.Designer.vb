@@ -11,7 +11,7 @@ Partial Class VSCheckBox
                 components.Dispose()
             End If
         End If
-        Dispose()
+        f_Liberer_Ressources()
         MyBase.Dispose(disposing)
     End Sub
 

@@ -35,7 +35,7 @@ Public Class VSCheckBox
         InitializeProperties()
     End Sub
 
-    Overloads Sub Dispose()
+    Private Sub f_Liberer_Ressources()
         If Not _ColorMan Is Nothing Then _ColorMan.Dispose()
         ' The binding handlers are removed so the binding no longer calls into this control.
         If Not _BindData Is Nothing Then

@@ -8,7 +8,7 @@ Partial Class VSDateTimeBox
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If
-        Dispose()
+        f_Liberer_Ressources()
         MyBase.Dispose(disposing)
     End Sub
     Friend WithEvents TextBox1 As System.Windows.Forms.TextBox

@@ -647,7 +647,7 @@ Public Class VSDateTimeBox
     ''' Disposes the colour manager and unhooks the binding handlers. Called from the
     ''' Dispose(Boolean) override.
     ''' </summary>
-    Public Overloads Sub Dispose()
+    Private Sub f_Liberer_Ressources()
         If _ColorMan Is Nothing = False Then
             _ColorMan.Dispose()
         End If

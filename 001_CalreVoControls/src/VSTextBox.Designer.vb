@@ -6,7 +6,7 @@ Partial Class VSTextBox
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If
-        Me.Dispose()
+        f_Liberer_Ressources()
         MyBase.Dispose(disposing)
     End Sub
 

@@ -121,10 +121,10 @@ Partial Public Class VSTextBox
     End Sub
 
     ''' <summary>
-    ''' Overloads hides Component.Dispose(); Dispose(Boolean) calls this version. It detaches the
+    ''' Dispose(Boolean) calls this. It detaches the
     ''' binding handlers picked by the current BoxDataType, as BindData attached them.
     ''' </summary>
-    Public Overloads Sub Dispose()
+    Private Sub f_Liberer_Ressources()
 
         If _ColorMan IsNot Nothing Then
             _ColorMan.Dispose()

@@ -7,7 +7,7 @@ Partial Class VSUniteTextBox
                 components.Dispose()
             End If
         End If
-        Me.Dispose()
+        f_Liberer_Ressources()
         MyBase.Dispose(disposing)
     End Sub
 

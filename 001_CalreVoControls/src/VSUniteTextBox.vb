@@ -138,7 +138,7 @@ Public Class VSUniteTextBox
 
     End Sub
 
-    Public Overloads Sub Dispose()
+    Private Sub f_Liberer_Ressources()
 
         If Not _ColorMan Is Nothing Then _ColorMan.Dispose()
 
