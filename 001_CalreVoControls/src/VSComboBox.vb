@@ -919,6 +919,7 @@ Public Class VSComboBox
 
 #Region " Implémentations de méthodes héritées "
     Protected Overrides Sub OnPaint(ByVal pe As System.Windows.Forms.PaintEventArgs)
+        MyBase.OnPaint(pe)
         f_Init_ScaleFactor()
 
         ' Changing a button image or a visibility or enabled flag clears _ImageLoaded, so icons

@@ -1614,6 +1614,7 @@ Public Class VSDateTimeBox
     ''' last from field positions.
     ''' </summary>
     Protected Overrides Sub OnPaint(ByVal pe As PaintEventArgs)
+        MyBase.OnPaint(pe)
 
         ' Recomputed on each paint because the parent form, and so its scaling, can change.
         f_Init_ScaleFactor()

@@ -2091,6 +2091,7 @@ Public Shadows Property Rbtn2Enabled() As Boolean
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal pe As PaintEventArgs)
+        MyBase.OnPaint(pe)
         ' The factor is recomputed on every paint, so it follows the current parent form's
         ' scaling.
         f_Init_ScaleFactor()

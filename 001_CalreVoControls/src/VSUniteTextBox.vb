@@ -1749,6 +1749,7 @@ Public Class VSUniteTextBox
     End Sub
 
     Protected Overloads Overrides Sub OnPaint(ByVal pe As System.Windows.Forms.PaintEventArgs)
+        MyBase.OnPaint(pe)
 
         ' The scale, format and layout are recomputed at paint time, so property setters only need
         ' to invalidate or reset _FormatLoaded.

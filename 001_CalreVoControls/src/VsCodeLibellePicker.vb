@@ -2787,6 +2787,7 @@ Public Class VsCodeLibellePicker
     ''' <param name="pe">Objet PaintEventArgs qui contient l'objet graphique 
     ''' où affiche le bouton</param>
     Protected Overrides Sub OnPaint(ByVal pe As System.Windows.Forms.PaintEventArgs)
+        MyBase.OnPaint(pe)
         ' Calculer les coefficients à l'affichage et non au chargement de
         ' des propriétés car: l'événement resize survient après la fin du constructeur et
         ' initialise la fenètre à sa taille minimale et non la taille définie 
