@@ -238,7 +238,7 @@ Public Class VSComboBox
 
     ''' <summary>
     ''' The popup's top-left corner is aligned with the button's top-left corner in screen
-    ''' coordinates. It is pulled back when it would pass WorkingArea.Width or WorkingArea.Height.
+    ''' coordinates. It is pulled back when it would pass WorkingArea.Right or WorkingArea.Bottom.
     ''' For example, a button at screen X 1800 with a popup 300 wide and a working width of 1920
     ''' gives X = 1620. A popup larger than the area yields a negative coordinate.
     ''' </summary>
@@ -248,14 +248,14 @@ Public Class VSComboBox
 
         f_Calculer_PopUp_Location = New Point
 
-        If m_BtnBounds.Left + FormSize.Width > m_WorkingArea.Width Then
-            f_Calculer_PopUp_Location.X = m_WorkingArea.Width - FormSize.Width
+        If m_BtnBounds.Left + FormSize.Width > m_WorkingArea.Right Then
+            f_Calculer_PopUp_Location.X = m_WorkingArea.Right - FormSize.Width
         Else
             f_Calculer_PopUp_Location.X = m_BtnBounds.Left
         End If
 
-        If m_BtnBounds.Top + FormSize.Height > m_WorkingArea.Height Then
-            f_Calculer_PopUp_Location.Y = m_WorkingArea.Height - FormSize.Height
+        If m_BtnBounds.Top + FormSize.Height > m_WorkingArea.Bottom Then
+            f_Calculer_PopUp_Location.Y = m_WorkingArea.Bottom - FormSize.Height
         Else
             f_Calculer_PopUp_Location.Y = m_BtnBounds.Top
         End If

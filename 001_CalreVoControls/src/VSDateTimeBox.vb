@@ -1010,20 +1010,20 @@ Public Class VSDateTimeBox
         Dim result As Point
         'effectuer les tests de calibrage par rapport à la taille de l'écran.
         Dim ToCalendarBtn As Rectangle, ScrInfo As Rectangle
-        ' Keeps the pop-up on screen. If it would pass the working area's width or height it is
+        ' Keeps the pop-up on screen. If it would pass the working area's right or bottom edge it is
         ' pinned against that edge, otherwise it opens at the date button's top-left corner. For
         ' example, a working width of 1280, a pop-up 250 wide and the button at x 1100 give x
         ' 1030.
         ToCalendarBtn = Me.RectangleToScreen(_DateBtnBounds)
         ScrInfo = SystemInformation.WorkingArea
 
-        If ToCalendarBtn.Left + FormSize.Width > ScrInfo.Width Then
-            result.X = ScrInfo.Width - FormSize.Width
+        If ToCalendarBtn.Left + FormSize.Width > ScrInfo.Right Then
+            result.X = ScrInfo.Right - FormSize.Width
         Else
             result.X = ToCalendarBtn.Left
         End If
-        If ToCalendarBtn.Top + FormSize.Height > ScrInfo.Height Then
-            result.Y = ScrInfo.Height - FormSize.Height
+        If ToCalendarBtn.Top + FormSize.Height > ScrInfo.Bottom Then
+            result.Y = ScrInfo.Bottom - FormSize.Height
         Else
             result.Y = ToCalendarBtn.Top
         End If

@@ -163,15 +163,15 @@ Partial Public Class VSTextBox
         PopLocation = New Point
 
         'Calcul du X du popup
-        If (BtnScreen.Left + FormSize.Width) > ScreenWorkingArea.Width Then
-            PopLocation.X = ScreenWorkingArea.Width - FormSize.Width
+        If (BtnScreen.Left + FormSize.Width) > ScreenWorkingArea.Right Then
+            PopLocation.X = ScreenWorkingArea.Right - FormSize.Width
         Else
             PopLocation.X = BtnScreen.Left
         End If
 
         'Calcul du Y du popup
-        If (BtnScreen.Top + FormSize.Height) > ScreenWorkingArea.Height Then
-            PopLocation.Y = ScreenWorkingArea.Height - FormSize.Height
+        If (BtnScreen.Top + FormSize.Height) > ScreenWorkingArea.Bottom Then
+            PopLocation.Y = ScreenWorkingArea.Bottom - FormSize.Height
         Else
             PopLocation.Y = BtnScreen.Top
         End If

@@ -229,23 +229,22 @@ Public Class VsCodeLibellePicker
         ' Charge les coordonnées du bouton en coordonnées Screen
         BtnRect = Me.RectangleToScreen(BtnBounds)
 
-        ' WorkingArea is the area of the primary screen. Only its width and height are used, not
-        ' its origin.
+        ' WorkingArea is the area of the primary screen; its right and bottom edges bound the popup.
         ScreenRect = System.Windows.Forms.SystemInformation.WorkingArea
         Ret = New Point
 
-        If BtnRect.Left + FormSize.Width > ScreenRect.Width Then
+        If BtnRect.Left + FormSize.Width > ScreenRect.Right Then
             ' La boite modale déborde à droite -> la caler sur le bord droit
 
-            Ret.X = ScreenRect.Width - FormSize.Width
+            Ret.X = ScreenRect.Right - FormSize.Width
         Else
             Ret.X = BtnRect.Left
         End If
 
-        If BtnRect.Bottom + FormSize.Height > ScreenRect.Height Then
+        If BtnRect.Bottom + FormSize.Height > ScreenRect.Bottom Then
             ' La boite modale déborde en bas -> la caler sur le bord bas
 
-            Ret.Y = ScreenRect.Height - FormSize.Height
+            Ret.Y = ScreenRect.Bottom - FormSize.Height
         Else
             ' Y starts at the button's bottom edge, so the popup appears below it.
             Ret.Y = BtnRect.Bottom

@@ -42,11 +42,11 @@ Public Class frmPopUp
     End Sub
 
     Private Sub Form_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
-        If Me.Right > My.Computer.Screen.WorkingArea.Width Then
-            Me.Left = My.Computer.Screen.WorkingArea.Width - Me.Width
+        If Me.Right > My.Computer.Screen.WorkingArea.Right Then
+            Me.Left = My.Computer.Screen.WorkingArea.Right - Me.Width
         End If
-        If Me.Bottom > My.Computer.Screen.WorkingArea.Height Then
-            Me.Top = My.Computer.Screen.WorkingArea.Height - Me.Height
+        If Me.Bottom > My.Computer.Screen.WorkingArea.Bottom Then
+            Me.Top = My.Computer.Screen.WorkingArea.Bottom - Me.Height
         End If
     End Sub
 
