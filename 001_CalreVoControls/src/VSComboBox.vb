@@ -531,6 +531,7 @@ Public Class VSComboBox
         End Get
         Set(ByVal Value As Color)
             _LineColor = Value
+            Invalidate()
         End Set
     End Property
 

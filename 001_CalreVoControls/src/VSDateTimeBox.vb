@@ -405,6 +405,7 @@ Public Class VSDateTimeBox
         End Get
         Set(ByVal value As Color)
             _LineColor = value
+            Invalidate()
         End Set
     End Property
 

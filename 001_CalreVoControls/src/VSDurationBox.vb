@@ -425,8 +425,8 @@ Public Class VSDurationBox
             Return _LineColor
         End Get
         Set(ByVal Value As Color)
-            ' No Invalidate here, so a new line colour appears at the next repaint.
             _LineColor = Value
+            Invalidate()
         End Set
     End Property
 

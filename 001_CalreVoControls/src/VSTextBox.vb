@@ -1545,6 +1545,7 @@ Public Property BoxRoForeColor() As Color
         End Get
         Set(ByVal Value As Color)
             _LineColor = Value
+            Invalidate()
         End Set
     End Property
 

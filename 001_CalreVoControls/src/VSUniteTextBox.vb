@@ -1462,6 +1462,7 @@ Public Class VSUniteTextBox
         End Get
         Set(ByVal Value As System.Drawing.Color)
             _LineColor = Value
+            Invalidate()
         End Set
     End Property
 
