@@ -1753,7 +1753,11 @@ Public Class VSDateTimeBox
         Select Case e.KeyValue
             Case Windows.Forms.Keys.Escape
                 ' on remet la valeur d'origine dans la boite
-                Me.TextBox2.Text = _BoxDate.ToString(_BoxTimeFormat)
+                If _BoxDate.Date = INTERNAL_NULLDATE AndAlso _BoxDataType <> eDateTimeBoxDataType.Time Then
+                    Me.TextBox2.Text = ""
+                Else
+                    Me.TextBox2.Text = _BoxDate.ToString(_BoxTimeFormat)
+                End If
                 Me.TextBox2.SelectionLength = 0 ' Désélection du contenu du textbox
 
                 e.Handled = True
