@@ -341,6 +341,7 @@ Public Property Engine() As eFilterTextBoxEngine
                     Return f_Preparer_Dates_SQL(p_Operateur, p_Valeur)
                 Else
                     If (p_Valeur.Length < 5) Then
+                        If Not f_Controler_valeur_numerique(p_Valeur) Then Return False
                         Return f_Preparer_Element_Dates_SQL(p_ColumnName, p_Operateur, p_Valeur)
                     Else
                         Return f_Preparer_Dates_SQL(p_Operateur, p_Valeur)
