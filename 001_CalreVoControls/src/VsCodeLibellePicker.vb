@@ -698,7 +698,7 @@ Public Class VsCodeLibellePicker
         ' The stored text always uses a point. It is turned into the _NumberInfo decimal separator
         ' so the parse works under cultures that use a comma, for example "1234.5" becomes
         ' "1234,5".
-        p_Text = p_Text.Replace(".", _NumberInfo.NumberDecimalSeparator)
+        If Not p_Text.Contains(_NumberInfo.NumberDecimalSeparator) Then p_Text = p_Text.Replace(".", _NumberInfo.NumberDecimalSeparator)
         Try
             Return Double.Parse(p_Text, Globalization.NumberStyles.AllowLeadingSign Or Globalization.NumberStyles.AllowDecimalPoint Or Globalization.NumberStyles.AllowThousands)
         Catch
