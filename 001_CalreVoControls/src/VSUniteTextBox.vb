@@ -1036,9 +1036,9 @@ Public Class VSUniteTextBox
         End Get
         Set(ByVal Value As String)
             txt_Texte.SelectedText = Value
-            ' The inserted text is validated, which may show a message, but BoxText is not
-            ' updated.
-            f_Valider_Saisie(Value)
+            ' The whole resulting text is validated, which may show a message, and stored.
+            f_Valider_Saisie(txt_Texte.Text)
+            f_ModifierBoxText(txt_Texte.Text)
         End Set
     End Property
 

@@ -1227,7 +1227,8 @@ Public Class VsCodeLibellePicker
         Set(ByVal Value As String)
             txt_Code.SelectedText = Value
             ' Vérifier que le texte proposé est correct
-            f_Valider_Saisie(Value)
+            f_Valider_Saisie(txt_Code.Text)
+            f_ModifierBoxText(txt_Code.Text)
         End Set
     End Property
     ''' <summary>
