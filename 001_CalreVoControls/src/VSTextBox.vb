@@ -826,7 +826,7 @@ Partial Public Class VSTextBox
                 longValue = Long.Parse(p_Text, NumberStyles.AllowLeadingSign Or NumberStyles.AllowThousands)
             Catch
                 TextBox1.Select(0, TextBox1.Text.Length)
-                f_Afficher_message(1)
+                f_Afficher_message(2)
                 Return False
             End Try
         End If
@@ -863,7 +863,7 @@ Partial Public Class VSTextBox
                 doubleValue = Double.Parse(p_Text, NumberStyles.AllowLeadingSign Or NumberStyles.AllowDecimalPoint Or NumberStyles.AllowThousands)
             Catch
                 TextBox1.Select(0, TextBox1.Text.Length)
-                f_Afficher_message(1)
+                f_Afficher_message(2)
                 Return False
             End Try
         End If

@@ -677,7 +677,7 @@ Public Class VSUniteTextBox
                 lValue = Long.Parse(p_Text, Globalization.NumberStyles.AllowLeadingSign Or Globalization.NumberStyles.AllowThousands)
             Catch ex As Exception
                 txt_Texte.Select(0, txt_Texte.Text.Length)
-                f_Afficher_message(1)
+                f_Afficher_message(0)
                 Return False
             End Try
         End If
