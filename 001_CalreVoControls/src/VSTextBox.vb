@@ -1104,7 +1104,7 @@ Public Property BoxWidth() As Integer
     ''' </summary>
     <Description("Active ou non la mise à l'échelle automatique par rapport aux propriétés d'affichage de l'ordinateur."), _
     Category("Box"), _
-    DefaultValue(False)> _
+    DefaultValue(True)> _
     Public Property Autoscaling() As Boolean
         Get
             Return _AutoScaling
