@@ -276,7 +276,7 @@ Partial Public Class VSDataGridView
                                 Case "System.DateTime"
                                     ' The slash and colon are quoted so they stay literal instead
                                     ' of becoming the culture's separators.
-                                    m_format = "dd'/'MM'/'yyyy hh'" & ":" & "'mm"
+                                    m_format = "dd'/'MM'/'yyyy HH'" & ":" & "'mm"
                                     m_DateTime = CType(m_CellValue, Date)
                                     m_CellValue = m_DateTime.toString(m_format)
 
@@ -355,7 +355,7 @@ Partial Public Class VSDataGridView
                                             m_CellValue = m_DateTime.toString(m_format)
 
                                         Case eTextBoxColumnType.DateTime
-                                            m_format = "dd'/'MM'/'yyyy hh'" & ":" & "'mm"
+                                            m_format = "dd'/'MM'/'yyyy HH'" & ":" & "'mm"
                                             m_DateTime = CType(m_CellValue, Date)
                                             m_CellValue = m_DateTime.toString(m_format)
 
