@@ -13,8 +13,8 @@ Public Class VsDataGridViewComboBoxColumn
         End Get
         Set(ByVal value As DataGridViewCell)
             ' Nothing is accepted. Otherwise the template's type must be the combo box cell type
-            ' or one of its base types.
-            If value IsNot Nothing AndAlso Not value.[GetType]().IsAssignableFrom(GetType(VsDataGridViewComboBoxCell)) Then
+            ' or a type derived from it.
+            If value IsNot Nothing AndAlso Not GetType(VsDataGridViewComboBoxCell).IsAssignableFrom(value.[GetType]()) Then
                 Throw New InvalidCastException("VsDataGridViewComboBoxCell")
             End If
             MyBase.CellTemplate = value

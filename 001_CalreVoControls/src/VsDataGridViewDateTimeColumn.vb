@@ -13,8 +13,8 @@ Public Class VsDataGridViewDateTimeColumn
         End Get
         Set(ByVal value As DataGridViewCell)
             ' Nothing is accepted. Otherwise the template's type must be the date/time cell type
-            ' or one of its base types.
-            If value IsNot Nothing AndAlso Not value.[GetType]().IsAssignableFrom(GetType(VsDataGridViewDateTimeCell)) Then
+            ' or a type derived from it.
+            If value IsNot Nothing AndAlso Not GetType(VsDataGridViewDateTimeCell).IsAssignableFrom(value.[GetType]()) Then
                 Throw New InvalidCastException("VsDataGridViewDateTimeCell")
             End If
             MyBase.CellTemplate = value

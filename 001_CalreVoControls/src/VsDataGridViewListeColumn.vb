@@ -17,7 +17,7 @@ Public Class VsDataGridViewListeColumn
             Return MyBase.CellTemplate
         End Get
         Set(ByVal value As DataGridViewCell)
-            If value IsNot Nothing AndAlso Not value.[GetType]().IsAssignableFrom(GetType(VsDataGridViewComboBoxCell)) Then
+            If value IsNot Nothing AndAlso Not GetType(VsDataGridViewComboBoxCell).IsAssignableFrom(value.[GetType]()) Then
                 Throw New InvalidCastException("VsDataGridViewComboBoxCell")
             End If
             MyBase.CellTemplate = value

@@ -136,7 +136,7 @@ Public Class VsDataGridViewTextBoxColumn
 
             ' Ensure that the cell used for the template is a VsDataGridViewTextBoxCell.
             If Not (value Is Nothing) AndAlso _
-                    Not value.GetType().IsAssignableFrom(GetType(VsDataGridViewTextBoxCell)) Then
+                    Not GetType(VsDataGridViewTextBoxCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("VsDataGridViewTextBoxCell")
             End If
             MyBase.CellTemplate = value

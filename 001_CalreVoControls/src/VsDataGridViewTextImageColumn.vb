@@ -16,7 +16,7 @@ Public Class VsDataGridViewTextImageColumn
             Return MyBase.CellTemplate
         End Get
         Set(ByVal value As DataGridViewCell)
-            If value IsNot Nothing AndAlso Not value.[GetType]().IsAssignableFrom(GetType(VsDataGridViewTextImageCell)) Then
+            If value IsNot Nothing AndAlso Not GetType(VsDataGridViewTextImageCell).IsAssignableFrom(value.[GetType]()) Then
                 Throw New InvalidCastException("VsDataGridViewTextImageCell")
             End If
             MyBase.CellTemplate = value

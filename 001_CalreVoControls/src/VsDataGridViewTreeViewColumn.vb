@@ -15,7 +15,7 @@ Public Class VsDataGridViewTreeViewColumn
             Return MyBase.CellTemplate
         End Get
         Set(ByVal value As DataGridViewCell)
-            If value IsNot Nothing AndAlso Not value.[GetType]().IsAssignableFrom(GetType(VsDataGridViewTreeViewCell)) Then
+            If value IsNot Nothing AndAlso Not GetType(VsDataGridViewTreeViewCell).IsAssignableFrom(value.[GetType]()) Then
                 Throw New InvalidCastException("VsDataGridViewTreeViewCell")
             End If
             MyBase.CellTemplate = value
