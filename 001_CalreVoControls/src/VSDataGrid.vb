@@ -2436,10 +2436,10 @@ Partial Public Class VSDataGrid
                         End If
 
                     ElseIf m_column.ColumnType = eTextBoxColumnType.Pourcent Then
-                        Dim m_integer As Integer
-                        If Integer.TryParse(m_dt, m_integer) Then
+                        Dim m_double As Double
+                        If Double.TryParse(CStr(m_dt), m_double) Then
 
-                            c1.value = m_integer / 100
+                            c1.value = m_double / 100
                         End If
 
                     ElseIf m_column.ColumnType = eTextBoxColumnType.Boolean Then
@@ -2491,17 +2491,19 @@ Partial Public Class VSDataGrid
 
 #Region "OOo : Insérer/trouver un id dans le tableau des cells numberFormat"
     Private Function f_OpenOffice_Get_FormatId(ByVal p_oDoc As Object, ByVal p_NumberFormat As String) As Integer
-        ' A one-entry cache: asking again for the same format string returns the previous id
-        ' without querying the document.
+        ' A one-entry cache: asking again for the same format string on the same document
+        ' returns the previous id without querying the document.
         Static curr3FormatId As Integer = -1
         Static last_NumberFormat As String = ""
+        Static last_Doc As Object = Nothing
 
         'p_NumberFormat : new format set
-        If p_NumberFormat = last_NumberFormat Then
+        If p_NumberFormat = last_NumberFormat AndAlso p_oDoc Is last_Doc Then
             Return curr3FormatId
         End If
 
         last_NumberFormat = p_NumberFormat
+        last_Doc = p_oDoc
 
         'Dans la méthode QueryKey, par application d'un formatage ENGLISH
         'sur un document dont la Locale est NON ANGLAIS, le format n'est
