@@ -94,18 +94,6 @@ Public Class ControlTests
         Assert.Equal(1, l_Clic)
     End Sub
 
-    ' Ferme chaque boîte de message dès qu'elle s'ouvre, tant que le minuteur rendu vit, et note son texte
-    Private Shared Function Fermer_Les_Messages(ByVal p_Messages As List(Of String)) As Timer
-        Dim l_Fermeur As New Timer With {.Interval = 50, .Enabled = True}
-        AddHandler l_Fermeur.Tick, Sub()
-                                       For Each l_Msg As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso f.DialogResult = DialogResult.None).ToList()
-                                           p_Messages.Add(CStr(Membre(l_Msg, "msgbox_text")))
-                                           l_Msg.DialogResult = DialogResult.OK
-                                       Next
-                                   End Sub
-        Return l_Fermeur
-    End Function
-
     <Fact>
     Public Sub VSTextBox_refuse_hors_bornes_et_cache_le_zero()
         Dim l_Box As VSTextBox = Heberger(New VSTextBox With {.BoxDataType = eTextBoxDataType.Integer, .MinValue = 1, .MaxValue = 200})
@@ -136,6 +124,18 @@ Public Class ControlTests
         Quitter()
         Assert.Equal(90, l_Box.Valeur)
         Assert.Equal("1:30 ", Boite(l_Box).Text)
+
+        ' Liée à une colonne en minutes : 30 s'affiche 0:30, et "1h30" y est enregistré 90
+        Dim l_Table As New DataTable()
+        l_Table.Columns.Add("Min", GetType(Integer))
+        l_Table.Rows.Add(30)
+        Dim l_Liee As VSUniteTextBox = Heberger(New VSUniteTextBox With {.BoxLeft = 100})
+        l_Liee.BindData(l_Table, "Min")
+        Application.DoEvents()
+        Assert.Equal("0:30 ", Boite(l_Liee).Text)
+        Taper(Boite(l_Liee), "1h30")
+        Quitter()
+        Assert.Equal(90, l_Table.Rows(0)("Min"))
     End Sub
 
     <Fact>
@@ -185,6 +185,13 @@ Public Class ControlTests
         l_Heures.Value = 3
         Quitter()
         Assert.Equal(195, l_Box.BoxDuration)
+
+        ' Passer en jours garde la durée : 2880 minutes restent 2 jours
+        l_Box.BoxDuration = 2880
+        l_Box.BoxUnit = eDurationBoxUnit.Day
+        l_Heures.Focus()
+        Quitter()
+        Assert.Equal(2880, l_Box.BoxDuration)
     End Sub
 
     ' Table des pays de VSPhoneTextBox : la France et un autre pays
@@ -241,6 +248,19 @@ Public Class ControlTests
         l_Box.BoxText = "abc"
         Assert.False(l_Box.BuildFilter())
         Assert.Equal("abc (?)", l_Box.BoxText)
+
+        ' Deux dates données : les lignes de l'une ou de l'autre ; une date exclue : les autres lignes
+        Dim l_Fins As New DataTable()
+        l_Fins.Columns.Add("Fin", GetType(Date))
+        l_Fins.Rows.Add(#2/1/2020#) : l_Fins.Rows.Add(#2/3/2020#)
+        l_Box.ColumnName = "Fin"
+        l_Box.ColumnType = eFilterTextBoxColumnType.Date
+        l_Box.BoxText = #2/1/2020#.ToString("d") & ";" & #2/3/2020#.ToString("d")
+        Assert.True(l_Box.BuildFilter())
+        Assert.Equal(2, l_Fins.Select(l_Box.Filter).Length)
+        l_Box.BoxText = "<>" & #2/1/2020#.ToString("d")
+        Assert.True(l_Box.BuildFilter())
+        Assert.Equal(#2/3/2020#, l_Fins.Select(l_Box.Filter).Single()(0))
     End Sub
 
     ' Le plus simple des sélecteurs qu'un appelant puisse passer : la liste des codes de la table
@@ -289,6 +309,12 @@ Public Class ControlTests
 
     <Fact>
     Public Sub VsCodeLibellePicker_code_saisi_ou_choisi_dans_le_selecteur_et_code_absent_refuse()
+        ' Un nombre tapé dans une boîte entière est gardé
+        Dim l_Nombre As VsCodeLibellePicker = Heberger(New VsCodeLibellePicker With {.BoxDataType = eTextBoxDataType.Integer, .MinValue = 0, .MaxValue = 1000})
+        Taper(Boite(l_Nombre), "12")
+        Quitter()
+        Assert.Equal("12", l_Nombre.BoxText)
+
         Dim l_Source As New DataSet
         With l_Source.Tables.Add("Pays")
             .Columns.Add("Code") : .Columns.Add("Libelle") : .Columns.Add("Actif", GetType(Boolean))

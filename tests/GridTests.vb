@@ -322,6 +322,17 @@ Public Class GridTests
             Assert.Equal("Alpha", l_Feuille.Cell(6, 1).GetString())
             Assert.Equal(7.0, l_Feuille.Cell(6, 3).GetDouble())
         End Using
+
+        ' Une cellule vide d'une colonne booléenne s'exporte vide, en CSV comme vers le tableur
+        CType(l_Grille.TableStyles(0).GridColumnStyles(2), VSDataGridTextBoxColumn).ColumnType = eTextBoxColumnType.Boolean
+        m_Vue(0)("Postes") = DBNull.Value
+        Dim l_Messages As New List(Of String)
+        Using Fermer_Les_Messages(l_Messages)
+            Assert.True(l_Grille.ExportCSV(l_Csv, ";"))
+            Assert.True(l_Grille.ExportExcelData(Path.Combine(m_Dossier, "donnees.xls")))
+        End Using
+        Assert.Empty(l_Messages)
+        Assert.Equal("Alpha;pierre martin;;10,5;2024-01-02 00:00:00", File.ReadAllLines(l_Csv)(1))
     End Sub
 
 #End Region
@@ -422,6 +433,11 @@ Public Class GridTests
         l_Vue.CellSelectionAdd(2, 3)
         Assert.Equal(2, l_Vue.SelectedCells.Count)
         Assert.Equal(2, l_Vue.CurrentSelectionCells.Count)
+
+        ' Tout sélectionner (Ctrl+A) alors que Mono ne donne aucune première cellule affichée
+        l_Vue.SelectionMode = DataGridViewSelectionMode.FullRowSelect
+        l_Vue.SelectAllRows()
+        Assert.Equal(3, l_Vue.SelectedRows.Count)
     End Sub
 
     ' Copier une ligne, la coller sur une autre, annuler, refaire, par le menu contextuel (clic droit)
@@ -450,6 +466,15 @@ Public Class GridTests
         l_Choisir(2, "Refaire")
         Assert.Equal(3, m_Postes(2)("Compteur"))
         Assert.Equal(False, m_Postes(2)("J2"))
+
+        ' Une saisie annulée puis remplacée par une autre ne revient pas par Refaire
+        l_Vue.Rows(0).Cells(3).Value = "aaa"
+        l_Vue.Annuler()
+        l_Vue.Rows(1).Cells(3).Value = "bbb"
+        l_Vue.Annuler()
+        l_Vue.Annuler()
+        l_Vue.Refaire()
+        Assert.Equal("pierre", m_Postes(0)("Utilisateur"))
     End Sub
 
     ' Saisie dans une cellule entière : les lettres sont refusées, le nombre est enregistré
@@ -486,6 +511,10 @@ Public Class GridTests
 
         Assert.Equal(2, l_Vue.Rows.Count)
         Assert.Equal(1, CInt(m_Sommes.Value(6)))
+
+        ' Le bouton d'effacement rend toutes les lignes à la grille
+        Membre(Of Button)(l_Filtre, "btn_Raz").PerformClick()
+        Assert.Equal(3, l_Vue.Rows.Count)
     End Sub
 
     ' Export en fichier relu : OpenXML (titre, groupes, totaux) ; le CSV est exporté par la fenêtre de licence (LicenceWindowTests)
@@ -547,7 +576,8 @@ Public Class GridTests
         Dim l_Table As New DataTable("Postes")
         l_Table.Columns.Add("Site", GetType(String))
         l_Table.Columns.Add("Fin", GetType(Date))
-        l_Table.Rows.Add("P", #1/2/2024#)
+        l_Table.Columns.Add("Actif", GetType(Boolean))
+        l_Table.Rows.Add("P", #1/2/2024#, True)
         Dim l_Vue As New VSDataGridView With {.Dock = DockStyle.Fill, .ReadOnly = False}
         m_Form.Controls.Add(l_Vue)
         Dim l_Sites As New List(Of VSDataGridViewItemDataSource) From {
@@ -555,6 +585,7 @@ Public Class GridTests
             New VSDataGridViewItemDataSource With {.Code = "L", .Libelle = "Lyon"}}
         l_Vue.AddColumnComboBox("Site", "Site", eTextBoxColumnType.String, 100, False, l_Sites)
         l_Vue.AddColumn("Fin", "Fin", eTextBoxColumnType.Date, eDataGridViewTypeSaisie.Standard, 100, False)
+        l_Vue.AddColumn("Actif", "Actif", eTextBoxColumnType.Boolean, eDataGridViewTypeSaisie.Standard, 60, False)
         l_Vue.Datasource = New DataView(l_Table)
         Montrer()
 
@@ -569,6 +600,15 @@ Public Class GridTests
         l_Vue.CurrentCell = l_Vue.Rows(0).Cells(1)
         l_Vue.BeginEdit(False)
         Assert.IsType(Of VsDataGridViewDateTimeEditingControl)(l_Vue.EditingControl)
+
+        ' Une case cochée, puis une date vide, s'ouvrent aussi en édition
+        l_Vue.CurrentCell = l_Vue.Rows(0).Cells(2)
+        Assert.True(l_Vue.BeginEdit(False))
+        l_Vue.CancelEdit()
+        Assert.Equal(True, l_Table.Rows(0)("Actif"))
+        l_Table.Rows(0)("Fin") = DBNull.Value
+        l_Vue.CurrentCell = l_Vue.Rows(0).Cells(1)
+        Assert.True(l_Vue.BeginEdit(False))
     End Sub
 
     ' Colonne liste après une autre colonne : l'éditeur s'ouvre sur la valeur de sa propre cellule

@@ -86,6 +86,18 @@ Friend Module TestHelpers
         Return l_Messages
     End Function
 
+    ' Ferme chaque boîte de message dès qu'elle s'ouvre, tant que le minuteur rendu vit, et note son texte
+    Public Function Fermer_Les_Messages(ByVal p_Messages As List(Of String)) As Timer
+        Dim l_Fermeur As New Timer With {.Interval = 50, .Enabled = True}
+        AddHandler l_Fermeur.Tick, Sub()
+                                       For Each l_Msg As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso f.DialogResult = DialogResult.None).ToList()
+                                           p_Messages.Add(CStr(Membre(l_Msg, "msgbox_text")))
+                                           l_Msg.DialogResult = DialogResult.OK
+                                       Next
+                                   End Sub
+        Return l_Fermeur
+    End Function
+
     Public Function Repondre(ByVal p_Resultat As DialogResult) As Action(Of Form)
         Return Sub(f) f.DialogResult = p_Resultat
     End Function
