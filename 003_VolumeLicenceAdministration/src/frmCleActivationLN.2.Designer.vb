@@ -1,4 +1,0 @@
-Partial Class frmCleActivationLN
-    Inherits System.Windows.Forms.Form
-
-End Class
