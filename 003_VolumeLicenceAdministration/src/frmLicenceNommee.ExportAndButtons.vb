@@ -178,37 +178,37 @@ Partial Public Class frmLicenceNommee
         f_Action_Voir_Licence()
     End Sub
 
-    Private Sub OnSecondActionClick(ByVal sender As Object _
+    Private Sub OnNewLicenceKeyClick(ByVal sender As Object _
                                     , ByVal e As EventArgs _
                                     ) Handles PrintButton.Click
         ActionNewOrReplaceLicence()
     End Sub
 
-    Private Sub OnThirdActionClick(ByVal sender As Object _
+    Private Sub OnPasswordClick(ByVal sender As Object _
                                    , ByVal e As EventArgs _
                                    ) Handles AddButton.Click
         ShowPasswordThenRefresh()
     End Sub
 
-    Private Sub OnFourthActionClick(ByVal sender As Object _
+    Private Sub OnConfigurationNameClick(ByVal sender As Object _
                                     , ByVal e As EventArgs _
                                     ) Handles CancelButton.Click
         EditConfigurationName()
     End Sub
 
-    Private Sub OnFifthActionClick(ByVal sender As Object _
+    Private Sub OnServersClick(ByVal sender As Object _
                                    , ByVal e As EventArgs _
                                    ) Handles ValidateButton.Click
         ShowServerDialog()
     End Sub
 
-    Private Sub OnFirstRowActionClick(ByVal sender As Object _
+    Private Sub OnConnectionHistoryClick(ByVal sender As Object _
                                       , ByVal e As EventArgs _
                                       ) Handles ReportButton.Click
         ShowConnectionHistory(-1)
     End Sub
 
-    Private Sub OnConditionalActionClick(ByVal sender As Object _
+    Private Sub OnSaveAndCloseClick(ByVal sender As Object _
                                          , ByVal e As EventArgs _
                                          ) Handles EditButton.Click
         If SaveLicenceFile() Then
@@ -216,25 +216,25 @@ Partial Public Class frmLicenceNommee
         End If
     End Sub
 
-    Private Sub OnSixthActionClick(ByVal sender As Object _
+    Private Sub OnCloseClick(ByVal sender As Object _
                                    , ByVal e As EventArgs _
                                    ) Handles btn_Fermer.Click
         ConfirmAndClose()
     End Sub
 
-    Private Sub OnSeventhActionClick(ByVal sender As Object _
+    Private Sub OnVswModeClick(ByVal sender As Object _
                                      , ByVal e As EventArgs _
                                      ) Handles RemoveButton.Click
         CheckVswPassword()
     End Sub
 
-    Private Sub OnEighthActionClick(ByVal sender As Object _
+    Private Sub OnOptionsClick(ByVal sender As Object _
                                     , ByVal e As EventArgs _
                                     ) Handles OptionsButton.Click
         ShowOptions()
     End Sub
 
-    Private Sub OnGridRowChanged(ByVal sender As Object _
+    Private Sub OnRowConnectionHistoryClick(ByVal sender As Object _
                                  , ByVal e As EventArgs _
                                  ) Handles RefreshToolButton.Click
         If ResultsGrid.CurrentRow IsNot Nothing Then
@@ -243,7 +243,7 @@ Partial Public Class frmLicenceNommee
 
     End Sub
 
-    Private Sub OnGridRowRefresh(ByVal sender As Object _
+    Private Sub OnNewLineClick(ByVal sender As Object _
                                  , ByVal e As EventArgs _
                                  ) Handles ts_btn_Liste_Nouveau.Click
         If ResultsGrid.CurrentRow Is Nothing Then
@@ -255,7 +255,7 @@ Partial Public Class frmLicenceNommee
         UpdateToolbar()
     End Sub
 
-    Private Sub OnGridRowUpdate(ByVal sender As Object _
+    Private Sub OnEditLineClick(ByVal sender As Object _
                                 , ByVal e As EventArgs _
                                 ) Handles ListToolButton.Click
         If ResultsGrid.CurrentRow IsNot Nothing Then
@@ -264,7 +264,7 @@ Partial Public Class frmLicenceNommee
         End If
     End Sub
 
-    Private Sub OnGridRowValidate(ByVal sender As Object _
+    Private Sub OnDeleteLineClick(ByVal sender As Object _
                                   , ByVal e As EventArgs _
                                   ) Handles SaveToolButton.Click
         If ResultsGrid.CurrentRow IsNot Nothing Then
@@ -273,7 +273,7 @@ Partial Public Class frmLicenceNommee
         End If
     End Sub
 
-    Private Sub OnSelectAllRowsClick(ByVal sender As Object _
+    Private Sub OnActivateLinesClick(ByVal sender As Object _
                                      , ByVal e As EventArgs _
                                      ) Handles ExportMenuItem.Click
         If ResultsGrid.SelectedRows.Count <> 0 Then
@@ -283,7 +283,7 @@ Partial Public Class frmLicenceNommee
         End If
     End Sub
 
-    Private Sub OnDeselectAllRowsClick(ByVal sender As Object _
+    Private Sub OnDeactivateLinesClick(ByVal sender As Object _
                                        , ByVal e As EventArgs _
                                        ) Handles HelpMenuItem.Click
         If ResultsGrid.SelectedRows.Count <> 0 Then
@@ -305,7 +305,7 @@ Partial Public Class frmLicenceNommee
         End If
     End Sub
 
-    Private Sub OnSearchTextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ArchiveButton.Click
+    Private Sub OnSearchClick(ByVal sender As Object, ByVal e As EventArgs) Handles ArchiveButton.Click
         ApplyRowFilter()
     End Sub
 
