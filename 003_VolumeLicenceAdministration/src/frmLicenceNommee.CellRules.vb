@@ -74,9 +74,9 @@ Partial Public Class frmLicenceNommee
 
             If ColumnIndex < _firstEditableColumn Then
 
-                NumUtilisation = GetCell1Text(RowIndex)
+                NumUtilisation = GetNumUtilisation(RowIndex)
 
-                NumImmob = GetCell2Text(RowIndex)
+                NumImmob = GetNumImmob(RowIndex)
 
                 CheckExiste = _licenceController.Licence_Existe(CInt(ResultsGrid.Rows(RowIndex).Cells(_idColumn).Value), NumUtilisation, NumImmob)
 
@@ -113,10 +113,10 @@ Partial Public Class frmLicenceNommee
     ''' <summary>
     ''' Renvoie le N° d'utilisation pour le RowIndex en paramètre.
     ''' </summary>
-    Private Function GetCell1Text(ByVal RowIndex As Integer) As String
-        GetCell1Text = String.Empty
+    Private Function GetNumUtilisation(ByVal RowIndex As Integer) As String
+        GetNumUtilisation = String.Empty
         If Not IsDBNull(ResultsGrid.Rows(RowIndex).Cells(1).Value) Then
-            GetCell1Text = CType(ResultsGrid.Rows(RowIndex).Cells(1).Value, String)
+            GetNumUtilisation = CType(ResultsGrid.Rows(RowIndex).Cells(1).Value, String)
         End If
     End Function
 
@@ -124,10 +124,10 @@ Partial Public Class frmLicenceNommee
     ''' <summary>
     ''' Renvoie l'immobilisation pour le rowIndex en paramètre.
     ''' </summary>
-    Private Function GetCell2Text(ByVal RowIndex As Integer) As String
-        GetCell2Text = String.Empty
+    Private Function GetNumImmob(ByVal RowIndex As Integer) As String
+        GetNumImmob = String.Empty
         If Not IsDBNull(ResultsGrid.Rows(RowIndex).Cells(2).Value) Then
-            GetCell2Text = CType(ResultsGrid.Rows(RowIndex).Cells(2).Value, String)
+            GetNumImmob = CType(ResultsGrid.Rows(RowIndex).Cells(2).Value, String)
         End If
     End Function
 
@@ -185,9 +185,9 @@ Partial Public Class frmLicenceNommee
     ''' Renvoie si les deux cellules obligatoires de la ligne sont renseignées
     ''' </summary>
     Private Function HasRequiredFields(ByVal rowIndex As Integer) As Boolean
-        If GetCell1Text(rowIndex).Trim.Length <> 0 Then
+        If GetNumUtilisation(rowIndex).Trim.Length <> 0 Then
 
-            If GetCell2Text(rowIndex).Trim.Length <> 0 Then
+            If GetNumImmob(rowIndex).Trim.Length <> 0 Then
                 Return True
             End If
 
