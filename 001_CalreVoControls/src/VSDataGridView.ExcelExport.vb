@@ -147,8 +147,8 @@ Partial Public Class VSDataGridView
             If r_Incorporate Then
 
                 m_Excel.ScreenUpdating = True
-                If m_Excel.WindowState = 2 Then
-                    m_Excel.WindowState = 0
+                If m_Excel.WindowState = -4140 Then
+                    m_Excel.WindowState = -4143
                 End If
 
             Else
@@ -179,6 +179,7 @@ Partial Public Class VSDataGridView
                 Else
 
                     m_Excel.visible = True
+                    m_Excel.ScreenUpdating = True
                 End If
 
 
