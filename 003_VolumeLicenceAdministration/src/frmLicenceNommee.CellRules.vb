@@ -94,7 +94,7 @@ Partial Public Class frmLicenceNommee
             ElseIf ResultsGrid.EditingControl IsNot Nothing Then
 
                 '--- Gestion autorisé ou non à modifier les informations
-                If CType(CType(ResultsGrid.EditingControl, VsDataGridViewCheckBoxEditingControl).Checked, Boolean) = True AndAlso Not _licenceController.EstJetonDisponible(Not IsEditableColumn(ResultsGrid.Columns(ColumnIndex).Index), ParseLeadingInt(ResultsGrid.Columns(ColumnIndex).DataPropertyName)) Then
+                If CType(ResultsGrid.EditingControl, VsDataGridViewCheckBoxEditingControl).Checked AndAlso Not _licenceController.EstJetonDisponible(Not IsEditableColumn(ResultsGrid.Columns(ColumnIndex).Index), ParseLeadingInt(ResultsGrid.Columns(ColumnIndex).DataPropertyName)) Then
 
                     Return False
                 End If
