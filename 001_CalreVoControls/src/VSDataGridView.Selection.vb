@@ -826,7 +826,7 @@ Partial Public Class VSDataGridView
                     Next
                 End If
                 Dim SortarSupprimer As New List(Of sDataGridViewCellCoordinate)
-                ' efface les colonnes  lignes à l'extérieur du rectangle et qui ont pourtant étaient sélèctionnées lors du déplacement avec la souris #TicketEvolution-0285 #TicketEvolution-0323
+                ' efface les colonnes  lignes à l'extérieur du rectangle et qui ont pourtant étaient sélèctionnées lors du déplacement avec la souris
                 If p_blnGlisser AndAlso Not (My.Computer.Keyboard.CtrlKeyDown OrElse My.Computer.Keyboard.ShiftKeyDown) Then
                     ' The four branches below are the same bounds test. Each orders the anchor
                     ' and the pointer into a low and high column and a low and high row; a
