@@ -560,8 +560,6 @@ Public Class VSNotePad
     End Sub
 
     Private Sub f_Inserer_Texte(ByVal p_Texte As String)
-        Dim TexteAvant As String
-        Dim TexteApres As String
         Dim TextetoInsert As String
 
         ' A space is appended unless the text ends with vbCrLf, so the next typed word does not
@@ -574,10 +572,6 @@ Public Class VSNotePad
 
         ' The text is inserted at SelectionStart; any selected text is kept and ends up after the
         ' insertion.
-        TexteAvant = VsRichTextBox1.Text.Substring(0, VsRichTextBox1.SelectionStart)
-
-        TexteApres = VsRichTextBox1.Text.Substring(VsRichTextBox1.SelectionStart)
-
         With Me.VsRichTextBox1
             .SelectionLength = 0
             .SelectedText = TextetoInsert
