@@ -519,6 +519,8 @@ Public Class ControlTests
         l_Pages(1).Visible = False
         Assert.Equal({"Un", "Trois"}, l_Onglets.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
         Assert.Same(l_Pages(1), l_Onglets.Find_Tab_By_Text("Deux"))
+        l_Pages(2).Tag = l_Onglets
+        Assert.Same(l_Pages(2), l_Onglets.Find_Tab_By_Tag(l_Onglets))
         l_Pages(1).Visible = True
         Assert.Equal({"Un", "Deux", "Trois"}, l_Onglets.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
         l_Onglets.Font = New Font(l_Onglets.Font.FontFamily, 16)
@@ -577,6 +579,10 @@ Public Class ControlTests
         Assert.Equal({"Poste"}, l_Boites)
         Assert.Equal({11}, l_Liens)
         Assert.True(l_Diagramme.GetLinkSelected() Is l_Lien)
+
+        ' Deux niveaux demandés une fois les boîtes posées : le diagramme se dessine toujours
+        l_Diagramme.NbLevels = 2
+        Rendu(l_Diagramme)
     End Sub
 
     <Fact>

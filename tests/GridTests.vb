@@ -333,6 +333,11 @@ Public Class GridTests
         End Using
         Assert.Empty(l_Messages)
         Assert.Equal("Alpha;pierre martin;;10,5;2024-01-02 00:00:00", File.ReadAllLines(l_Csv)(1))
+
+        ' Un texte sur deux lignes reste dans son enregistrement, entre guillemets
+        m_Vue(2)("Nom") = "jean" & vbLf & "dupont"
+        Assert.True(l_Grille.ExportCSV(l_Csv, ";"))
+        Assert.Contains("Alpha;""jean" & vbLf & "dupont"";True;", File.ReadAllText(l_Csv))
     End Sub
 
 #End Region
@@ -440,6 +445,37 @@ Public Class GridTests
         Assert.Equal(3, l_Vue.SelectedRows.Count)
     End Sub
 
+    ' Tri sur plusieurs colonnes (Alt+clic sur les en-têtes) : la colonne du milieu change de sens à sa place ; retirer
+    ' une colonne ne retire qu'elle, même à côté d'un nom qui prolonge le sien ; une colonne triée par une autre trie sur celle-ci
+    <Fact>
+    Public Sub Vue_TriSurPlusieursColonnes()
+        Dim l_Table As New DataTable("Postes")
+        Dim l_Vue As New VSDataGridView With {.Dock = DockStyle.Fill}
+        m_Form.Controls.Add(l_Vue)
+        Dim l_Colonnes As New List(Of VSDataGridViewColumn)
+        For Each l_Nom As String In {"Site2", "Site", "Nom"}
+            l_Table.Columns.Add(l_Nom, GetType(String))
+            l_Colonnes.Add(l_Vue.AddColumn(l_Nom, l_Nom, eTextBoxColumnType.String, eDataGridViewTypeSaisie.Standard, 100, False))
+        Next
+        l_Table.Rows.Add("B", "L", "Martin")
+        l_Table.Rows.Add("A", "P", "Petit")
+        Dim l_Lien As VSDataGridViewColumn = l_Vue.AddColumn("Lien", "", eTextBoxColumnType.String, eDataGridViewTypeSaisie.Standard, 100, False)
+        l_Lien.SortedLinkColumn = 2
+        l_Vue.Datasource = New DataView(l_Table)
+        Montrer()
+
+        For Each l_Col As VSDataGridViewColumn In l_Colonnes
+            l_Vue.AddSort(l_Col, System.ComponentModel.ListSortDirection.Ascending)
+        Next
+        l_Vue.AddSort(l_Colonnes(1), System.ComponentModel.ListSortDirection.Descending)
+        Assert.Equal("[Site2] ASC,[Site] DESC,[Nom] ASC", l_Vue.SortString)
+        l_Vue.RemoveSort(l_Colonnes(1))
+        Assert.Equal("[Site2] ASC,[Nom] ASC", l_Vue.SortString)
+        l_Vue.AddSort(l_Lien, System.ComponentModel.ListSortDirection.Descending)
+        Assert.Equal("[Site2] ASC,[Nom] DESC", l_Vue.SortString)
+        l_Vue.RemoveSort(l_Lien)
+    End Sub
+
     ' Copier une ligne, la coller sur une autre, annuler, refaire, par le menu contextuel (clic droit)
     <Fact>
     Public Sub Vue_MenuContextuel_CopierCollerAnnulerRefaire()
@@ -515,6 +551,11 @@ Public Class GridTests
         ' Le bouton d'effacement rend toutes les lignes à la grille
         Membre(Of Button)(l_Filtre, "btn_Raz").PerformClick()
         Assert.Equal(3, l_Vue.Rows.Count)
+
+        ' Deux colonnes mises en tête l'une après l'autre : les barres les prennent dans l'ordre d'affichage
+        l_Vue.Columns(3).DisplayIndex = 0
+        l_Vue.Columns(4).DisplayIndex = 0
+        Assert.Equal(Enumerable.Range(0, l_Vue.ColumnCount), l_Vue.getColumnsByDisplayOrder().Select(Function(c) c.DisplayIndex))
     End Sub
 
     ' Export en fichier relu : OpenXML (titre, groupes, totaux) ; le CSV est exporté par la fenêtre de licence (LicenceWindowTests)
@@ -553,6 +594,48 @@ Public Class GridTests
         Assert.Equal("paul", l_Calc.getCellByPosition(2, 4).String)
         Assert.Equal(1.0, l_Calc.getCellByPosition(5, 5).Value)
         Assert.Equal("3 / 5", l_Calc.getCellByPosition(1, 6).String)
+    End Sub
+
+    ' Export vers Excel : les durées gardent leurs jours, en ligne comme au total ; une colonne d'en-tête de ligne
+    ' non exportée ne prend pas de place ; une date vide d'une grille sans source s'exporte vide
+    <Fact>
+    Public Sub Vue_ExportExcel_DureesEtEnTetesDeLigne()
+        Dim l_Table As New DataTable("Temps")
+        l_Table.Columns.Add("Code", GetType(String))
+        l_Table.Columns.Add("Nom", GetType(String))
+        l_Table.Columns.Add("Duree", GetType(Integer))
+        l_Table.Rows.Add("C1", "Martin", 1500)
+        l_Table.Rows.Add("C2", "Petit", 60)
+        Dim l_Vue As New VSDataGridView With {.Dock = DockStyle.Fill, .Export_Sum_Values = True}
+        Dim l_Sommes As New VSDataGridViewSumBar With {.Dock = DockStyle.Bottom}
+        l_Vue.DataGridViewSumBar = l_Sommes
+        l_Sommes.DataGridView = l_Vue
+        m_Form.Controls.Add(l_Vue)
+        m_Form.Controls.Add(l_Sommes)
+        l_Vue.AddHeaderColumn("Code", "Code", eTextBoxColumnType.VSTypeString, 50).ExportVisible = False
+        l_Vue.AddHeaderColumn("Nom", "Nom", eTextBoxColumnType.VSTypeString, 50)
+        l_Vue.AddColumn("Durée", "Duree", eTextBoxColumnType.IntTimeSpan, eDataGridViewTypeSaisie.VSTypeReadOnly, 60, False).SumVisible = True
+        l_Vue.Datasource = New DataView(l_Table)
+        l_Sommes.Refresh()
+        l_Sommes.Calculate()
+        Montrer()
+
+        l_Vue.ExportExcel()
+        Dim l_Feuille As Stubs.ExcelWorksheet = Stubs.ExcelApplication.Instances.Last().Workbooks(1).Worksheets(1)
+        Assert.Equal("Nom", l_Feuille.Cells(4, 1).Value)
+        Assert.Equal("Martin", l_Feuille.Cells(5, 1).Value)
+        Assert.Equal("25:00", l_Feuille.Cells(5, 2).Value)
+        Assert.Equal("26:00", l_Feuille.Cells(7, 2).Value)
+
+        Dim l_Libre As New VSDataGridView
+        m_Form.Controls.Add(l_Libre)
+        l_Libre.AddColumn("Fin", "", eTextBoxColumnType.Date, eDataGridViewTypeSaisie.Standard, 100, False)
+        l_Libre.Rows.Add()
+        Dim l_Messages As New List(Of String)
+        Using Fermer_Les_Messages(l_Messages)
+            l_Libre.ExportExcel()
+        End Using
+        Assert.Empty(l_Messages)
     End Sub
 
     ' Impression sur deux pages quand la marge ne tient pas toutes les lignes
@@ -630,6 +713,17 @@ Public Class GridTests
         l_Vue.CurrentCell = l_Vue.Rows(0).Cells(1)
         l_Vue.BeginEdit(False)
         Assert.Equal("Lyon", l_Vue.EditingControl.Text)
+
+        ' Grille sans source : une ligne ajoutée sans valeur s'ouvre en édition
+        Dim l_Libre As New VSDataGridView With {.Dock = DockStyle.Fill, .ReadOnly = False}
+        m_Form.Controls.Add(l_Libre)
+        l_Libre.AddColumnComboBox("Site", "", eTextBoxColumnType.String, 100, False, New List(Of VSDataGridViewItemDataSource) From {
+            New VSDataGridViewItemDataSource With {.Code = "P", .Libelle = "Paris"}})
+        l_Libre.Rows.Add()
+        l_Libre.BringToFront()
+        Application.DoEvents()
+        l_Libre.CurrentCell = l_Libre.Rows(0).Cells(0)
+        Assert.True(l_Libre.BeginEdit(False))
     End Sub
 
     ' Grille éditée par programme : un clic droit sur la cellule courante ouvre le menu sans l'éditeur

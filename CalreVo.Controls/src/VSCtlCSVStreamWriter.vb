@@ -133,9 +133,9 @@ Public Class VSCtlCSVStreamWriter
     End Sub
 
     Public Sub AddValue(ByVal Value As String)
-        ' A value containing the separator or starting with a quote is wrapped in quotes with
-        ' inner quotes doubled; e.g. a"b;c becomes "a""b;c".
-        If Value.Contains(_Separator) OrElse Value.StartsWith("""") AndAlso Value.StartsWith("""") Then
+        ' A value containing the separator or a line break, or starting with a quote, is wrapped
+        ' in quotes with inner quotes doubled; e.g. a"b;c becomes "a""b;c".
+        If Value.Contains(_Separator) OrElse Value.IndexOfAny({ControlChars.Cr, ControlChars.Lf}) >= 0 OrElse Value.StartsWith("""") AndAlso Value.StartsWith("""") Then
             _Row.Add("""" & Value.Replace("""", """""") & """")
         Else
             _Row.Add(Value)

@@ -532,11 +532,11 @@ Public Class VSCustomTabControl
         ' Visible pages are searched before hidden ones and the first match wins, so duplicate
         ' tags resolve to the visible page.
         For Each l_ctlTMP As VSCustomTabPage In TabPages
-            If l_ctlTMP.Tag = p_oTag Then Return l_ctlTMP
+            If Object.Equals(l_ctlTMP.Tag, p_oTag) Then Return l_ctlTMP
         Next
 
         For Each l_ctlTMP As VSCustomTabPage In Me._InvisibleTabPages
-            If l_ctlTMP.Tag = p_oTag Then Return l_ctlTMP
+            If Object.Equals(l_ctlTMP.Tag, p_oTag) Then Return l_ctlTMP
         Next
 
         Return Nothing

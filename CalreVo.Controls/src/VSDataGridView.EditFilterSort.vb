@@ -229,16 +229,17 @@ Partial Public Class VSDataGridView
   Public Function getColumnsByDisplayOrder() As List(Of VSDataGridViewColumn)
     Dim Col As VSDataGridViewColumn
     Dim ColList As List(Of VSDataGridViewColumn)
+    Dim intPlace As Integer
 
     ColList = New List(Of VSDataGridViewColumn)(Me.Columns.Count)
     For Each Col In Me.Columns
-      ' A column is appended while the list is shorter than its DisplayIndex; otherwise it is
-      ' inserted at that index. Example: display indexes 2, 0, 1 in collection order give [c2],
-      ' then [c0, c2], then [c0, c1, c2].
-      If ColList.Count < Col.DisplayIndex Then
+      ' A column goes after the listed columns with a smaller DisplayIndex. Example: display
+      ' indexes 2, 1, 0 in collection order give [c2], then [c1, c2], then [c0, c1, c2].
+      intPlace = ColList.FindAll(Function(c) c.DisplayIndex < Col.DisplayIndex).Count
+      If ColList.Count = intPlace Then
         ColList.Add(Col)
       Else
-        ColList.Insert(Col.DisplayIndex, Col)
+        ColList.Insert(intPlace, Col)
       End If
 
     Next
@@ -586,13 +587,13 @@ Partial Public Class VSDataGridView
       strSort = DirectCast(Me.DataSource, DataSet).Tables(MyBase.DataMember).DefaultView.Sort
     End If
 
-    If strSort.Contains(p_Column.DataPropertyName) Then
+    If strSort.Contains("[" & p_Column.DataPropertyName & "]") Then
 
       ' intStartIndex points just after the opening bracket, so the removals start at
       ' intStartIndex - 1. Example: removing B from "[A] ASC,[B] DESC" steps back over the comma
       ' and leaves "[A] ASC". Removing A leaves ",[B] DESC", and the leading comma is stripped
       ' further down.
-      intStartIndex = strSort.IndexOf(p_Column.DataPropertyName)
+      intStartIndex = strSort.IndexOf("[" & p_Column.DataPropertyName & "]") + 1
       intEndIndex = strSort.IndexOf(",", intStartIndex)
 
       If intStartIndex > 1 AndAlso strSort.Substring(intStartIndex - 2, 1) = "," Then intStartIndex = intStartIndex - 1
@@ -676,17 +677,17 @@ Partial Public Class VSDataGridView
     If Col.RelationActive Then
       strColumnName = "Parent(" & Col.RelationName & ")." & Col.ColumnRelationName
     Else
-      strColumnName = p_Column.DataPropertyName
+      strColumnName = Col.DataPropertyName
 
     End If
 
     ' An existing entry for the column is cut out and the new one put back at the same place, so
     ' its sort priority is kept. Example: "[A] ASC,[B] DESC" with B ascending becomes "[A] ASC"
     ' and then "[A] ASC,[B] ASC". With A descending it becomes ",[B] DESC" and then "[A] DESC,[B]
-    ' DESC".
-    If strSort.Contains("[" & strColumnName) Then
+    ' DESC". A middle entry leaves ",," and goes back between the two commas.
+    If strSort.Contains("[" & strColumnName & "]") Then
 
-      intStartIndex = strSort.IndexOf(strColumnName)
+      intStartIndex = strSort.IndexOf("[" & strColumnName & "]") + 1
       intEndIndex = strSort.IndexOf(",", intStartIndex)
 
       If intEndIndex > 0 Then
@@ -701,7 +702,7 @@ Partial Public Class VSDataGridView
 
     If strSort.Trim.Length > 0 Then
       If intStartIndex >= 0 Then
-        If intStartIndex = 1 Then
+        If intStartIndex = 1 OrElse intEndIndex > 0 Then
           strSort = strSort.Insert(intStartIndex - 1, "[" & strColumnName & "] " & strOrder)
         Else
           strSort = strSort.Insert(intStartIndex - 1, ",[" & strColumnName & "] " & strOrder)

@@ -222,6 +222,7 @@ Partial Public Class VSDataGridView
             m_ColumnIndex = 0
             For Each m_CurrentColumn In RowTemplate.HeaderCell.Columns.Values()
 
+                If Not m_CurrentColumn.ExportVisible() Then Continue For
                 m_ColumnIndex += 1
                 m_CellValue = Me.Item(i)(m_CurrentColumn.Index()).Value
                 ' The text format is set before the value so Excel keeps the value as written
@@ -263,7 +264,7 @@ Partial Public Class VSDataGridView
 
                         ElseIf (TypeOf m_CurrentColumn Is VsDataGridViewDateTimeColumn) Then
 
-                            Dim m_type As String = m_CellValue.GetType().FullName
+                            Dim m_type As String = If(m_CellValue, DBNull.Value).GetType().FullName
                             Dim m_format As String
 
                             Select Case m_type
@@ -281,18 +282,14 @@ Partial Public Class VSDataGridView
                                     m_CellValue = m_DateTime.toString(m_format)
 
                                 Case "System.TimeSpan"
-                                    ' TimeSpan custom formats reject unquoted literals, so the
-                                    ' colon is quoted. hh is only the hours part, so 1500 minutes
-                                    ' gives "01:00".
-                                    m_format = "hh'" & ":" & "'mm"
+                                    ' Hours are counted in full, so 1500 minutes gives "25:00".
                                     m_TimeSpan = CType(m_CellValue, TimeSpan)
-                                    m_CellValue = m_TimeSpan.ToString(m_format)
+                                    m_CellValue = f_Format_Duration(m_TimeSpan)
 
                                 ' Whole numbers count minutes, so 135 becomes "02:15".
                                 Case "System.Int32", "System.Int64", "System.Int"
 
-                                    m_format = "hh'" & ":" & "'mm"
-                                    m_CellValue = TimeSpan.FromMinutes(CType(m_CellValue, Integer)).ToString(m_format)
+                                    m_CellValue = f_Format_Duration(TimeSpan.FromMinutes(CType(m_CellValue, Integer)))
 
                             End Select
 
@@ -360,15 +357,13 @@ Partial Public Class VSDataGridView
                                             m_CellValue = m_DateTime.toString(m_format)
 
                                         Case eTextBoxColumnType.TimeSpan
-                                            m_format = "hh'" & ":" & "'mm"
                                             m_TimeSpan = CType(m_CellValue, TimeSpan)
-                                            m_CellValue = m_TimeSpan.ToString(m_format)
+                                            m_CellValue = f_Format_Duration(m_TimeSpan)
 
                                         Case eTextBoxColumnType.MinTimeSpan, eTextBoxColumnType.IntTimeSpan
 
                                             If IsNumeric(m_CellValue) Then
-                                                m_format = "hh'" & ":" & "'mm"
-                                                m_CellValue = TimeSpan.FromMinutes(CType(m_CellValue, Integer)).ToString(m_format)
+                                                m_CellValue = f_Format_Duration(TimeSpan.FromMinutes(CType(m_CellValue, Integer)))
                                             End If
 
                                     End Select

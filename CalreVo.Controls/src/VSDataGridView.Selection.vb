@@ -656,11 +656,12 @@ Partial Public Class VSDataGridView
             .Reference.Column = 0
             .Reference.Row = 0
         End With
-        ' CellSelectionAdd replaces the anchor set above with the first displayed cell. The
-        ' range then extends from there to the last row and column, keeping that anchor
-        ' (p_blnNewPosition False) and adding to the cell just selected (p_blnAjoute True).
-        Dim oStart As VsDataGridViewCell = oFirstcell
-        If oStart Is Nothing AndAlso RowCount > 0 Then oStart = Me(0).GetFirstVisibleCell
+        ' CellSelectionAdd replaces the anchor set above with the first row's first visible
+        ' cell, wherever the grid is scrolled. The range then extends from there to the last row
+        ' and column, keeping that anchor (p_blnNewPosition False) and adding to the cell just
+        ' selected (p_blnAjoute True).
+        Dim oStart As VsDataGridViewCell = Nothing
+        If RowCount > 0 Then oStart = Me(0).GetFirstVisibleCell
         If oStart IsNot Nothing Then
             Me.CellSelectionAdd(oStart.RowIndex, oStart.ColumnIndex)
             Me.CellSelectionRange(RowCount - 1, ColumnCount - 1, False, True, True)

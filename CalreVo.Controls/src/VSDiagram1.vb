@@ -121,8 +121,9 @@ Public Class VSDiagram1
             Return _NbLevels
         End Get
         Set(ByVal Value As Integer)
-            ' Values outside 2 to 3 are ignored. Boxes already added keep their level.
-            If Value >= 2 AndAlso Value <= 3 Then
+            ' Values outside 2 to 3 are ignored, and so is a change while the diagram holds boxes,
+            ' since their levels are fixed when added (Clear empties the diagram first).
+            If Value >= 2 AndAlso Value <= 3 AndAlso (Value = _NbLevels OrElse _Boxes.Count = 0) Then
                 _NbLevels = Value
                 _BoundsOK = False
             End If
@@ -851,8 +852,8 @@ Public Class VSDiagram1
         ' Only one central box per diagram; -1 means none, until Clear.
         If _Id_CentralBox > -1 Then Return Nothing 'Pour ajouter qu'une seule fois la boite centrale...
         ' The central box sits on level NbLevels - 2, so its level depends on NbLevels at the time
-        ' it is added. Box levels are fixed when added, while f_SetBounds indexes arrays sized by
-        ' the current NbLevels.
+        ' it is added. Box levels are fixed when added, so NbLevels keeps its value while boxes
+        ' exist.
         vBox = f_AddBox(_NbLevels - 2, 0, Id_Box, True)
         If Not vBox Is Nothing Then _Id_CentralBox = Id_Box
         Return vBox

@@ -259,7 +259,7 @@ Public Class VsDataGridViewComboBoxEditingControl
         If dataGridView Is Nothing Then Return
         If _RowIndex = -1 Then Return
         If _ColumnIndex = -1 Then Return
-        sTemp = dataGridView.Item(_ColumnIndex, _RowIndex).Value.ToString
+        sTemp = Convert.ToString(dataGridView.Item(_ColumnIndex, _RowIndex).Value)
         For Each oItem In _oList
             If oItem.Code = sTemp Then
                 SelectedValue = oItem.Code
