@@ -597,15 +597,16 @@ Public Class GridTests
     End Sub
 
     ' Export vers Excel : les durées gardent leurs jours, en ligne comme au total ; une colonne d'en-tête de ligne
-    ' non exportée ne prend pas de place ; une date vide d'une grille sans source s'exporte vide
+    ' non exportée ne prend pas de place ; une date vide s'exporte vide, en page comme en données
     <Fact>
     Public Sub Vue_ExportExcel_DureesEtEnTetesDeLigne()
         Dim l_Table As New DataTable("Temps")
         l_Table.Columns.Add("Code", GetType(String))
         l_Table.Columns.Add("Nom", GetType(String))
         l_Table.Columns.Add("Duree", GetType(Integer))
-        l_Table.Rows.Add("C1", "Martin", 1500)
-        l_Table.Rows.Add("C2", "Petit", 60)
+        l_Table.Columns.Add("Fin", GetType(Date))
+        l_Table.Rows.Add("C1", "Martin", 1500, DBNull.Value)
+        l_Table.Rows.Add("C2", "Petit", 60, #1/2/2024#)
         Dim l_Vue As New VSDataGridView With {.Dock = DockStyle.Fill, .Export_Sum_Values = True}
         Dim l_Sommes As New VSDataGridViewSumBar With {.Dock = DockStyle.Bottom}
         l_Vue.DataGridViewSumBar = l_Sommes
@@ -615,6 +616,7 @@ Public Class GridTests
         l_Vue.AddHeaderColumn("Code", "Code", eTextBoxColumnType.VSTypeString, 50).ExportVisible = False
         l_Vue.AddHeaderColumn("Nom", "Nom", eTextBoxColumnType.VSTypeString, 50)
         l_Vue.AddColumn("Durée", "Duree", eTextBoxColumnType.IntTimeSpan, eDataGridViewTypeSaisie.VSTypeReadOnly, 60, False).SumVisible = True
+        l_Vue.AddColumn("Fin", "Fin", eTextBoxColumnType.Date, eDataGridViewTypeSaisie.VSTypeReadOnly, 80, False)
         l_Vue.Datasource = New DataView(l_Table)
         l_Sommes.Refresh()
         l_Sommes.Calculate()
@@ -633,6 +635,7 @@ Public Class GridTests
         l_Libre.Rows.Add()
         Dim l_Messages As New List(Of String)
         Using Fermer_Les_Messages(l_Messages)
+            Assert.True(l_Vue.ExportExcelData(Path.Combine(m_Dossier, "temps.xls")))
             l_Libre.ExportExcel()
         End Using
         Assert.Empty(l_Messages)

@@ -135,7 +135,7 @@ Partial Public Class VSDataGridView
                 ' Colonne Exportables
                 If (m_ColonneDg.ExportVisible) Then
 
-                    m_Value = Me.Item(m_Index_Ligne_DG, _DisplayIndexTable(m_Index_Colonne_DG)).Value
+                    m_Value = Me.Item(_DisplayIndexTable(m_Index_Colonne_DG), m_Index_Ligne_DG).Value
 
                     If (TypeOf (m_ColonneDg) Is VSDataGridViewColumn) Then
 
@@ -145,8 +145,8 @@ Partial Public Class VSDataGridView
                         ' Conversion date Null -> Blanc
                         If (m_ColonneExcel.ColumnType = eTextBoxColumnType.Date) Then
 
-                            ' MinDate marks a missing date, so the cell is left blank.
-                            If (m_Value = m_ColonneExcel.MinDate) Then
+                            ' A database null or MinDate marks a missing date, so the cell is left blank.
+                            If IsDBNull(m_Value) OrElse (m_Value = m_ColonneExcel.MinDate) Then
                                 m_Value = ""
                             End If
 
